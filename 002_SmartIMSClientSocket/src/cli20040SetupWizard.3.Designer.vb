@@ -1,0 +1,4 @@
+Partial Class cli20040SetupWizard
+    Inherits SmartIMSClientSocket.smartScreenBase
+
+End Class

@@ -1,0 +1,102 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class cli90120SyncStockImage
+    Inherits SmartSyncControlBase
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
+        Me.btnUpdate = New DevExpress.XtraEditors.SimpleButton()
+        Me.btnDownloadAll = New DevExpress.XtraEditors.SimpleButton()
+        CType(Me.gcMain, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.gcMain.SuspendLayout()
+        CType(Me.txtSyncAutoRunInMinute.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.pbarMaster.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.chkSyncAutoRunEnabled.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.SuspendLayout()
+        '
+        'gcMain
+        '
+        Me.gcMain.CaptionImageOptions.Image = My.Resources.Resources.data_down
+        Me.gcMain.Controls.Add(Me.btnUpdate)
+        Me.gcMain.Controls.Add(Me.btnDownloadAll)
+        Me.gcMain.Text = "Stock Image"
+        Me.gcMain.Controls.SetChildIndex(Me.chkSyncAutoRunEnabled, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.btnProcessState, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.pbarMaster, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.lblNextProcessTime, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.txtSyncAutoRunInMinute, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.Label1, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.Label2, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.btnDownloadAll, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.btnUpdate, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.lblCountDownToRun, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.lblProgressStatus, 0)
+        '
+        'lblNextProcessTime
+        '
+        Me.lblNextProcessTime.Size = New System.Drawing.Size(170, 13)
+        Me.lblNextProcessTime.Text = "Next run: 23/10/2012 11:34:51 AM"
+        '
+        'txtSyncAutoRunInMinute
+        '
+        Me.txtSyncAutoRunInMinute.Properties.Mask.EditMask = "N00"
+        '
+        'Label1
+        '
+        Me.Label1.Location = New System.Drawing.Point(123, 53)
+        '
+        'Label2
+        '
+        Me.Label2.Location = New System.Drawing.Point(14, 53)
+        '
+        'btnProcessState
+        '
+        Me.btnProcessState.ImageOptions.ImageIndex = 2
+        Me.btnProcessState.ImageOptions.Location = DevExpress.XtraEditors.ImageLocation.TopLeft
+        '
+        'btnUpdate
+        '
+        Me.btnUpdate.Location = New System.Drawing.Point(96, 75)
+        Me.btnUpdate.Name = "btnUpdate"
+        Me.btnUpdate.Size = New System.Drawing.Size(75, 36)
+        Me.btnUpdate.TabIndex = 11
+        Me.btnUpdate.Text = "Update"
+        '
+        'btnDownloadAll
+        '
+        Me.btnDownloadAll.Location = New System.Drawing.Point(7, 75)
+        Me.btnDownloadAll.Name = "btnDownloadAll"
+        Me.btnDownloadAll.Size = New System.Drawing.Size(75, 36)
+        Me.btnDownloadAll.TabIndex = 10
+        Me.btnDownloadAll.Text = "Download All"
+        '
+        'cli90120SyncStockImage
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.Name = "cli90120SyncStockImage"
+        Me.ProcessNextRunTime = New Date(2012, 10, 23, 11, 34, 51, 254)
+        CType(Me.gcMain, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.gcMain.ResumeLayout(False)
+        Me.gcMain.PerformLayout()
+        CType(Me.txtSyncAutoRunInMinute.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.pbarMaster.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.chkSyncAutoRunEnabled.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ResumeLayout(False)
+
+    End Sub
+
+End Class

@@ -1,0 +1,104 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class cli90140SyncCashSales
+    Inherits SmartIMSClientSocket.SmartSyncControlBaseUploadOnly
+
+    'UserControl 覆寫 Dispose 以清除元件清單。
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    '為 Windows Form 設計工具的必要項
+    Private components As System.ComponentModel.IContainer
+
+    '注意: 以下為 Windows Form 設計工具所需的程序
+    '可以使用 Windows Form 設計工具進行修改。
+    '請不要使用程式碼編輯器進行修改。
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
+        Me.btnUpload = New DevExpress.XtraEditors.SimpleButton()
+        CType(Me.gcMain, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.gcMain.SuspendLayout()
+        CType(Me.txtSyncAutoRunInMinute.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.pbarMaster.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.chkSyncAutoRunEnabled.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.SuspendLayout()
+        '
+        'gcMain
+        '
+        Me.gcMain.CaptionImageOptions.Image = My.Resources.Resources.data_up
+        Me.gcMain.Controls.Add(Me.btnUpload)
+        Me.gcMain.Size = New System.Drawing.Size(180, 170)
+        Me.gcMain.Text = "Cash Sales"
+        Me.gcMain.Controls.SetChildIndex(Me.lblSemaphoreSlimCurrentCount, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.chkSyncAutoRunEnabled, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.btnProcessState, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.pbarMaster, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.lblNextProcessTime, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.txtSyncAutoRunInMinute, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.Label1, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.Label2, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.btnUpload, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.lblCountDownToRun, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.lblProgressStatus, 0)
+        '
+        'lblNextProcessTime
+        '
+        Me.lblNextProcessTime.Location = New System.Drawing.Point(2, 137)
+        Me.lblNextProcessTime.Size = New System.Drawing.Size(163, 13)
+        Me.lblNextProcessTime.Text = "Next run: 25/5/2022 11:29:29 PM"
+        '
+        'txtSyncAutoRunInMinute
+        '
+        Me.txtSyncAutoRunInMinute.Properties.Mask.EditMask = "N00"
+        '
+        'btnProcessState
+        '
+        Me.btnProcessState.ImageOptions.ImageIndex = 2
+        Me.btnProcessState.ImageOptions.Location = DevExpress.XtraEditors.ImageLocation.MiddleLeft
+        '
+        'pbarMaster
+        '
+        Me.pbarMaster.Location = New System.Drawing.Point(2, 150)
+        '
+        'lblProgressStatus
+        '
+        Me.lblProgressStatus.Location = New System.Drawing.Point(2, 111)
+        Me.lblProgressStatus.Visible = True
+        '
+        'lblCountDownToRun
+        '
+        Me.lblCountDownToRun.Location = New System.Drawing.Point(2, 124)
+        '
+        'btnUpload
+        '
+        Me.btnUpload.Location = New System.Drawing.Point(55, 75)
+        Me.btnUpload.Name = "btnUpload"
+        Me.btnUpload.Size = New System.Drawing.Size(75, 27)
+        Me.btnUpload.TabIndex = 14
+        Me.btnUpload.Text = "Upload"
+        '
+        'cli90140SyncCashSales
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.Name = "cli90140SyncCashSales"
+        Me.ProcessEndTime = New Date(2011, 11, 2, 15, 26, 44, 300)
+        Me.ProcessLogDetail = "Success. Time Elapsed : 0.0000 secs"
+        Me.ProcessNextRunTime = New Date(2022, 5, 25, 23, 28, 52, 530)
+        Me.ProcessStartTime = New Date(2011, 11, 2, 15, 26, 44, 300)
+        Me.Size = New System.Drawing.Size(180, 170)
+        CType(Me.gcMain, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.gcMain.ResumeLayout(False)
+        Me.gcMain.PerformLayout()
+        CType(Me.txtSyncAutoRunInMinute.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.pbarMaster.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.chkSyncAutoRunEnabled.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ResumeLayout(False)
+
+    End Sub
+    Public WithEvents btnUpload As DevExpress.XtraEditors.SimpleButton
+End Class

@@ -1,0 +1,95 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class cli90210SyncClientSocketScript
+    Inherits SmartIMSClientSocket.SmartSyncControlBase
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container
+        Me.btnDownloadAll = New DevExpress.XtraEditors.SimpleButton
+        CType(Me.gcMain, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.gcMain.SuspendLayout()
+        CType(Me.txtSyncAutoRunInMinute.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.pbarMaster.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.chkSyncAutoRunEnabled.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.SuspendLayout()
+        '
+        'gcMain.CaptionImageOptions
+        '
+        Me.gcMain.CaptionImageOptions.Image = My.Resources.Resources.data_down
+        Me.gcMain.Controls.Add(Me.btnDownloadAll)
+        Me.gcMain.Text = "Client Socket Script"
+        Me.gcMain.Controls.SetChildIndex(Me.chkSyncAutoRunEnabled, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.pbarMaster, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.lblNextProcessTime, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.txtSyncAutoRunInMinute, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.Label1, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.Label2, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.btnProcessState, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.btnDownloadAll, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.lblCountDownToRun, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.lblProgressStatus, 0)
+        '
+        'lblNextProcessTime
+        '
+        Me.lblNextProcessTime.Size = New System.Drawing.Size(163, 13)
+        Me.lblNextProcessTime.Text = "Next run: 24/03/2016 5:44:33 PM"
+        '
+        'txtSyncAutoRunInMinute
+        '
+        Me.txtSyncAutoRunInMinute.Location = New System.Drawing.Point(55, 55)
+        '
+        'txtSyncAutoRunInMinute.Properties.Mask
+        '
+        Me.txtSyncAutoRunInMinute.Properties.Mask.EditMask = "N00"
+        '
+        'Label1
+        '
+        Me.Label1.Location = New System.Drawing.Point(123, 62)
+        '
+        'Label2
+        '
+        Me.Label2.Location = New System.Drawing.Point(14, 62)
+        '
+        'btnProcessState.ImageOptions
+        '
+        Me.btnProcessState.ImageOptions.ImageIndex = 2
+        Me.btnProcessState.ImageOptions.Location = CType(2, DevExpress.XtraEditors.ImageLocation)
+        '
+        'btnDownloadAll
+        '
+        Me.btnDownloadAll.Location = New System.Drawing.Point(53, 78)
+        Me.btnDownloadAll.Name = "btnDownloadAll"
+        Me.btnDownloadAll.Size = New System.Drawing.Size(75, 36)
+        Me.btnDownloadAll.TabIndex = 11
+        Me.btnDownloadAll.Text = "Download All"
+        '
+        'cli90210SyncClientSocketScript
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.Name = "cli90210SyncClientSocketScript"
+        Me.ProcessNextRunTime = New Date(2016, 3, 24, 17, 44, 33, 35)
+        CType(Me.gcMain, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.gcMain.ResumeLayout(False)
+        Me.gcMain.PerformLayout()
+        CType(Me.txtSyncAutoRunInMinute.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.pbarMaster.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.chkSyncAutoRunEnabled.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ResumeLayout(False)
+
+    End Sub
+
+End Class

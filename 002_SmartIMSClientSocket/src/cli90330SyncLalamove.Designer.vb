@@ -1,0 +1,97 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class cli90330SyncLalamove
+    Inherits SmartSyncControlBase
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
+        Me.btnUpdate = New DevExpress.XtraEditors.SimpleButton()
+        Me.btnDownloadAll = New DevExpress.XtraEditors.SimpleButton()
+        CType(Me.gcMain, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.gcMain.SuspendLayout()
+        CType(Me.txtSyncAutoRunInMinute.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.pbarMaster.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.chkSyncAutoRunEnabled.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.SuspendLayout()
+        '
+        'gcMain
+        '
+        Me.gcMain.CaptionImageOptions.Image = My.Resources.Resources.data_down
+        Me.gcMain.Controls.Add(Me.btnUpdate)
+        Me.gcMain.Controls.Add(Me.btnDownloadAll)
+        Me.gcMain.Text = "Lalamove"
+        Me.gcMain.Controls.SetChildIndex(Me.chkSyncAutoRunEnabled, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.btnProcessState, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.pbarMaster, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.lblNextProcessTime, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.txtSyncAutoRunInMinute, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.Label1, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.Label2, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.btnDownloadAll, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.btnUpdate, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.lblCountDownToRun, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.lblProgressStatus, 0)
+        '
+        'lblNextProcessTime
+        '
+        Me.lblNextProcessTime.Size = New System.Drawing.Size(157, 13)
+        Me.lblNextProcessTime.Text = "Next run: 13/4/2022 1:24:20 PM"
+        '
+        'txtSyncAutoRunInMinute
+        '
+        Me.txtSyncAutoRunInMinute.Properties.Mask.EditMask = "N00"
+        '
+        'btnProcessState
+        '
+        Me.btnProcessState.ImageOptions.ImageIndex = 2
+        Me.btnProcessState.ImageOptions.Location = DevExpress.XtraEditors.ImageLocation.MiddleCenter
+        '
+        'btnUpdate
+        '
+        Me.btnUpdate.Location = New System.Drawing.Point(96, 75)
+        Me.btnUpdate.Name = "btnUpdate"
+        Me.btnUpdate.Size = New System.Drawing.Size(75, 36)
+        Me.btnUpdate.TabIndex = 13
+        Me.btnUpdate.Text = "Update"
+        '
+        'btnDownloadAll
+        '
+        Me.btnDownloadAll.Location = New System.Drawing.Point(7, 75)
+        Me.btnDownloadAll.Name = "btnDownloadAll"
+        Me.btnDownloadAll.Size = New System.Drawing.Size(75, 36)
+        Me.btnDownloadAll.TabIndex = 12
+        Me.btnDownloadAll.Text = "Download All"
+        '
+        'cli90330SyncLalamove
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.Name = "cli90330SyncLalamove"
+        Me.ProcessNextRunTime = New Date(2022, 4, 13, 13, 24, 19, 132)
+        CType(Me.gcMain, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.gcMain.ResumeLayout(False)
+        Me.gcMain.PerformLayout()
+        CType(Me.txtSyncAutoRunInMinute.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.pbarMaster.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.chkSyncAutoRunEnabled.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ResumeLayout(False)
+
+    End Sub
+
+    Friend WithEvents btnUpdate As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btnDownloadAll As DevExpress.XtraEditors.SimpleButton
+End Class

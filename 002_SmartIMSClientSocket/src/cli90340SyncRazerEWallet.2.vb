@@ -1,0 +1,34 @@
+Imports SmartAccLibrary.UICommonFunc
+Imports SmartAccLibrary.SmartAccClassEnumLib
+
+Public Class cli90340SyncRazerEWallet
+    Inherits SmartSyncControlBase
+
+    Sub New()
+        InitializeComponent()
+        ' The enum name, as a string, marks which kind of data this panel syncs.
+        AcClientSocketSyncID = SmartSyncControl.AcClientSocketSyncIDEnum.RazerEWallet.ToString
+    End Sub
+
+    Protected Overrides Sub StartProcess()
+        DoSyncJob()
+    End Sub
+
+    Private Sub DoSyncJob()
+        ' ProcessIsDownloadAll chooses full download or update; both IDs are copied in before
+        ' SynchronizeData starts.
+        With New SyncRazerEWallet(ProcessIsDownloadAll)
+            .SyncProcessBatchID = SyncProcessBatchID
+            .AcClientSocketSyncID = AcClientSocketSyncID
+            .SynchronizeData(pbarMaster, ProcessLog)
+        End With
+    End Sub
+
+    Private Sub btnDownloadAll_Click(sender As Object, e As EventArgs) Handles btnDownloadAll.Click
+        DoDownloadAllNow()
+    End Sub
+
+    Private Sub btnUpdate_Click(sender As Object, e As EventArgs) Handles btnUpdate.Click
+        DoUpdateNow()
+    End Sub
+End Class

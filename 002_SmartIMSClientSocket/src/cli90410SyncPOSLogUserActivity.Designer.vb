@@ -1,0 +1,86 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class cli90410SyncPOSLogUserActivity
+    Inherits SmartIMSClientSocket.SmartSyncControlBase
+
+    'Control overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Control Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Component Designer
+    'It can be modified using the Component Designer.  Do not modify it
+    'using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
+        Me.btnUpload = New DevExpress.XtraEditors.SimpleButton()
+        CType(Me.gcMain, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.gcMain.SuspendLayout()
+        CType(Me.txtSyncAutoRunInMinute.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.pbarMaster.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.chkSyncAutoRunEnabled.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.SuspendLayout()
+        '
+        'gcMain
+        '
+        Me.gcMain.CaptionImageOptions.Image = Global.SmartIMSClientSocket.My.Resources.Resources.data_up
+        Me.gcMain.Controls.Add(Me.btnUpload)
+        Me.gcMain.Text = "POS User Activity Log"
+        Me.gcMain.Controls.SetChildIndex(Me.lblSemaphoreSlimCurrentCount, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.chkSyncAutoRunEnabled, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.btnProcessState, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.pbarMaster, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.lblNextProcessTime, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.txtSyncAutoRunInMinute, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.Label1, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.Label2, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.btnUpload, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.lblCountDownToRun, 0)
+        Me.gcMain.Controls.SetChildIndex(Me.lblProgressStatus, 0)
+        '
+        'lblNextProcessTime
+        '
+        Me.lblNextProcessTime.Size = New System.Drawing.Size(157, 13)
+        Me.lblNextProcessTime.Text = "Next run: 14/4/2022 5:55:10 PM"
+        '
+        'txtSyncAutoRunInMinute
+        '
+        Me.txtSyncAutoRunInMinute.Properties.Mask.EditMask = "N00"
+        '
+        'btnProcessState
+        '
+        Me.btnProcessState.ImageOptions.ImageIndex = 2
+        Me.btnProcessState.ImageOptions.Location = DevExpress.XtraEditors.ImageLocation.MiddleLeft
+        '
+        'btnUpload
+        '
+        Me.btnUpload.Location = New System.Drawing.Point(55, 75)
+        Me.btnUpload.Name = "btnUpload"
+        Me.btnUpload.Size = New System.Drawing.Size(75, 36)
+        Me.btnUpload.TabIndex = 16
+        Me.btnUpload.Text = "Upload"
+        '
+        'cli90410SyncPOSLogUserActivity
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.Name = "cli90410SyncPOSLogUserActivity"
+        Me.ProcessNextRunTime = New Date(2022, 4, 14, 17, 54, 58, 195)
+        CType(Me.gcMain, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.gcMain.ResumeLayout(False)
+        Me.gcMain.PerformLayout()
+        CType(Me.txtSyncAutoRunInMinute.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.pbarMaster.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.chkSyncAutoRunEnabled.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ResumeLayout(False)
+
+    End Sub
+
+    Public WithEvents btnUpload As DevExpress.XtraEditors.SimpleButton
+End Class
