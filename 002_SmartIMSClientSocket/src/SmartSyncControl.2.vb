@@ -56,6 +56,7 @@ Public Class SmartSyncControl
         EInvoiceSetting = 48
         GrabFoodMenuBatch = 49
         SysTerminalHist = 50
+        POSLogUserActivity = 51
         NONE = 0
     End Enum
 

@@ -16,6 +16,13 @@ Public Class SyncCashSales
         IsFreshDownloadAll = DownloadAll
     End Sub
 
+    Private FProcessLog As SmartAccErrMsgList
+    Public ReadOnly Property ProcessLog As SmartAccErrMsgList
+        Get
+            Return FProcessLog
+        End Get
+    End Property
+
     ''' <summary>
     ''' Creates the account cache afresh. SynchronizeData calls this once per run, so accounts
     ''' cached in an earlier run are not reused.
@@ -139,6 +146,7 @@ Public Class SyncCashSales
     ''' failed or a step raised an error.
     ''' </summary>
     Public Sub SynchronizeData(pbarMaster As ProgressBarControl, lblProgressStatus As LabelControl, ByRef eRscMaster As SmartAccErrMsgList)
+        FProcessLog = eRscMaster
         Try
 
             InvokeIfRequired_lblProgressStatus(lblProgressStatus, String.Format("Status:"))

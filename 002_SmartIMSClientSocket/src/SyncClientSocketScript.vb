@@ -14,7 +14,7 @@ Public Class SyncClientSocketScript : Inherits SmartSync
         IsFreshDownloadAll = DownloadAll
     End Sub
 
-    Public Overloads Sub SynchronizeData(ByVal pbarMaster As ProgressBarControl, ByRef eRscMaster As SmartAcc.ErrorMessage.SmartAccErrMsgList)
+    Public Overloads Sub SynchronizeData(ByVal pbarMaster As ProgressBarControl, ByRef eRscMaster As SmartAccLibrary.SmartAccErrMsgList)
         Dim oSyncFileCmd As SmartCommand
         Dim oAddUpdateSPCmd As SmartCommand
         Dim row As DataRow
@@ -42,7 +42,7 @@ Public Class SyncClientSocketScript : Inherits SmartSync
 
             Dim arrScript() As String = re.Split(row("SQLScript").ToString)
 
-            Dim ErrString As SmartAcc.ErrorMessage.SmartAccErrMsgList = New SmartAcc.ErrorMessage.SmartAccErrMsgList
+            Dim ErrString As SmartAccLibrary.SmartAccErrMsgList = New SmartAccLibrary.SmartAccErrMsgList
 
             For Each commandtext As String In arrScript
                 ' Splitting leaves empty pieces, for example between two GO lines or before a
@@ -54,9 +54,9 @@ Public Class SyncClientSocketScript : Inherits SmartSync
                         cm.CommandTimeout = 300
                         cm.CommandText = commandtext
 
-                        Dim erLoc As SmartAcc.ErrorMessage.SmartAccErrMsgList = New SmartAcc.ErrorMessage.SmartAccErrMsgList
+                        Dim erLoc As SmartAccLibrary.SmartAccErrMsgList = New SmartAccLibrary.SmartAccErrMsgList
 
-                        erLoc = SmartClientEmbedded.SmartSQLClient.Instance.ExecuteNonQueryAsync(cm).Result
+                        erLoc = SmartSQLClient.Instance.ExecuteNonQueryAsync(cm).Result
 
                         ' Error text is collected per batch, and the loop goes on. A failing batch
                         ' does not stop the later batches of the same script.

@@ -18,7 +18,7 @@ Public Class SyncConfirmSales : Inherits SmartSync
         IsFreshDownloadAll = DownloadAll
     End Sub
 
-    Public Overloads Sub SynchronizeData(ByVal pbarMaster As ProgressBarControl, ByRef lblProgressStatus As LabelControl, ByRef eRscMaster As SmartAcc.ErrorMessage.SmartAccErrMsgList)
+    Public Overloads Sub SynchronizeData(ByVal pbarMaster As ProgressBarControl, ByRef lblProgressStatus As LabelControl, ByRef eRscMaster As SmartAccLibrary.SmartAccErrMsgList)
         ' Any exception stops the remaining dates. Its message goes into eRscMaster, and the
         ' progress bar jumps to its maximum.
         Try

@@ -12,7 +12,7 @@ Public Class SyncDiscountReason : Inherits SmartSync
         IsFreshDownloadAll = DownloadAll
     End Sub
 
-    Public Overloads Sub SynchronizeData(ByVal pbarMaster As ProgressBarControl, ByRef eRscMaster As SmartAcc.ErrorMessage.SmartAccErrMsgList)
+    Public Overloads Sub SynchronizeData(ByVal pbarMaster As ProgressBarControl, ByRef eRscMaster As SmartAccLibrary.SmartAccErrMsgList)
         Dim oSyncFileCmd As SmartCommand
 
         SmartFileLogger.Instance.WriteToLog("Start", $"Discount Reason Download ({SyncProcessBatchID})")
@@ -23,7 +23,7 @@ Public Class SyncDiscountReason : Inherits SmartSync
         ' A fresh download empties the table first, so only server rows remain. When the server
         ' fetch has reported an error, the truncate is skipped and local rows are kept.
         If IsFreshDownloadAll And eRscMaster.Count = 0 Then
-            eRscMaster = SmartClientEmbedded.SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcDiscountReason").Result
+            eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcDiscountReason").Result
         End If
 
         InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -50,7 +50,7 @@ Public Class SyncDiscountReason : Inherits SmartSync
                 cmd.Parameters.Add("@EditDate", SqlDbType.DateTime).Value = row("EditDate")
                 cmd.Parameters.Add("@Stamp", SqlDbType.Int).Value = row("Stamp")
 
-                eRscMaster = SmartClientEmbedded.SmartSQLClient.Instance.ExecuteNonQueryAsync(cmd).Result
+                eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync(cmd).Result
 
             End Using
         Next
@@ -79,8 +79,8 @@ Public Class SyncDiscountReason : Inherits SmartSync
                     If oDeleteCmd.Length = 0 Then
                         Dim oData As New SmartSQLClientCommand("Delete From AcDiscountReason Where AcDiscountReasonCode=@AcDiscountReasonCode#s")
                         oData.SetParameter("AcDiscountReasonCode", row("AcDiscountReasonCode").ToString)
-                        Dim erSQL As SmartAcc.ErrorMessage.SmartAccErrMsgList = New SmartAcc.ErrorMessage.SmartAccErrMsgList
-                        erSQL = SmartClientEmbedded.SmartSQLClient.Instance.ExecuteNonQueryAsync(oData.GenerateScript(oData.SQL)).Result
+                        Dim erSQL As SmartAccLibrary.SmartAccErrMsgList = New SmartAccLibrary.SmartAccErrMsgList
+                        erSQL = SmartSQLClient.Instance.ExecuteNonQueryAsync(oData.GenerateScript(oData.SQL)).Result
                         ' A failed delete is added to the errors, and the remaining codes are
                         ' still checked.
                         If erSQL.Count > 0 Then
@@ -109,7 +109,7 @@ Public Class SyncDiscountReason : Inherits SmartSync
     ''' AcPosRefundReason, and also sends IsAllowCustomRemark. It reuses dtServerData and replaces
     ''' the discount rows, which are no longer needed by then.
     ''' </summary>
-    Private Sub SyncPosRefundReason(ByVal pbarMaster As ProgressBarControl, ByRef eRscMaster As SmartAcc.ErrorMessage.SmartAccErrMsgList)
+    Private Sub SyncPosRefundReason(ByVal pbarMaster As ProgressBarControl, ByRef eRscMaster As SmartAccLibrary.SmartAccErrMsgList)
         Dim oSyncFileCmd As SmartCommand
 
         SmartFileLogger.Instance.WriteToLog("Start", $"Refund Reason Download ({SyncProcessBatchID})")
@@ -120,7 +120,7 @@ Public Class SyncDiscountReason : Inherits SmartSync
         ' A fresh download empties the table first. When the server fetch has reported an error,
         ' the truncate is skipped.
         If IsFreshDownloadAll And eRscMaster.Count = 0 Then
-            eRscMaster = SmartClientEmbedded.SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcPosRefundReason").Result
+            eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcPosRefundReason").Result
         End If
 
         InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -146,7 +146,7 @@ Public Class SyncDiscountReason : Inherits SmartSync
                 cmd.Parameters.Add("@Stamp", SqlDbType.Int).Value = row("Stamp")
                 cmd.Parameters.Add("@IsAllowCustomRemark", SqlDbType.NVarChar).Value = row("IsAllowCustomRemark")
 
-                eRscMaster = SmartClientEmbedded.SmartSQLClient.Instance.ExecuteNonQueryAsync(cmd).Result
+                eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync(cmd).Result
 
             End Using
         Next
@@ -171,8 +171,8 @@ Public Class SyncDiscountReason : Inherits SmartSync
                     If oDeleteCmd.Length = 0 Then
                         Dim oData As New SmartSQLClientCommand("Delete From AcPosRefundReason Where AcPosRefundReasonCode=@AcPosRefundReasonCode#s")
                         oData.SetParameter("AcPosRefundReasonCode", row("AcPosRefundReasonCode").ToString)
-                        Dim erSQL As SmartAcc.ErrorMessage.SmartAccErrMsgList = New SmartAcc.ErrorMessage.SmartAccErrMsgList
-                        erSQL = SmartClientEmbedded.SmartSQLClient.Instance.ExecuteNonQueryAsync(oData.GenerateScript(oData.SQL)).Result
+                        Dim erSQL As SmartAccLibrary.SmartAccErrMsgList = New SmartAccLibrary.SmartAccErrMsgList
+                        erSQL = SmartSQLClient.Instance.ExecuteNonQueryAsync(oData.GenerateScript(oData.SQL)).Result
                         If erSQL.Count > 0 Then
                             eRscMaster.Add(erSQL.Text)
                         End If

@@ -167,7 +167,7 @@ Public Class SyncMember : Inherits SmartSync
     Private Sub DownloadFilePart(ByVal aState As Object)
         Dim lvDownloadState = CType(aState, DownloadThreadState)
 
-        Dim lvFileStream As Binary = Nothing
+        Dim lvFileStream As RemObjects.SDK.Types.Binary = Nothing
 
         Dim lvStartDateTime As DateTime = DateTime.Now
         Dim lvMessage As String = String.Format("{0}: Downloading chunk#{1} has been started...", lvStartDateTime.ToString("HH:mm:ss:ffff"), lvDownloadState.ChunkNo)

@@ -339,7 +339,7 @@ Public Class SyncPOSMenu
             ' the company that owns this location are returned.
             Dim sqlSelectServerData As New SmartCommand("select a.* from AcPOSMenuCompanySystemSetting a left join  AcLocation b on a.AcCompanyID= b.AcCompanyID where b.AcLocationID= @AcLocationID#s")
             sqlSelectServerData.SetParameter("AcLocationID", AcLocationID)
-            Dim dtServerData As DataTable = sqlSelectServerData.ExecuteDataTable(eRscMaster)
+            Dim dtSystemSetting As DataTable = sqlSelectServerData.ExecuteDataTable(eRscMaster)
             ' The local settings table is truncated only after the server fetch succeeded. A
             ' failed fetch keeps the current settings.
             If eRscMaster.Count = 0 Then
@@ -347,13 +347,13 @@ Public Class SyncPOSMenu
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
                 ' The bar maximum equals the row count. With zero rows the bar is empty and the
                 ' loop below does not run.
-                InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtServerData.Rows.Count)
+                InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtSystemSetting.Rows.Count)
 
                 ' The table is emptied first, so every row passed to the stored procedure is new.
                 ' Any local company missing from the server set is gone before the delete pass
                 ' runs.
                 SmartSQLClient.Instance().ExecuteNonQuery("Truncate Table AcPOSMenuCompanySystemSetting")
-                For Each dr As DataRow In dtServerData.Rows
+                For Each dr As DataRow In dtSystemSetting.Rows
                     InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
                     ' DoEvents processes pending window messages so the progress bar can repaint
                     ' during a long loop on the same thread.
@@ -409,7 +409,7 @@ Public Class SyncPOSMenu
                     ' commands, so the company ID is quoted the same way for DataTable.Select.
                     Dim spFindRows As New SmartCommand("AcCompanyID=@AcCompanyID#s")
                     spFindRows.SetParameter("AcCompanyID", dr.Item("AcCompanyID").ToString)
-                    If dtServerData.Select(spFindRows.GenerateScript(spFindRows.SQL, False)).Length = 0 Then
+                    If dtSystemSetting.Select(spFindRows.GenerateScript(spFindRows.SQL, False)).Length = 0 Then
                         Dim sqlDelete As New SmartSQLClientCommand("Delete From AcPOSMenuCompanySystemSetting Where AcCompanyID=@AcCompanyID#s")
                         sqlDelete.SetParameter("AcCompanyID", dr.Item("AcCompanyID").ToString)
                         Dim msgError As New SmartAccErrMsgList

@@ -235,6 +235,7 @@ Public Class SyncPOSUpdate : Inherits SmartSync
                         .FtpServerUserName = "ftpuser"
                         .FtpServerPassword = "<FTP_PASSWORD>"
                     End With
+                    ReadFtpSetting(ftpInfo)
 
                     FtpClient = New Atp.Net.Ftp
                     FtpClient.MaxDownloadSpeed = 0
@@ -500,6 +501,7 @@ Public Class SyncPOSUpdate : Inherits SmartSync
                         .FtpServerUserName = "ftpuser"
                         .FtpServerPassword = "<FTP_PASSWORD>"
                     End With
+                    ReadFtpSetting(ftpInfo)
 
                     FtpClient = New Atp.Net.Ftp
                     FtpClient.MaxDownloadSpeed = 0
@@ -930,6 +932,7 @@ Public Class SyncPOSUpdate : Inherits SmartSync
                         .FtpServerUserName = "ftpuser"
                         .FtpServerPassword = "<FTP_PASSWORD>"
                     End With
+                    ReadFtpSetting(ftpInfo)
 
                     FtpClient = New Atp.Net.Ftp
                     FtpClient.MaxDownloadSpeed = 0
@@ -1195,6 +1198,7 @@ Public Class SyncPOSUpdate : Inherits SmartSync
                         .FtpServerUserName = "ftpuser"
                         .FtpServerPassword = "<FTP_PASSWORD>"
                     End With
+                    ReadFtpSetting(ftpInfo)
 
                     FtpClient = New Atp.Net.Ftp
                     FtpClient.MaxDownloadSpeed = 0
@@ -1422,6 +1426,23 @@ Public Class SyncPOSUpdate : Inherits SmartSync
     Dim lblFileRemainingValue_Reference As LabelControl
     Dim lblFileDownloadSpeedValue_Reference As LabelControl
     Dim lblFileEstimatedTimeValue_Reference As LabelControl
+
+    ''' <summary>
+    ''' Columns POSUpdateFtpServerAddress, POSUpdateFtpServerPort, POSUpdateFtpServerUserName and
+    ''' POSUpdateFtpServerPassword of the .dat's AcApplication table, where present, replace the
+    ''' update server's address, port and login given in the code.
+    ''' </summary>
+    Private Sub ReadFtpSetting(ftpInfo As SmartFtpConnectionInfo)
+        Using objXmlDataSet As New DataSet()
+            objXmlDataSet.ReadXml(SmartClientEmbeddedDB.Instance.DatasetFile)
+            With objXmlDataSet.Tables("AcApplication")
+                If .Columns.Contains("POSUpdateFtpServerAddress") Then ftpInfo.FtpServerAddress = .Rows(0)("POSUpdateFtpServerAddress").ToString
+                If .Columns.Contains("POSUpdateFtpServerPort") Then ftpInfo.FtpServerPort = CInt(.Rows(0)("POSUpdateFtpServerPort"))
+                If .Columns.Contains("POSUpdateFtpServerUserName") Then ftpInfo.FtpServerUserName = .Rows(0)("POSUpdateFtpServerUserName").ToString
+                If .Columns.Contains("POSUpdateFtpServerPassword") Then ftpInfo.FtpServerPassword = .Rows(0)("POSUpdateFtpServerPassword").ToString
+            End With
+        End Using
+    End Sub
 
     Private WithEvents FtpClient As Atp.Net.Ftp
     Private _remoteFileSize As Long

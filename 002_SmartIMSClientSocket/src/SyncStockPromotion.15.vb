@@ -31,7 +31,7 @@ Partial Public Class SyncStockPromotion
     End Sub
     Dim FMyUI As cli90090SyncPromotion
     Private Shared MyLock As New Object()
-    Private Delegate Sub AddToLogCallback(ByVal aValue As String, ByVal aIsPartJobDone As Boolean, ByVal aIsAllJobDone As Boolean)
+    Private FTargetDownloadDirectory As String = My.Application.Info.DirectoryPath & "\Download\"
 
     Public ReadOnly Property ChunkSize As Integer
         Get

@@ -376,7 +376,7 @@ Partial Public Class SyncStockPromotion
                     ' work on a missing file, and any exception they raise is recorded by the
                     ' Catch below.
                     If FStream IsNot Nothing Then
-                        Using fileStream As New IO.FileStream(FTargetDownloadDirectory & FTargetDownloadFileID & ".zip", FileMode.Create, FileAccess.Write)
+                        Using fileStream As New System.IO.FileStream(FTargetDownloadDirectory & FTargetDownloadFileID & ".zip", FileMode.Create, FileAccess.Write)
                             FStream.SaveToStream(fileStream)
                             fileStream.Flush()
                             fileStream.Close()
@@ -453,8 +453,8 @@ Partial Public Class SyncStockPromotion
                     ' repeated runs do not leave files behind.
                     sbcMaster.Close()
                     sbcMaster = Nothing
-                    If IO.File.Exists(FTargetDownloadDirectory & FTargetDownloadFileID & ".zip") Then IO.File.Delete(FTargetDownloadDirectory & FTargetDownloadFileID & ".zip")
-                    If IO.File.Exists(FTargetDownloadDirectory & FTargetDownloadFileID & ".xml") Then IO.File.Delete(FTargetDownloadDirectory & FTargetDownloadFileID & ".xml")
+                    If System.IO.File.Exists(FTargetDownloadDirectory & FTargetDownloadFileID & ".zip") Then System.IO.File.Delete(FTargetDownloadDirectory & FTargetDownloadFileID & ".zip")
+                    If System.IO.File.Exists(FTargetDownloadDirectory & FTargetDownloadFileID & ".xml") Then System.IO.File.Delete(FTargetDownloadDirectory & FTargetDownloadFileID & ".xml")
 
                     SmartConnectionLib.Instance.SmartDynamicSQL.RemoveFile(FTargetDownloadFileID & ".zip")
 

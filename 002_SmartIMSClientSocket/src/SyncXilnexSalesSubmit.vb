@@ -22,6 +22,12 @@ Public Class SyncXilnexSalesSubmit
     Private FAcCompanyID As String = String.Empty
     Private FAcLocationID As String = String.Empty
     Private FAcTerminalID As String = String.Empty
+    Private FProcessLog As SmartAccErrMsgList
+    Public ReadOnly Property ProcessLog As SmartAccErrMsgList
+        Get
+            Return FProcessLog
+        End Get
+    End Property
 
     Public Sub New(ByVal DownloadAll As Boolean)
         IsFreshDownloadAll = DownloadAll
@@ -32,6 +38,7 @@ Public Class SyncXilnexSalesSubmit
     ''' stops the later ones.
     ''' </summary>
     Public Sub SynchronizeData(pbarMaster As DevExpress.XtraEditors.ProgressBarControl, lblProgressStatus As DevExpress.XtraEditors.LabelControl, ByRef eRscMaster As SmartAccErrMsgList)
+        FProcessLog = eRscMaster
         ' The batch ID tags both the start and end entries so they can be matched in the log.
         SmartFileLogger.Instance.WriteToLog("Start", String.Format("{0} ({1})", "POS Data Backup Upload", SyncProcessBatchID), "", "")
         ' First one is do resubmit data. Second one is pending cancel.

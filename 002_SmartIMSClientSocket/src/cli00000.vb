@@ -23,6 +23,7 @@ Public Class cli00000
     Dim bIsCheckLicense As Boolean = False
     Dim bIsRunNewDBStructure As Boolean = False
     Public FCli40040DownloadUpload As cli40040DownloadUpload = Nothing
+    Public FCli40060ProcessManager As cli40060ProcessManager = Nothing
 
 #End Region
 
@@ -399,6 +400,19 @@ Public Class cli00000
                             Application.DoEvents()
                             SmartFileLogger.Instance.WriteToLog("Opened", "Download/Upload Screen")
 
+                        End If
+                    ElseIf SmartClientEmbeddedDB.Instance().SyncManagerName.Equals("cli40060ProcessManager") Then
+                        If FCli40060ProcessManager Is Nothing OrElse FCli40060ProcessManager.IsDisposed Then
+                            FCli40060ProcessManager = New cli40060ProcessManager
+                        End If
+                        If FCli40060ProcessManager.IsFormOpened = False Then
+                            If Not bIsRunNewDBStructure Then
+                                SmartSQLClient.Instance().NewDBStructure()
+                                bIsRunNewDBStructure = True
+                            End If
+                            Me.Show()
+                            WindowState = FormWindowState.Minimized
+                            SmartLib.CallMDI(Me, FCli40060ProcessManager)
                         End If
                     End If
 

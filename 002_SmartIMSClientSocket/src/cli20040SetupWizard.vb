@@ -2,7 +2,6 @@ Imports Microsoft.SqlServer.Management.Smo
 Imports System.Data.SqlClient
 Imports UltimateFileSystem
 
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class cli20040SetupWizard
     Inherits smartScreenBase
 

@@ -44,7 +44,7 @@ Public Class cli20050ServerSocketConnection
     Private Sub OnRepositoryItemButtonEdit_ButtonClick(sender As Object, e As ButtonPressedEventArgs)
         Dim gv As GridView = grdMaster.FocusedView
         Dim enteredConnectionString As String = gv.GetFocusedRowCellValue("ConnectionString").ToString()
-        Using dlg As New SmartROConnectionDialog(enteredConnectionString)
+        Using dlg As New SmartServerSocketROConnectionDialog(enteredConnectionString)
             If dlg.ShowDialog() = DialogResult.OK Then
                 ' Only OK writes back; cancelling leaves the cell unchanged.
                 gv.SetFocusedRowCellValue("ConnectionString", dlg.buildConnectionString())

@@ -5,7 +5,7 @@ Imports SmartAccClient
 ''' download-all flag, copies in the batch and sync IDs, then runs it against the progress bar and
 ''' log.
 ''' </summary>
-Public Class cli90010SyncDiscountType : Inherits SmartAccClient.SmartSyncControlBase
+Public Class cli90010SyncDiscountType : Inherits SmartSyncControlBase
 
     ''' <summary>
     ''' The sync ID is the enum member's name as a string, set after InitializeComponent.
@@ -16,14 +16,14 @@ Public Class cli90010SyncDiscountType : Inherits SmartAccClient.SmartSyncControl
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
-        Me.AcClientSocketSyncID = SmartAccClient.SmartSyncControl.AcClientSocketSyncIDEnum.POSDiscountType.ToString
+        Me.AcClientSocketSyncID = SmartSyncControl.AcClientSocketSyncIDEnum.POSDiscountType.ToString
     End Sub
 
     Protected Overrides Sub StartProcess()
         DoSyncJob()
     End Sub
     Private Sub DoSyncJob()
-        With New SmartAccClient.SyncDiscountType(Me.ProcessIsDownloadAll)
+        With New SyncDiscountType(Me.ProcessIsDownloadAll)
             ' Both IDs are set before SynchronizeData so the job runs under this panel's batch.
             .SyncProcessBatchID = Me.SyncProcessBatchID
             .AcClientSocketSyncID = Me.AcClientSocketSyncID

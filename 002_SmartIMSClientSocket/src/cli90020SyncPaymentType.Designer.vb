@@ -1,6 +1,6 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class cli90020SyncPaymentType
-    Inherits SmartAccClient.SmartSyncControlBase
+    Inherits SmartSyncControlBase
 
     'Control overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _

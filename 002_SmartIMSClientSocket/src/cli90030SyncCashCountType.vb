@@ -5,7 +5,7 @@ Imports SmartAccClient
 ''' the download-all flag, copies in the batch and sync IDs, then runs it against the progress bar
 ''' and log.
 ''' </summary>
-Public Class cli90030SyncCashCountType : Inherits SmartAccClient.SmartSyncControlBase
+Public Class cli90030SyncCashCountType : Inherits SmartSyncControlBase
 
     ''' <summary>
     ''' The sync ID is the enum member's name as a string, set after InitializeComponent.
@@ -16,7 +16,7 @@ Public Class cli90030SyncCashCountType : Inherits SmartAccClient.SmartSyncContro
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
-        Me.AcClientSocketSyncID = SmartAccClient.SmartSyncControl.AcClientSocketSyncIDEnum.POSCashCountType.ToString
+        Me.AcClientSocketSyncID = SmartSyncControl.AcClientSocketSyncIDEnum.POSCashCountType.ToString
     End Sub
 
     Protected Overrides Sub StartProcess()
@@ -24,7 +24,7 @@ Public Class cli90030SyncCashCountType : Inherits SmartAccClient.SmartSyncContro
     End Sub
 
     Private Sub DoSyncJob()
-        With New SmartAccClient.SyncCashCountType(Me.ProcessIsDownloadAll)
+        With New SyncCashCountType(Me.ProcessIsDownloadAll)
             ' Both IDs are set before SynchronizeData so the job runs under this panel's batch.
             .SyncProcessBatchID = Me.SyncProcessBatchID
             .AcClientSocketSyncID = Me.AcClientSocketSyncID

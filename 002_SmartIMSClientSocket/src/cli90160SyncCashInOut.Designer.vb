@@ -2,7 +2,7 @@ Imports SmartSync
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class cli90160SyncCashInOut
-    Inherits SmartSync.SmartSyncControlBase
+    Inherits SmartSyncControlBase
 
     'UserControl overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _

@@ -1,6 +1,6 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class cli90170SyncStaffMeal
-    Inherits SmartSync.SmartSyncControlBase
+    Inherits SmartSyncControlBase
 
     'UserControl overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _

@@ -23,7 +23,7 @@ Public Class cli90280SyncPOSSetting
     End Sub
 
     Private Sub DoSyncJob()
-        With New SyncProcess.SyncPOSSetting(ProcessIsDownloadAll)
+        With New SyncPOSSetting(ProcessIsDownloadAll)
             .SyncProcessBatchID = SyncProcessBatchID
             .AcClientSocketSyncID = AcClientSocketSyncID
             .SynchronizeData(pbarMaster, ProcessLog)

@@ -21,7 +21,7 @@ Public Class cli90290SyncPOSReportFormat
     Private Sub DoSyncJob()
         ' The mode is read here, when the run starts, and picks a full download or an update of
         ' changed records.
-        With New SyncProcess.SyncPOSReportFormat(ProcessIsDownloadAll)
+        With New SyncPOSReportFormat(ProcessIsDownloadAll)
             .SyncProcessBatchID = SyncProcessBatchID
             .AcClientSocketSyncID = AcClientSocketSyncID
             .SynchronizeData(pbarMaster, ProcessLog)

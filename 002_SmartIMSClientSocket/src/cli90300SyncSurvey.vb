@@ -19,7 +19,7 @@ Public Class cli90300SyncSurvey
     End Sub
 
     Private Sub DoSyncJob()
-        With New SyncProcess.SyncSurvey(ProcessIsDownloadAll)
+        With New SyncSurvey(ProcessIsDownloadAll)
             ' Both IDs are set before SynchronizeData, so the job already has this panel's batch
             ' and sync ID when it runs.
             .SyncProcessBatchID = SyncProcessBatchID

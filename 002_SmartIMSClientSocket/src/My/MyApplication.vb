@@ -4,6 +4,10 @@ Imports System.Text
 Namespace My
     Partial Friend Class MyApplication
 
+        Private Sub MyApplication_Startup(sender As Object, e As Microsoft.VisualBasic.ApplicationServices.StartupEventArgs) Handles Me.Startup
+            cli00000.Main()
+        End Sub
+
         ''' <summary>
         ''' Logs every unhandled exception and then keeps the application running instead of letting
         ''' it terminate.

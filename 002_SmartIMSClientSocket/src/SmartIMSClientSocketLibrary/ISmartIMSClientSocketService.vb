@@ -11,7 +11,7 @@ Public Interface ISmartIMSClientSocketService
     Function CompressDataToRecord(ByVal aSQLText As String, ByVal aFileName As String, ByVal aFileSource As String, ByVal aConnectionString As String) As Boolean
     Function CustomSQLExecuteCommand(ByVal aSQLText As String) As Integer
 
-    Function GetFileList() As TFileInfo()
+    Function GetFileList() As SmartIMSLibrary.TFileInfo()
     ''' <summary>
     ''' The client sends a 1-based PartNo and the part size in bytes, and places each part at
     ''' PartSize * (PartNo - 1).

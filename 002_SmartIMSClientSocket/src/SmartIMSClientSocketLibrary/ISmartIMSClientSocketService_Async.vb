@@ -32,8 +32,8 @@ Namespace SmartIMSClientSocketLibrary
     Function CustomSQLExecuteCommandAsync(aSQLText As String) As Task(Of Int32)
 
     Function BeginGetFileList(___Callback As AsyncCallback, ___UserData As Object) As IAsyncResult
-    Function EndGetFileList(___AsyncResult As IAsyncResult) As TFileInfo()
-    Function GetFileListAsync() As Task(Of TFileInfo())
+    Function EndGetFileList(___AsyncResult As IAsyncResult) As SmartIMSLibrary.TFileInfo()
+    Function GetFileListAsync() As Task(Of SmartIMSLibrary.TFileInfo())
 
     Function BeginDownloadFilePart(FileName As String, PartNo As Integer, PartSize As Integer, ___Callback As AsyncCallback, ___UserData As Object) As IAsyncResult
     Function EndDownloadFilePart(___AsyncResult As IAsyncResult) As Binary

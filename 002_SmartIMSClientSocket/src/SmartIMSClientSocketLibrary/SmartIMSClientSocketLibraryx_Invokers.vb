@@ -75,10 +75,10 @@ Namespace SmartIMSClientSocketLibrary
 
         Public Shared Sub Invoke_GetFileList(ByVal ___Instance As RemObjects.SDK.IROService, ByVal ___Message As RemObjects.SDK.IMessage, ByVal ___ServerChannelInfo As RemObjects.SDK.Server.IServerChannelInfo, ByRef ___oResponseOptions As RemObjects.SDK.Server.ResponseOptions)
             Using __disposer = New RemObjects.SDK.ObjectDisposer(1)
-                Dim vResult As TFileInfo() = CType(___Instance, ISmartIMSClientSocketService).GetFileList()
+                Dim vResult As SmartIMSLibrary.TFileInfo() = CType(___Instance, ISmartIMSClientSocketService).GetFileList()
                 __disposer.Add(vResult)
                 ___Message.InitializeResponseMessage(___ServerChannelInfo, "SmartIMSClientSocketLibrary", "SmartIMSClientSocketService", "GetFileListResponse")
-                ___Message.Write("Result", vResult, GetType(TFileInfo()), StreamingFormat.Default)
+                ___Message.Write("Result", vResult, GetType(SmartIMSLibrary.TFileInfo()), StreamingFormat.Default)
                 ___Message.FinalizeMessage()
                 ___oResponseOptions = RemObjects.SDK.Server.ResponseOptions.roDefault
             End Using

@@ -267,13 +267,13 @@ Public Class SmartIMSClientSocketService
         Return fullPath
     End Function
 
-    Public Overridable Function GetFileList() As TFileInfo() Implements ISmartIMSClientSocketService.GetFileList
+    Public Overridable Function GetFileList() As SmartIMSLibrary.TFileInfo() Implements ISmartIMSClientSocketService.GetFileList
         Dim di As New DirectoryInfo(FDataSyncFolder)
         Dim fileList As FileInfo() = di.GetFiles("*.*")
         Dim aryCount As Integer = fileList.GetLength(0)
-        Dim result(aryCount - 1) As TFileInfo
+        Dim result(aryCount - 1) As SmartIMSLibrary.TFileInfo
         For i As Integer = 0 To aryCount - 1
-            result(i) = New TFileInfo
+            result(i) = New SmartIMSLibrary.TFileInfo
             result(i).TypeName = fileList(i).Extension
             result(i).FileName = fileList(i).Name
             result(i).Size = fileList(i).Length

@@ -17,7 +17,7 @@ Namespace SmartIMSLibrary
 		''' Same Begin/End pairing as the other Async wrappers. The request goes out when this
 		''' method is called, not when the task is awaited.
 		''' </summary>
-		Public Overridable Function CheckProductLicenseUserCountAsync() As Task(Of Integer)
+		Public Overridable Function CheckProductLicenseUserCountAsync() As Task(Of Integer) Implements ISmartIMSService_Async.CheckProductLicenseUserCountAsync
 
 			' The Begin call runs as an argument before FromAsync sees it. A failure while
 			' building or dispatching the request therefore throws straight out of this method
@@ -83,7 +83,7 @@ Namespace SmartIMSLibrary
 		''' A Task-based form of the Begin/End pair, with no callback or user state. Exceptions
 		''' raised by the End method fault the returned task.
 		''' </summary>
-		Public Overridable Function CheckProductAllow_Business_IntelligenceAsync() As Task(Of Boolean)
+		Public Overridable Function CheckProductAllow_Business_IntelligenceAsync() As Task(Of Boolean) Implements ISmartIMSService_Async.CheckProductAllow_Business_IntelligenceAsync
 
 			' FromAsync calls the End method when the operation completes, and the task's result
 			' is the value End returns.
@@ -119,7 +119,7 @@ Namespace SmartIMSLibrary
 			End Try
 		End Function
 
-		Public Overridable Function CheckProductAllow_PromotionAsync() As Task(Of Boolean)
+		Public Overridable Function CheckProductAllow_PromotionAsync() As Task(Of Boolean) Implements ISmartIMSService_Async.CheckProductAllow_PromotionAsync
 
 			Return Task(Of Boolean).Factory.FromAsync(BeginCheckProductAllow_Promotion(Nothing, Nothing), AddressOf EndCheckProductAllow_Promotion)
 
@@ -155,7 +155,7 @@ Namespace SmartIMSLibrary
 			End Try
 		End Function
 
-		Public Overridable Function CheckProductIsBlockAsync() As Task(Of Boolean)
+		Public Overridable Function CheckProductIsBlockAsync() As Task(Of Boolean) Implements ISmartIMSService_Async.CheckProductIsBlockAsync
 
 			Return Task(Of Boolean).Factory.FromAsync(BeginCheckProductIsBlock(Nothing, Nothing), AddressOf EndCheckProductIsBlock)
 
@@ -188,7 +188,7 @@ Namespace SmartIMSLibrary
 			End Try
 		End Function
 
-		Public Overridable Function CheckProductBlockFromDateAsync() As Task(Of DateTime)
+		Public Overridable Function CheckProductBlockFromDateAsync() As Task(Of DateTime) Implements ISmartIMSService_Async.CheckProductBlockFromDateAsync
 
 			Return Task(Of DateTime).Factory.FromAsync(BeginCheckProductBlockFromDate(Nothing, Nothing), AddressOf EndCheckProductBlockFromDate)
 
@@ -221,7 +221,7 @@ Namespace SmartIMSLibrary
 			End Try
 		End Function
 
-		Public Overridable Function CheckProductBlockMessageAsync() As Task(Of String)
+		Public Overridable Function CheckProductBlockMessageAsync() As Task(Of String) Implements ISmartIMSService_Async.CheckProductBlockMessageAsync
 
 			Return Task(Of String).Factory.FromAsync(BeginCheckProductBlockMessage(Nothing, Nothing), AddressOf EndCheckProductBlockMessage)
 
@@ -253,7 +253,7 @@ Namespace SmartIMSLibrary
 			End Try
 		End Function
 
-		Public Overridable Function CheckCoverIsSubscribeAsync() As Task(Of Boolean)
+		Public Overridable Function CheckCoverIsSubscribeAsync() As Task(Of Boolean) Implements ISmartIMSService_Async.CheckCoverIsSubscribeAsync
 
 			Return Task(Of Boolean).Factory.FromAsync(BeginCheckCoverIsSubscribe(Nothing, Nothing), AddressOf EndCheckCoverIsSubscribe)
 
@@ -284,7 +284,7 @@ Namespace SmartIMSLibrary
 			End Try
 		End Function
 
-		Public Overridable Function CheckCoverSerialKeyAsync() As Task(Of String)
+		Public Overridable Function CheckCoverSerialKeyAsync() As Task(Of String) Implements ISmartIMSService_Async.CheckCoverSerialKeyAsync
 
 			Return Task(Of String).Factory.FromAsync(BeginCheckCoverSerialKey(Nothing, Nothing), AddressOf EndCheckCoverSerialKey)
 
@@ -315,7 +315,7 @@ Namespace SmartIMSLibrary
 			End Try
 		End Function
 
-		Public Overridable Function CheckCoverActivateDateAsync() As Task(Of DateTime)
+		Public Overridable Function CheckCoverActivateDateAsync() As Task(Of DateTime) Implements ISmartIMSService_Async.CheckCoverActivateDateAsync
 
 			Return Task(Of DateTime).Factory.FromAsync(BeginCheckCoverActivateDate(Nothing, Nothing), AddressOf EndCheckCoverActivateDate)
 
@@ -346,7 +346,7 @@ Namespace SmartIMSLibrary
 			End Try
 		End Function
 
-		Public Overridable Function CheckCoverExpiryDateAsync() As Task(Of DateTime)
+		Public Overridable Function CheckCoverExpiryDateAsync() As Task(Of DateTime) Implements ISmartIMSService_Async.CheckCoverExpiryDateAsync
 
 			Return Task(Of DateTime).Factory.FromAsync(BeginCheckCoverExpiryDate(Nothing, Nothing), AddressOf EndCheckCoverExpiryDate)
 
@@ -379,7 +379,7 @@ Namespace SmartIMSLibrary
 			End Try
 		End Function
 
-		Public Overridable Function CheckCoverDaysToExpireAsync() As Task(Of Integer)
+		Public Overridable Function CheckCoverDaysToExpireAsync() As Task(Of Integer) Implements ISmartIMSService_Async.CheckCoverDaysToExpireAsync
 
 			Return Task(Of Integer).Factory.FromAsync(BeginCheckCoverDaysToExpire(Nothing, Nothing), AddressOf EndCheckCoverDaysToExpire)
 
@@ -410,7 +410,7 @@ Namespace SmartIMSLibrary
 			End Try
 		End Function
 
-		Public Overridable Function CheckCoverYearVersionAsync() As Task(Of Integer)
+		Public Overridable Function CheckCoverYearVersionAsync() As Task(Of Integer) Implements ISmartIMSService_Async.CheckCoverYearVersionAsync
 
 			Return Task(Of Integer).Factory.FromAsync(BeginCheckCoverYearVersion(Nothing, Nothing), AddressOf EndCheckCoverYearVersion)
 
@@ -443,7 +443,7 @@ Namespace SmartIMSLibrary
 			End Try
 		End Function
 
-		Public Overridable Function CheckServiceProviderNameAsync() As Task(Of String)
+		Public Overridable Function CheckServiceProviderNameAsync() As Task(Of String) Implements ISmartIMSService_Async.CheckServiceProviderNameAsync
 
 			Return Task(Of String).Factory.FromAsync(BeginCheckServiceProviderName(Nothing, Nothing), AddressOf EndCheckServiceProviderName)
 
@@ -474,7 +474,7 @@ Namespace SmartIMSLibrary
 			End Try
 		End Function
 
-		Public Overridable Function CheckServiceProviderContactPersonAsync() As Task(Of String)
+		Public Overridable Function CheckServiceProviderContactPersonAsync() As Task(Of String) Implements ISmartIMSService_Async.CheckServiceProviderContactPersonAsync
 
 			Return Task(Of String).Factory.FromAsync(BeginCheckServiceProviderContactPerson(Nothing, Nothing), AddressOf EndCheckServiceProviderContactPerson)
 
@@ -505,7 +505,7 @@ Namespace SmartIMSLibrary
 			End Try
 		End Function
 
-		Public Overridable Function CheckServiceProviderTelephoneAsync() As Task(Of String)
+		Public Overridable Function CheckServiceProviderTelephoneAsync() As Task(Of String) Implements ISmartIMSService_Async.CheckServiceProviderTelephoneAsync
 
 			Return Task(Of String).Factory.FromAsync(BeginCheckServiceProviderTelephone(Nothing, Nothing), AddressOf EndCheckServiceProviderTelephone)
 
@@ -536,7 +536,7 @@ Namespace SmartIMSLibrary
 			End Try
 		End Function
 
-		Public Overridable Function CheckServiceProviderFaxAsync() As Task(Of String)
+		Public Overridable Function CheckServiceProviderFaxAsync() As Task(Of String) Implements ISmartIMSService_Async.CheckServiceProviderFaxAsync
 
 			Return Task(Of String).Factory.FromAsync(BeginCheckServiceProviderFax(Nothing, Nothing), AddressOf EndCheckServiceProviderFax)
 
@@ -567,7 +567,7 @@ Namespace SmartIMSLibrary
 			End Try
 		End Function
 
-		Public Overridable Function CheckServiceProviderEmailAsync() As Task(Of String)
+		Public Overridable Function CheckServiceProviderEmailAsync() As Task(Of String) Implements ISmartIMSService_Async.CheckServiceProviderEmailAsync
 
 			Return Task(Of String).Factory.FromAsync(BeginCheckServiceProviderEmail(Nothing, Nothing), AddressOf EndCheckServiceProviderEmail)
 
@@ -598,7 +598,7 @@ Namespace SmartIMSLibrary
 			End Try
 		End Function
 
-		Public Overridable Function CheckServiceProviderWebSiteAsync() As Task(Of String)
+		Public Overridable Function CheckServiceProviderWebSiteAsync() As Task(Of String) Implements ISmartIMSService_Async.CheckServiceProviderWebSiteAsync
 
 			Return Task(Of String).Factory.FromAsync(BeginCheckServiceProviderWebSite(Nothing, Nothing), AddressOf EndCheckServiceProviderWebSite)
 
@@ -629,7 +629,7 @@ Namespace SmartIMSLibrary
 			End Try
 		End Function
 
-		Public Overridable Function CheckSmartAccWebSiteAsync() As Task(Of String)
+		Public Overridable Function CheckSmartAccWebSiteAsync() As Task(Of String) Implements ISmartIMSService_Async.CheckSmartAccWebSiteAsync
 
 			Return Task(Of String).Factory.FromAsync(BeginCheckSmartAccWebSite(Nothing, Nothing), AddressOf EndCheckSmartAccWebSite)
 
@@ -661,7 +661,7 @@ Namespace SmartIMSLibrary
 			End Try
 		End Function
 
-		Public Overridable Function CheckCoverDateIsValidAsync() As Task(Of Boolean)
+		Public Overridable Function CheckCoverDateIsValidAsync() As Task(Of Boolean) Implements ISmartIMSService_Async.CheckCoverDateIsValidAsync
 
 			Return Task(Of Boolean).Factory.FromAsync(BeginCheckCoverDateIsValid(Nothing, Nothing), AddressOf EndCheckCoverDateIsValid)
 
@@ -696,7 +696,7 @@ Namespace SmartIMSLibrary
 			End Try
 		End Function
 
-		Public Overridable Function CheckLicenseAsync() As Task(Of Integer)
+		Public Overridable Function CheckLicenseAsync() As Task(Of Integer) Implements ISmartIMSService_Async.CheckLicenseAsync
 
 			Return Task(Of Integer).Factory.FromAsync(BeginCheckLicense(Nothing, Nothing), AddressOf EndCheckLicense)
 

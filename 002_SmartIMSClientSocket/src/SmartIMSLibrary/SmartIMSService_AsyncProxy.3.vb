@@ -17,7 +17,7 @@ Namespace SmartIMSLibrary
 
 #Region "SmartIMSService"
 #Region "Check License"
-        Public Overridable Function EndCheckLicenseUserCount(ByVal ___AsyncResult As System.IAsyncResult) As Integer
+        Public Overridable Function EndCheckLicenseUserCount(ByVal ___AsyncResult As System.IAsyncResult) As Integer Implements ISmartIMSService_Async.EndCheckLicenseUserCount
             Dim loc_Message As RemObjects.SDK.IMessage = DirectCast(___AsyncResult, RemObjects.SDK.IClientAsyncResult).Message
             Try
                 Return loc_Message.ReadInt32("Result")
@@ -30,7 +30,7 @@ Namespace SmartIMSLibrary
             Return System.Threading.Tasks.Task(Of Integer).Factory.FromAsync(BeginCheckLicenseUserCount(Nothing, Nothing), AddressOf EndCheckLicenseUserCount)
         End Function
 
-        Public Overridable Function BeginCheckLicenseExpiryDate(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult
+        Public Overridable Function BeginCheckLicenseExpiryDate(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult Implements ISmartIMSService_Async.BeginCheckLicenseExpiryDate
             Dim loc_Message As RemObjects.SDK.IMessage = ___GetMessage()
             Try
                 loc_Message.InitializeRequestMessage(Me.ClientChannel, "SmartIMSLibrary", ActiveInterfaceName, "CheckLicenseExpiryDate")
@@ -43,7 +43,7 @@ Namespace SmartIMSLibrary
             End Try
         End Function
 
-        Public Overridable Function EndCheckLicenseExpiryDate(ByVal ___AsyncResult As System.IAsyncResult) As DateTime
+        Public Overridable Function EndCheckLicenseExpiryDate(ByVal ___AsyncResult As System.IAsyncResult) As DateTime Implements ISmartIMSService_Async.EndCheckLicenseExpiryDate
             Dim loc_Message As RemObjects.SDK.IMessage = DirectCast(___AsyncResult, RemObjects.SDK.IClientAsyncResult).Message
             Try
                 Return loc_Message.ReadDateTime("Result")
@@ -58,7 +58,7 @@ Namespace SmartIMSLibrary
 #End Region
 
 #Region "SessionUserList"
-        Public Overridable Function BeginGetSessionUserList(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult
+        Public Overridable Function BeginGetSessionUserList(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult Implements ISmartIMSService_Async.BeginGetSessionUserList
             Dim loc_Message As RemObjects.SDK.IMessage = ___GetMessage()
             Try
                 loc_Message.InitializeRequestMessage(Me.ClientChannel, "SmartIMSLibrary", ActiveInterfaceName, "GetSessionUserList")
@@ -71,7 +71,7 @@ Namespace SmartIMSLibrary
             End Try
         End Function
 
-        Public Overridable Function EndGetSessionUserList(ByVal ___AsyncResult As System.IAsyncResult) As TUserInfo()
+        Public Overridable Function EndGetSessionUserList(ByVal ___AsyncResult As System.IAsyncResult) As TUserInfo() Implements ISmartIMSService_Async.EndGetSessionUserList
             Dim loc_Message As RemObjects.SDK.IMessage = DirectCast(___AsyncResult, RemObjects.SDK.IClientAsyncResult).Message
             Try
                 Return DirectCast(loc_Message.Read("Result", GetType(TUserInfo()), StreamingFormat.Default), TUserInfo())
@@ -84,7 +84,7 @@ Namespace SmartIMSLibrary
             Return System.Threading.Tasks.Task(Of TUserInfo()).Factory.FromAsync(BeginGetSessionUserList(Nothing, Nothing), AddressOf EndGetSessionUserList)
         End Function
 
-        Public Overridable Function BeginGetSessionUserStringList(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult
+        Public Overridable Function BeginGetSessionUserStringList(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult Implements ISmartIMSService_Async.BeginGetSessionUserStringList
             Dim loc_Message As RemObjects.SDK.IMessage = ___GetMessage()
             Try
                 loc_Message.InitializeRequestMessage(Me.ClientChannel, "SmartIMSLibrary", ActiveInterfaceName, "GetSessionUserStringList")
@@ -97,7 +97,7 @@ Namespace SmartIMSLibrary
             End Try
         End Function
 
-        Public Overridable Function EndGetSessionUserStringList(ByVal ___AsyncResult As System.IAsyncResult) As String
+        Public Overridable Function EndGetSessionUserStringList(ByVal ___AsyncResult As System.IAsyncResult) As String Implements ISmartIMSService_Async.EndGetSessionUserStringList
             Dim loc_Message As RemObjects.SDK.IMessage = DirectCast(___AsyncResult, RemObjects.SDK.IClientAsyncResult).Message
             Try
                 Return loc_Message.ReadUtf8String("Result")
@@ -112,7 +112,7 @@ Namespace SmartIMSLibrary
 #End Region
 
 #Region "Approval Request"
-        Public Overridable Function BeginSendRequestForApproval(ByVal aTransactionID As String, ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult
+        Public Overridable Function BeginSendRequestForApproval(ByVal aTransactionID As String, ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult Implements ISmartIMSService_Async.BeginSendRequestForApproval
             Dim loc_Message As RemObjects.SDK.IMessage = ___GetMessage()
             Try
                 loc_Message.InitializeRequestMessage(Me.ClientChannel, "SmartIMSLibrary", ActiveInterfaceName, "SendRequestForApproval")
@@ -126,7 +126,7 @@ Namespace SmartIMSLibrary
             End Try
         End Function
 
-        Public Overridable Sub EndSendRequestForApproval(ByVal ___AsyncResult As System.IAsyncResult)
+        Public Overridable Sub EndSendRequestForApproval(ByVal ___AsyncResult As System.IAsyncResult) Implements ISmartIMSService_Async.EndSendRequestForApproval
             Dim loc_Message As RemObjects.SDK.IMessage = DirectCast(___AsyncResult, RemObjects.SDK.IClientAsyncResult).Message
             Try
             Finally
@@ -137,7 +137,7 @@ Namespace SmartIMSLibrary
         Public Overridable Function SendRequestForApprovalAsync(ByVal aTransactionID As String) As System.Threading.Tasks.Task Implements ISmartIMSService_Async.SendRequestForApprovalAsync
             Return System.Threading.Tasks.Task.Factory.FromAsync(Me.BeginSendRequestForApproval(aTransactionID, Nothing, Nothing), AddressOf Me.EndSendRequestForApproval)
         End Function
-        Public Overridable Function BeginSendRequestForApprovalForSupplierCreditLimit(ByVal aTransactionID As String, ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult
+        Public Overridable Function BeginSendRequestForApprovalForSupplierCreditLimit(ByVal aTransactionID As String, ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult Implements ISmartIMSService_Async.BeginSendRequestForApprovalForSupplierCreditLimit
             Dim loc_Message As RemObjects.SDK.IMessage = ___GetMessage()
             Try
                 loc_Message.InitializeRequestMessage(Me.ClientChannel, "SmartIMSLibrary", ActiveInterfaceName, "SendRequestForApprovalForSupplierCreditLimit")
@@ -151,7 +151,7 @@ Namespace SmartIMSLibrary
             End Try
         End Function
 
-        Public Overridable Sub EndSendRequestForApprovalForSupplierCreditLimit(ByVal ___AsyncResult As System.IAsyncResult)
+        Public Overridable Sub EndSendRequestForApprovalForSupplierCreditLimit(ByVal ___AsyncResult As System.IAsyncResult) Implements ISmartIMSService_Async.EndSendRequestForApprovalForSupplierCreditLimit
             Dim loc_Message As RemObjects.SDK.IMessage = DirectCast(___AsyncResult, RemObjects.SDK.IClientAsyncResult).Message
             Try
             Finally
@@ -163,7 +163,7 @@ Namespace SmartIMSLibrary
             Return System.Threading.Tasks.Task.Factory.FromAsync(Me.BeginSendRequestForApprovalForSupplierCreditLimit(aTransactionID, Nothing, Nothing), AddressOf Me.EndSendRequestForApprovalForSupplierCreditLimit)
         End Function
 
-        Public Overridable Function BeginSendRespondForApproval(ByVal aTransactionID As String, ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult
+        Public Overridable Function BeginSendRespondForApproval(ByVal aTransactionID As String, ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult Implements ISmartIMSService_Async.BeginSendRespondForApproval
             Dim loc_Message As RemObjects.SDK.IMessage = ___GetMessage()
             Try
                 loc_Message.InitializeRequestMessage(Me.ClientChannel, "SmartIMSLibrary", ActiveInterfaceName, "SendRespondForApproval")
@@ -177,7 +177,7 @@ Namespace SmartIMSLibrary
             End Try
         End Function
 
-        Public Overridable Sub EndSendRespondForApproval(ByVal ___AsyncResult As System.IAsyncResult)
+        Public Overridable Sub EndSendRespondForApproval(ByVal ___AsyncResult As System.IAsyncResult) Implements ISmartIMSService_Async.EndSendRespondForApproval
             Dim loc_Message As RemObjects.SDK.IMessage = DirectCast(___AsyncResult, RemObjects.SDK.IClientAsyncResult).Message
             Try
             Finally
@@ -189,7 +189,7 @@ Namespace SmartIMSLibrary
             Return System.Threading.Tasks.Task.Factory.FromAsync(Me.BeginSendRespondForApproval(aTransactionID, Nothing, Nothing), AddressOf Me.EndSendRespondForApproval)
         End Function
 
-        Public Overridable Function BeginSendRespondForApprovalForSupplierCreditLimit(ByVal aTransactionID As String, ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult
+        Public Overridable Function BeginSendRespondForApprovalForSupplierCreditLimit(ByVal aTransactionID As String, ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult Implements ISmartIMSService_Async.BeginSendRespondForApprovalForSupplierCreditLimit
             Dim loc_Message As RemObjects.SDK.IMessage = ___GetMessage()
             Try
                 loc_Message.InitializeRequestMessage(Me.ClientChannel, "SmartIMSLibrary", ActiveInterfaceName, "SendRespondForApprovalForSupplierCreditLimit")
@@ -203,7 +203,7 @@ Namespace SmartIMSLibrary
             End Try
         End Function
 
-        Public Overridable Sub EndSendRespondForApprovalForSupplierCreditLimit(ByVal ___AsyncResult As System.IAsyncResult)
+        Public Overridable Sub EndSendRespondForApprovalForSupplierCreditLimit(ByVal ___AsyncResult As System.IAsyncResult) Implements ISmartIMSService_Async.EndSendRespondForApprovalForSupplierCreditLimit
             Dim loc_Message As RemObjects.SDK.IMessage = DirectCast(___AsyncResult, RemObjects.SDK.IClientAsyncResult).Message
             Try
             Finally
@@ -217,7 +217,7 @@ Namespace SmartIMSLibrary
 #End Region
 
 #Region "Custom SQl"
-        Public Overridable Function BeginCustomSQLGetXML(ByVal aSQLText As String, ByVal aConnectionString As String, ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult
+        Public Overridable Function BeginCustomSQLGetXML(ByVal aSQLText As String, ByVal aConnectionString As String, ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult Implements ISmartIMSService_Async.BeginCustomSQLGetXML
             Dim loc_Message As RemObjects.SDK.IMessage = ___GetMessage()
             Try
                 loc_Message.InitializeRequestMessage(Me.ClientChannel, "SmartIMSLibrary", ActiveInterfaceName, "CustomSQLGetXML")
@@ -232,7 +232,7 @@ Namespace SmartIMSLibrary
             End Try
         End Function
 
-        Public Overridable Function EndCustomSQLGetXML(ByVal ___AsyncResult As System.IAsyncResult) As XmlNode
+        Public Overridable Function EndCustomSQLGetXML(ByVal ___AsyncResult As System.IAsyncResult) As XmlNode Implements ISmartIMSService_Async.EndCustomSQLGetXML
             Dim loc_Message As RemObjects.SDK.IMessage = DirectCast(___AsyncResult, RemObjects.SDK.IClientAsyncResult).Message
             Try
                 Return loc_Message.ReadXml("Result")
@@ -245,7 +245,7 @@ Namespace SmartIMSLibrary
             Return System.Threading.Tasks.Task(Of XmlNode).Factory.FromAsync(Me.BeginCustomSQLGetXML(aSQLText, aConnectionString, Nothing, Nothing), AddressOf Me.EndCustomSQLGetXML)
         End Function
 
-        Public Overridable Function BeginCustomSQLGetXMLString(ByVal aSQLText As String, ByVal aConnectionString As String, ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult
+        Public Overridable Function BeginCustomSQLGetXMLString(ByVal aSQLText As String, ByVal aConnectionString As String, ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult Implements ISmartIMSService_Async.BeginCustomSQLGetXMLString
             Dim loc_Message As RemObjects.SDK.IMessage = ___GetMessage()
             Try
                 loc_Message.InitializeRequestMessage(Me.ClientChannel, "SmartIMSLibrary", ActiveInterfaceName, "CustomSQLGetXMLString")
@@ -260,7 +260,7 @@ Namespace SmartIMSLibrary
             End Try
         End Function
 
-        Public Overridable Function EndCustomSQLGetXMLString(ByVal ___AsyncResult As System.IAsyncResult) As String
+        Public Overridable Function EndCustomSQLGetXMLString(ByVal ___AsyncResult As System.IAsyncResult) As String Implements ISmartIMSService_Async.EndCustomSQLGetXMLString
             Dim loc_Message As RemObjects.SDK.IMessage = DirectCast(___AsyncResult, RemObjects.SDK.IClientAsyncResult).Message
             Try
                 Return loc_Message.ReadWideString("Result")
@@ -272,7 +272,7 @@ Namespace SmartIMSLibrary
         Public Overridable Function CustomSQLGetXMLStringAsync(ByVal aSQLText As String, ByVal aConnectionString As String) As System.Threading.Tasks.Task(Of String) Implements ISmartIMSService_Async.CustomSQLGetXMLStringAsync
             Return System.Threading.Tasks.Task(Of String).Factory.FromAsync(Me.BeginCustomSQLGetXMLString(aSQLText, aConnectionString, Nothing, Nothing), AddressOf Me.EndCustomSQLGetXMLString)
         End Function
-        Public Overridable Function BeginCustomSQLClientCommand(ByVal aSQLText As String, ByVal aConnectionString As String, ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult
+        Public Overridable Function BeginCustomSQLClientCommand(ByVal aSQLText As String, ByVal aConnectionString As String, ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult Implements ISmartIMSService_Async.BeginCustomSQLClientCommand
             Dim loc_Message As RemObjects.SDK.IMessage = ___GetMessage()
             Try
                 loc_Message.InitializeRequestMessage(Me.ClientChannel, "SmartIMSLibrary", ActiveInterfaceName, "CustomSQLClientCommand")
@@ -287,7 +287,7 @@ Namespace SmartIMSLibrary
             End Try
         End Function
 
-        Public Overridable Function EndCustomSQLClientCommand(ByVal ___AsyncResult As System.IAsyncResult) As String
+        Public Overridable Function EndCustomSQLClientCommand(ByVal ___AsyncResult As System.IAsyncResult) As String Implements ISmartIMSService_Async.EndCustomSQLClientCommand
             Dim loc_Message As RemObjects.SDK.IMessage = DirectCast(___AsyncResult, RemObjects.SDK.IClientAsyncResult).Message
             Try
                 Return loc_Message.ReadWideString("Result")
@@ -302,7 +302,7 @@ Namespace SmartIMSLibrary
 #End Region
 
 #Region "Check LicnseUserCount"
-        Public Overridable Function BeginCheckLicenseSTDAccountingUserCount(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult
+        Public Overridable Function BeginCheckLicenseSTDAccountingUserCount(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult Implements ISmartIMSService_Async.BeginCheckLicenseSTDAccountingUserCount
             Dim loc_Message As RemObjects.SDK.IMessage = ___GetMessage()
             Try
                 loc_Message.InitializeRequestMessage(Me.ClientChannel, "SmartIMSLibrary", ActiveInterfaceName, "CheckLicenseSTDAccountingUserCount")
@@ -315,7 +315,7 @@ Namespace SmartIMSLibrary
             End Try
         End Function
 
-        Public Overridable Function EndCheckLicenseSTDAccountingUserCount(ByVal ___AsyncResult As System.IAsyncResult) As Integer
+        Public Overridable Function EndCheckLicenseSTDAccountingUserCount(ByVal ___AsyncResult As System.IAsyncResult) As Integer Implements ISmartIMSService_Async.EndCheckLicenseSTDAccountingUserCount
             Dim loc_Message As RemObjects.SDK.IMessage = DirectCast(___AsyncResult, RemObjects.SDK.IClientAsyncResult).Message
             Try
                 Return loc_Message.ReadInt32("Result")
@@ -328,7 +328,7 @@ Namespace SmartIMSLibrary
             Return System.Threading.Tasks.Task(Of Integer).Factory.FromAsync(BeginCheckLicenseSTDAccountingUserCount(Nothing, Nothing), AddressOf EndCheckLicenseSTDAccountingUserCount)
         End Function
 
-        Public Overridable Function BeginCheckLicenseSTDInventoryUserCount(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult
+        Public Overridable Function BeginCheckLicenseSTDInventoryUserCount(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult Implements ISmartIMSService_Async.BeginCheckLicenseSTDInventoryUserCount
             Dim loc_Message As RemObjects.SDK.IMessage = ___GetMessage()
             Try
                 loc_Message.InitializeRequestMessage(Me.ClientChannel, "SmartIMSLibrary", ActiveInterfaceName, "CheckLicenseSTDInventoryUserCount")
@@ -341,7 +341,7 @@ Namespace SmartIMSLibrary
             End Try
         End Function
 
-        Public Overridable Function EndCheckLicenseSTDInventoryUserCount(ByVal ___AsyncResult As System.IAsyncResult) As Integer
+        Public Overridable Function EndCheckLicenseSTDInventoryUserCount(ByVal ___AsyncResult As System.IAsyncResult) As Integer Implements ISmartIMSService_Async.EndCheckLicenseSTDInventoryUserCount
             Dim loc_Message As RemObjects.SDK.IMessage = DirectCast(___AsyncResult, RemObjects.SDK.IClientAsyncResult).Message
             Try
                 Return loc_Message.ReadInt32("Result")
@@ -354,7 +354,7 @@ Namespace SmartIMSLibrary
             Return System.Threading.Tasks.Task(Of Integer).Factory.FromAsync(BeginCheckLicenseSTDInventoryUserCount(Nothing, Nothing), AddressOf EndCheckLicenseSTDInventoryUserCount)
         End Function
 
-        Public Overridable Function BeginCheckLicenseSTDFullUserCount(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult
+        Public Overridable Function BeginCheckLicenseSTDFullUserCount(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult Implements ISmartIMSService_Async.BeginCheckLicenseSTDFullUserCount
             Dim loc_Message As RemObjects.SDK.IMessage = ___GetMessage()
             Try
                 loc_Message.InitializeRequestMessage(Me.ClientChannel, "SmartIMSLibrary", ActiveInterfaceName, "CheckLicenseSTDFullUserCount")
@@ -367,7 +367,7 @@ Namespace SmartIMSLibrary
             End Try
         End Function
 
-        Public Overridable Function EndCheckLicenseSTDFullUserCount(ByVal ___AsyncResult As System.IAsyncResult) As Integer
+        Public Overridable Function EndCheckLicenseSTDFullUserCount(ByVal ___AsyncResult As System.IAsyncResult) As Integer Implements ISmartIMSService_Async.EndCheckLicenseSTDFullUserCount
             Dim loc_Message As RemObjects.SDK.IMessage = DirectCast(___AsyncResult, RemObjects.SDK.IClientAsyncResult).Message
             Try
                 Return loc_Message.ReadInt32("Result")
@@ -381,7 +381,7 @@ Namespace SmartIMSLibrary
         End Function
 
 
-        Public Overridable Function BeginCheckLicensePROAccountingUserCount(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult
+        Public Overridable Function BeginCheckLicensePROAccountingUserCount(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult Implements ISmartIMSService_Async.BeginCheckLicensePROAccountingUserCount
             Dim loc_Message As RemObjects.SDK.IMessage = ___GetMessage()
             Try
                 loc_Message.InitializeRequestMessage(Me.ClientChannel, "SmartIMSLibrary", ActiveInterfaceName, "CheckLicensePROAccountingUserCount")
@@ -394,7 +394,7 @@ Namespace SmartIMSLibrary
             End Try
         End Function
 
-        Public Overridable Function EndCheckLicensePROAccountingUserCount(ByVal ___AsyncResult As System.IAsyncResult) As Integer
+        Public Overridable Function EndCheckLicensePROAccountingUserCount(ByVal ___AsyncResult As System.IAsyncResult) As Integer Implements ISmartIMSService_Async.EndCheckLicensePROAccountingUserCount
             Dim loc_Message As RemObjects.SDK.IMessage = DirectCast(___AsyncResult, RemObjects.SDK.IClientAsyncResult).Message
             Try
                 Return loc_Message.ReadInt32("Result")
@@ -407,7 +407,7 @@ Namespace SmartIMSLibrary
             Return System.Threading.Tasks.Task(Of Integer).Factory.FromAsync(BeginCheckLicensePROAccountingUserCount(Nothing, Nothing), AddressOf EndCheckLicensePROAccountingUserCount)
         End Function
 
-        Public Overridable Function BeginCheckLicensePROInventoryUserCount(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult
+        Public Overridable Function BeginCheckLicensePROInventoryUserCount(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult Implements ISmartIMSService_Async.BeginCheckLicensePROInventoryUserCount
             Dim loc_Message As RemObjects.SDK.IMessage = ___GetMessage()
             Try
                 loc_Message.InitializeRequestMessage(Me.ClientChannel, "SmartIMSLibrary", ActiveInterfaceName, "CheckLicensePROInventoryUserCount")
@@ -420,7 +420,7 @@ Namespace SmartIMSLibrary
             End Try
         End Function
 
-        Public Overridable Function EndCheckLicensePROInventoryUserCount(ByVal ___AsyncResult As System.IAsyncResult) As Integer
+        Public Overridable Function EndCheckLicensePROInventoryUserCount(ByVal ___AsyncResult As System.IAsyncResult) As Integer Implements ISmartIMSService_Async.EndCheckLicensePROInventoryUserCount
             Dim loc_Message As RemObjects.SDK.IMessage = DirectCast(___AsyncResult, RemObjects.SDK.IClientAsyncResult).Message
             Try
                 Return loc_Message.ReadInt32("Result")
@@ -433,7 +433,7 @@ Namespace SmartIMSLibrary
             Return System.Threading.Tasks.Task(Of Integer).Factory.FromAsync(BeginCheckLicensePROInventoryUserCount(Nothing, Nothing), AddressOf EndCheckLicensePROInventoryUserCount)
         End Function
 
-        Public Overridable Function BeginCheckLicensePROFullUserCount(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult
+        Public Overridable Function BeginCheckLicensePROFullUserCount(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult Implements ISmartIMSService_Async.BeginCheckLicensePROFullUserCount
             Dim loc_Message As RemObjects.SDK.IMessage = ___GetMessage()
             Try
                 loc_Message.InitializeRequestMessage(Me.ClientChannel, "SmartIMSLibrary", ActiveInterfaceName, "CheckLicensePROFullUserCount")
@@ -446,7 +446,7 @@ Namespace SmartIMSLibrary
             End Try
         End Function
 
-        Public Overridable Function EndCheckLicensePROFullUserCount(ByVal ___AsyncResult As System.IAsyncResult) As Integer
+        Public Overridable Function EndCheckLicensePROFullUserCount(ByVal ___AsyncResult As System.IAsyncResult) As Integer Implements ISmartIMSService_Async.EndCheckLicensePROFullUserCount
             Dim loc_Message As RemObjects.SDK.IMessage = DirectCast(___AsyncResult, RemObjects.SDK.IClientAsyncResult).Message
             Try
                 Return loc_Message.ReadInt32("Result")
@@ -460,7 +460,7 @@ Namespace SmartIMSLibrary
         End Function
 
 
-        Public Overridable Function BeginCheckLicenseENTAccountingUserCount(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult
+        Public Overridable Function BeginCheckLicenseENTAccountingUserCount(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult Implements ISmartIMSService_Async.BeginCheckLicenseENTAccountingUserCount
             Dim loc_Message As RemObjects.SDK.IMessage = ___GetMessage()
             Try
                 loc_Message.InitializeRequestMessage(Me.ClientChannel, "SmartIMSLibrary", ActiveInterfaceName, "CheckLicenseENTAccountingUserCount")
@@ -473,7 +473,7 @@ Namespace SmartIMSLibrary
             End Try
         End Function
 
-        Public Overridable Function EndCheckLicenseENTAccountingUserCount(ByVal ___AsyncResult As System.IAsyncResult) As Integer
+        Public Overridable Function EndCheckLicenseENTAccountingUserCount(ByVal ___AsyncResult As System.IAsyncResult) As Integer Implements ISmartIMSService_Async.EndCheckLicenseENTAccountingUserCount
             Dim loc_Message As RemObjects.SDK.IMessage = DirectCast(___AsyncResult, RemObjects.SDK.IClientAsyncResult).Message
             Try
                 Return loc_Message.ReadInt32("Result")
@@ -486,7 +486,7 @@ Namespace SmartIMSLibrary
             Return System.Threading.Tasks.Task(Of Integer).Factory.FromAsync(BeginCheckLicenseENTAccountingUserCount(Nothing, Nothing), AddressOf EndCheckLicenseENTAccountingUserCount)
         End Function
 
-        Public Overridable Function BeginCheckLicenseENTInventoryUserCount(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult
+        Public Overridable Function BeginCheckLicenseENTInventoryUserCount(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult Implements ISmartIMSService_Async.BeginCheckLicenseENTInventoryUserCount
             Dim loc_Message As RemObjects.SDK.IMessage = ___GetMessage()
             Try
                 loc_Message.InitializeRequestMessage(Me.ClientChannel, "SmartIMSLibrary", ActiveInterfaceName, "CheckLicenseENTInventoryUserCount")
@@ -499,7 +499,7 @@ Namespace SmartIMSLibrary
             End Try
         End Function
 
-        Public Overridable Function EndCheckLicenseENTInventoryUserCount(ByVal ___AsyncResult As System.IAsyncResult) As Integer
+        Public Overridable Function EndCheckLicenseENTInventoryUserCount(ByVal ___AsyncResult As System.IAsyncResult) As Integer Implements ISmartIMSService_Async.EndCheckLicenseENTInventoryUserCount
             Dim loc_Message As RemObjects.SDK.IMessage = DirectCast(___AsyncResult, RemObjects.SDK.IClientAsyncResult).Message
             Try
                 Return loc_Message.ReadInt32("Result")
@@ -512,7 +512,7 @@ Namespace SmartIMSLibrary
             Return System.Threading.Tasks.Task(Of Integer).Factory.FromAsync(BeginCheckLicenseENTInventoryUserCount(Nothing, Nothing), AddressOf EndCheckLicenseENTInventoryUserCount)
         End Function
 
-        Public Overridable Function BeginCheckLicenseENTFullUserCount(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult
+        Public Overridable Function BeginCheckLicenseENTFullUserCount(ByVal ___Callback As System.AsyncCallback, ByVal ___UserData As Object) As System.IAsyncResult Implements ISmartIMSService_Async.BeginCheckLicenseENTFullUserCount
             Dim loc_Message As RemObjects.SDK.IMessage = ___GetMessage()
             Try
                 loc_Message.InitializeRequestMessage(Me.ClientChannel, "SmartIMSLibrary", ActiveInterfaceName, "CheckLicenseENTFullUserCount")
@@ -525,7 +525,7 @@ Namespace SmartIMSLibrary
             End Try
         End Function
 
-        Public Overridable Function EndCheckLicenseENTFullUserCount(ByVal ___AsyncResult As System.IAsyncResult) As Integer
+        Public Overridable Function EndCheckLicenseENTFullUserCount(ByVal ___AsyncResult As System.IAsyncResult) As Integer Implements ISmartIMSService_Async.EndCheckLicenseENTFullUserCount
             Dim loc_Message As RemObjects.SDK.IMessage = DirectCast(___AsyncResult, RemObjects.SDK.IClientAsyncResult).Message
             Try
                 Return loc_Message.ReadInt32("Result")

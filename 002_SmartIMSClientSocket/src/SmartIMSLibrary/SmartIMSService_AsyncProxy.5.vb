@@ -59,7 +59,7 @@ Namespace SmartIMSLibrary
       End Try
     End Function
     
-    Public Overridable Function CheckProductAllow_MarketplaceShoppe2GoPremiumAsync() As System.Threading.Tasks.Task(Of Boolean)
+    Public Overridable Function CheckProductAllow_MarketplaceShoppe2GoPremiumAsync() As System.Threading.Tasks.Task(Of Boolean) Implements ISmartIMSService_Async.CheckProductAllow_MarketplaceShoppe2GoPremiumAsync
       ' The Begin call is an argument here, so it runs on the calling thread before FromAsync sees
       ' it. If the request cannot be built or dispatched, the exception comes out of this method
       ' directly rather than faulting the returned task. Only failures raised while reading the
@@ -152,7 +152,7 @@ Namespace SmartIMSLibrary
     ''' As with the other Task wrappers, the request is dispatched at once. Dispatch errors are
     ''' thrown from this method, not stored in the task.
     ''' </summary>
-    Public Overridable Function DatabaseBackupDirectoryAsync() As System.Threading.Tasks.Task(Of String)
+    Public Overridable Function DatabaseBackupDirectoryAsync() As System.Threading.Tasks.Task(Of String) Implements ISmartIMSService_Async.DatabaseBackupDirectoryAsync
       Return System.Threading.Tasks.Task(Of String).Factory.FromAsync(Me.BeginDatabaseBackupDirectory(Nothing, Nothing), New Func(Of IAsyncResult, String)(AddressOf Me.EndDatabaseBackupDirectory))
     End Function
     
@@ -194,7 +194,7 @@ Namespace SmartIMSLibrary
     ''' Each call to this method sends a new progress request. Awaiting the same task twice does not
     ''' ask the server again.
     ''' </summary>
-    Public Overridable Function DatabaseBackupProgressAsync() As System.Threading.Tasks.Task(Of Integer)
+    Public Overridable Function DatabaseBackupProgressAsync() As System.Threading.Tasks.Task(Of Integer) Implements ISmartIMSService_Async.DatabaseBackupProgressAsync
       Return System.Threading.Tasks.Task(Of Integer).Factory.FromAsync(Me.BeginDatabaseBackupProgress(Nothing, Nothing), New Func(Of IAsyncResult, Integer)(AddressOf Me.EndDatabaseBackupProgress))
     End Function
     
@@ -233,7 +233,7 @@ Namespace SmartIMSLibrary
     ''' <summary>
     ''' The task result is the TDynamodLicenseInfo built in EndGetDynamodLicenseInfo.
     ''' </summary>
-    Public Overridable Function GetDynamodLicenseInfoAsync() As System.Threading.Tasks.Task(Of TDynamodLicenseInfo)
+    Public Overridable Function GetDynamodLicenseInfoAsync() As System.Threading.Tasks.Task(Of TDynamodLicenseInfo) Implements ISmartIMSService_Async.GetDynamodLicenseInfoAsync
       Return System.Threading.Tasks.Task(Of TDynamodLicenseInfo).Factory.FromAsync(Me.BeginGetDynamodLicenseInfo(Nothing, Nothing), New Func(Of IAsyncResult, TDynamodLicenseInfo)(AddressOf Me.EndGetDynamodLicenseInfo))
     End Function
     
@@ -274,7 +274,7 @@ Namespace SmartIMSLibrary
     ''' <summary>
     ''' Dispatch failures are thrown from this method, not from the awaited task.
     ''' </summary>
-    Public Overridable Function CheckDynaMod_MarketPlace_ExpiryDateAsync() As System.Threading.Tasks.Task(Of Date)
+    Public Overridable Function CheckDynaMod_MarketPlace_ExpiryDateAsync() As System.Threading.Tasks.Task(Of Date) Implements ISmartIMSService_Async.CheckDynaMod_MarketPlace_ExpiryDateAsync
       Return System.Threading.Tasks.Task(Of Date).Factory.FromAsync(Me.BeginCheckDynaMod_MarketPlace_ExpiryDate(Nothing, Nothing), New Func(Of IAsyncResult, Date)(AddressOf Me.EndCheckDynaMod_MarketPlace_ExpiryDate))
     End Function
     
@@ -310,7 +310,7 @@ Namespace SmartIMSLibrary
       End Try
     End Function
     
-    Public Overridable Function CheckDynaMod_MarketPlace_StoreCountAsync() As System.Threading.Tasks.Task(Of Integer)
+    Public Overridable Function CheckDynaMod_MarketPlace_StoreCountAsync() As System.Threading.Tasks.Task(Of Integer) Implements ISmartIMSService_Async.CheckDynaMod_MarketPlace_StoreCountAsync
       Return System.Threading.Tasks.Task(Of Integer).Factory.FromAsync(Me.BeginCheckDynaMod_MarketPlace_StoreCount(Nothing, Nothing), New Func(Of IAsyncResult, Integer)(AddressOf Me.EndCheckDynaMod_MarketPlace_StoreCount))
     End Function
     
@@ -347,7 +347,7 @@ Namespace SmartIMSLibrary
       End Try
     End Function
     
-    Public Overridable Function CheckDynaMod_Online_Store_ExpiryDateAsync() As System.Threading.Tasks.Task(Of Date)
+    Public Overridable Function CheckDynaMod_Online_Store_ExpiryDateAsync() As System.Threading.Tasks.Task(Of Date) Implements ISmartIMSService_Async.CheckDynaMod_Online_Store_ExpiryDateAsync
       Return System.Threading.Tasks.Task(Of Date).Factory.FromAsync(Me.BeginCheckDynaMod_Online_Store_ExpiryDate(Nothing, Nothing), New Func(Of IAsyncResult, Date)(AddressOf Me.EndCheckDynaMod_Online_Store_ExpiryDate))
     End Function
     
@@ -383,7 +383,7 @@ Namespace SmartIMSLibrary
       End Try
     End Function
     
-    Public Overridable Function CheckDynaMod_Online_Store_StoreCountAsync() As System.Threading.Tasks.Task(Of Integer)
+    Public Overridable Function CheckDynaMod_Online_Store_StoreCountAsync() As System.Threading.Tasks.Task(Of Integer) Implements ISmartIMSService_Async.CheckDynaMod_Online_Store_StoreCountAsync
       Return System.Threading.Tasks.Task(Of Integer).Factory.FromAsync(Me.BeginCheckDynaMod_Online_Store_StoreCount(Nothing, Nothing), New Func(Of IAsyncResult, Integer)(AddressOf Me.EndCheckDynaMod_Online_Store_StoreCount))
     End Function
     
@@ -419,7 +419,7 @@ Namespace SmartIMSLibrary
       End Try
     End Function
     
-    Public Overridable Function CheckShowLicenseInfoAsync() As System.Threading.Tasks.Task(Of Boolean)
+    Public Overridable Function CheckShowLicenseInfoAsync() As System.Threading.Tasks.Task(Of Boolean) Implements ISmartIMSService_Async.CheckShowLicenseInfoAsync
       Return System.Threading.Tasks.Task(Of Boolean).Factory.FromAsync(Me.BeginCheckShowLicenseInfo(Nothing, Nothing), New Func(Of IAsyncResult, Boolean)(AddressOf Me.EndCheckShowLicenseInfo))
     End Function
     
@@ -456,7 +456,7 @@ Namespace SmartIMSLibrary
       End Try
     End Function
     
-    Public Overridable Function CheckProductAllow_Adidas_IntegrationAsync() As System.Threading.Tasks.Task(Of Boolean)
+    Public Overridable Function CheckProductAllow_Adidas_IntegrationAsync() As System.Threading.Tasks.Task(Of Boolean) Implements ISmartIMSService_Async.CheckProductAllow_Adidas_IntegrationAsync
       Return System.Threading.Tasks.Task(Of Boolean).Factory.FromAsync(Me.BeginCheckProductAllow_Adidas_Integration(Nothing, Nothing), New Func(Of IAsyncResult, Boolean)(AddressOf Me.EndCheckProductAllow_Adidas_Integration))
     End Function
     
@@ -492,7 +492,7 @@ Namespace SmartIMSLibrary
       End Try
     End Function
     
-    Public Overridable Function CheckProductAllow_Adidas_Integration_Expiry_DateAsync() As System.Threading.Tasks.Task(Of Date)
+    Public Overridable Function CheckProductAllow_Adidas_Integration_Expiry_DateAsync() As System.Threading.Tasks.Task(Of Date) Implements ISmartIMSService_Async.CheckProductAllow_Adidas_Integration_Expiry_DateAsync
       Return System.Threading.Tasks.Task(Of Date).Factory.FromAsync(Me.BeginCheckProductAllow_Adidas_Integration_Expiry_Date(Nothing, Nothing), New Func(Of IAsyncResult, Date)(AddressOf Me.EndCheckProductAllow_Adidas_Integration_Expiry_Date))
     End Function
     
@@ -525,7 +525,7 @@ Namespace SmartIMSLibrary
       End Try
     End Function
     
-    Public Overridable Function CheckProductAllow_Karl_Lagerfeld_IntegrationAsync() As System.Threading.Tasks.Task(Of Boolean)
+    Public Overridable Function CheckProductAllow_Karl_Lagerfeld_IntegrationAsync() As System.Threading.Tasks.Task(Of Boolean) Implements ISmartIMSService_Async.CheckProductAllow_Karl_Lagerfeld_IntegrationAsync
       Return System.Threading.Tasks.Task(Of Boolean).Factory.FromAsync(Me.BeginCheckProductAllow_Karl_Lagerfeld_Integration(Nothing, Nothing), New Func(Of IAsyncResult, Boolean)(AddressOf Me.EndCheckProductAllow_Karl_Lagerfeld_Integration))
     End Function
     
@@ -558,7 +558,7 @@ Namespace SmartIMSLibrary
       End Try
     End Function
     
-    Public Overridable Function CheckProductAllow_Karl_Lagerfeld_Integration_Expiry_DateAsync() As System.Threading.Tasks.Task(Of Date)
+    Public Overridable Function CheckProductAllow_Karl_Lagerfeld_Integration_Expiry_DateAsync() As System.Threading.Tasks.Task(Of Date) Implements ISmartIMSService_Async.CheckProductAllow_Karl_Lagerfeld_Integration_Expiry_DateAsync
       Return System.Threading.Tasks.Task(Of Date).Factory.FromAsync(Me.BeginCheckProductAllow_Karl_Lagerfeld_Integration_Expiry_Date(Nothing, Nothing), New Func(Of IAsyncResult, Date)(AddressOf Me.EndCheckProductAllow_Karl_Lagerfeld_Integration_Expiry_Date))
     End Function
     
@@ -591,7 +591,7 @@ Namespace SmartIMSLibrary
       End Try
     End Function
     
-    Public Overridable Function CheckProductAllow_i_Bank_IntegrationAsync() As System.Threading.Tasks.Task(Of Boolean)
+    Public Overridable Function CheckProductAllow_i_Bank_IntegrationAsync() As System.Threading.Tasks.Task(Of Boolean) Implements ISmartIMSService_Async.CheckProductAllow_i_Bank_IntegrationAsync
       Return System.Threading.Tasks.Task(Of Boolean).Factory.FromAsync(Me.BeginCheckProductAllow_i_Bank_Integration(Nothing, Nothing), New Func(Of IAsyncResult, Boolean)(AddressOf Me.EndCheckProductAllow_i_Bank_Integration))
     End Function
     
@@ -624,7 +624,7 @@ Namespace SmartIMSLibrary
       End Try
     End Function
     
-    Public Overridable Function CheckProductAllow_i_Bank_Integration_Expiry_DateAsync() As System.Threading.Tasks.Task(Of Date)
+    Public Overridable Function CheckProductAllow_i_Bank_Integration_Expiry_DateAsync() As System.Threading.Tasks.Task(Of Date) Implements ISmartIMSService_Async.CheckProductAllow_i_Bank_Integration_Expiry_DateAsync
       Return System.Threading.Tasks.Task(Of Date).Factory.FromAsync(Me.BeginCheckProductAllow_i_Bank_Integration_Expiry_Date(Nothing, Nothing), New Func(Of IAsyncResult, Date)(AddressOf Me.EndCheckProductAllow_i_Bank_Integration_Expiry_Date))
     End Function
     
@@ -657,7 +657,7 @@ Namespace SmartIMSLibrary
       End Try
     End Function
     
-    Public Overridable Function CheckProductAllow_SQL_Accounting_IntegrationAsync() As System.Threading.Tasks.Task(Of Boolean)
+    Public Overridable Function CheckProductAllow_SQL_Accounting_IntegrationAsync() As System.Threading.Tasks.Task(Of Boolean) Implements ISmartIMSService_Async.CheckProductAllow_SQL_Accounting_IntegrationAsync
       Return System.Threading.Tasks.Task(Of Boolean).Factory.FromAsync(Me.BeginCheckProductAllow_SQL_Accounting_Integration(Nothing, Nothing), New Func(Of IAsyncResult, Boolean)(AddressOf Me.EndCheckProductAllow_SQL_Accounting_Integration))
     End Function
     
@@ -690,7 +690,7 @@ Namespace SmartIMSLibrary
       End Try
     End Function
     
-    Public Overridable Function CheckProductAllow_SQL_Accounting_Integration_Expiry_DateAsync() As System.Threading.Tasks.Task(Of Date)
+    Public Overridable Function CheckProductAllow_SQL_Accounting_Integration_Expiry_DateAsync() As System.Threading.Tasks.Task(Of Date) Implements ISmartIMSService_Async.CheckProductAllow_SQL_Accounting_Integration_Expiry_DateAsync
       Return System.Threading.Tasks.Task(Of Date).Factory.FromAsync(Me.BeginCheckProductAllow_SQL_Accounting_Integration_Expiry_Date(Nothing, Nothing), New Func(Of IAsyncResult, Date)(AddressOf Me.EndCheckProductAllow_SQL_Accounting_Integration_Expiry_Date))
     End Function
     
@@ -730,7 +730,7 @@ Namespace SmartIMSLibrary
     ''' <summary>
     ''' Dispatch failures are thrown from this method, not stored in the returned task.
     ''' </summary>
-    Public Overridable Function CheckProductAllow_WMS_BCS_IntegrationAsync() As System.Threading.Tasks.Task(Of Boolean)
+    Public Overridable Function CheckProductAllow_WMS_BCS_IntegrationAsync() As System.Threading.Tasks.Task(Of Boolean) Implements ISmartIMSService_Async.CheckProductAllow_WMS_BCS_IntegrationAsync
       Return System.Threading.Tasks.Task(Of Boolean).Factory.FromAsync(Me.BeginCheckProductAllow_WMS_BCS_Integration(Nothing, Nothing), New Func(Of IAsyncResult, Boolean)(AddressOf Me.EndCheckProductAllow_WMS_BCS_Integration))
     End Function
     

@@ -224,11 +224,11 @@ Public Interface ISmartIMSService
   ''' </summary>
   Function DatabaseBackupProgress() As Int32
 
-  Function GetGalsaroLicenseInfo() As TGalsaroLicenseInfo
-  Function CheckGalsaRo_MarketPlace_ExpiryDate() As DateTime
-  Function CheckGalsaRo_MarketPlace_StoreCount() As Int32
-  Function CheckGalsaRo_Online_Store_ExpiryDate() As DateTime
-  Function CheckGalsaRo_Online_Store_StoreCount() As Int32
+  Function GetDynamodLicenseInfo() As TDynamodLicenseInfo
+  Function CheckDynaMod_MarketPlace_ExpiryDate() As DateTime
+  Function CheckDynaMod_MarketPlace_StoreCount() As Int32
+  Function CheckDynaMod_Online_Store_ExpiryDate() As DateTime
+  Function CheckDynaMod_Online_Store_StoreCount() As Int32
   Function CheckShowLicenseInfo() As Boolean
 
   ''' <summary>
@@ -273,12 +273,12 @@ Public Interface ISmartIMSService
   ''' <summary>
   ''' GalsaRo store types come as a store count plus an expiry date.
   ''' </summary>
-  Function CheckGalsaRo_Online_Store_SiteGiantERP_StoreCount() As Int32
-  Function CheckGalsaRo_Online_Store_SiteGiantERP_ExpiryDate() As DateTime
-  Function CheckGalsaRo_Online_Store_O2OECommerce_StoreCount() As Int32
-  Function CheckGalsaRo_Online_Store_O2OECommerce_ExpiryDate() As DateTime
-  Function CheckGalsaRo_Price_Checker_StoreCount() As Int32
-  Function CheckGalsaRo_Price_Checker_ExpiryDate() As DateTime
+  Function CheckDynaMod_Online_Store_SiteGiantERP_StoreCount() As Int32
+  Function CheckDynaMod_Online_Store_SiteGiantERP_ExpiryDate() As DateTime
+  Function CheckDynaMod_Online_Store_O2OECommerce_StoreCount() As Int32
+  Function CheckDynaMod_Online_Store_O2OECommerce_ExpiryDate() As DateTime
+  Function CheckDynaMod_Price_Checker_StoreCount() As Int32
+  Function CheckDynaMod_Price_Checker_ExpiryDate() As DateTime
 
   ''' <summary>
   ''' Take dates that must agree with server-side values from here, not from the client clock, since
