@@ -128,7 +128,7 @@ Public Class cli20030SetupConnection
         If PerformLogin() = True Then
             ' This runs only after a successful login. SysSetting is written only when the locally
             ' stored client socket ID exists in AcClientSocket on the central server.
-            Dim lCommand As New SmartAcc.ConnectionManager.SmartCommand("Select AcLocationID From AcClientSocket WITH (NOLOCK) WHERE AcClientSocketID = @AcClientSocketID#s")
+            Dim lCommand As New SmartCommand("Select AcLocationID From AcClientSocket WITH (NOLOCK) WHERE AcClientSocketID = @AcClientSocketID#s")
             lCommand.SetParameter("AcClientSocketID", SmartClientEmbeddedDB.Instance.AcClientSocketID)
 
             Dim lErrMsg As New SmartAccErrMsgList
@@ -141,7 +141,7 @@ Public Class cli20030SetupConnection
 
                     Try
                         ' There is no WHERE clause, so every SysSetting row receives these values.
-                        Dim lCommandUpdate As New SmartAcc.ConnectionManager.SmartSQLClientCommand("Update SysSetting Set DownHost=@DownHost#s, Downport=@Downport#s, DownDbName=@DownDbName#s, DownUserName=@DownUserName#s, DownPassword=@DownPassword#s, DownCounter=@DownCounter#s, UpCounter=@UpCounter#s")
+                        Dim lCommandUpdate As New SmartSQLClientCommand("Update SysSetting Set DownHost=@DownHost#s, Downport=@Downport#s, DownDbName=@DownDbName#s, DownUserName=@DownUserName#s, DownPassword=@DownPassword#s, DownCounter=@DownCounter#s, UpCounter=@UpCounter#s")
                         Dim lConnectionString As String = String.Format("{1}://{0}", SmartClientEmbeddedDB.Instance.AcServerIPHost, SmartClientEmbeddedDB.Instance.AcServerProtocol)
                         Dim lSecurity As New SmartAccLibrary.SmartAcc.Security.SmartAccSecurity(SmartAccLibrary.SmartAccSecureKey.SmartTripleDesKey, SmartAccLibrary.SmartAccSecureKey.SmartTripleDesIV)
 
@@ -155,8 +155,8 @@ Public Class cli20030SetupConnection
                         ' PerformLogin.
                         lCommandUpdate.SetParameter("DownPassword", lSecurity.Encrypt(SmartClientEmbeddedDB.Instance.LastPassword))
                         ' DownCounter and UpCounter both receive this client socket's location.
-                        lCommandUpdate.SetParameter("DownCounter", SmartAcc.ConnectionManager.SmartSQLClient.Instance.GetAcLocationByClientSocketID(SmartClientEmbeddedDB.Instance.AcClientSocketID))
-                        lCommandUpdate.SetParameter("UpCounter", SmartAcc.ConnectionManager.SmartSQLClient.Instance.GetAcLocationByClientSocketID(SmartClientEmbeddedDB.Instance.AcClientSocketID))
+                        lCommandUpdate.SetParameter("DownCounter", SmartSQLClient.Instance.GetAcLocationByClientSocketID(SmartClientEmbeddedDB.Instance.AcClientSocketID))
+                        lCommandUpdate.SetParameter("UpCounter", SmartSQLClient.Instance.GetAcLocationByClientSocketID(SmartClientEmbeddedDB.Instance.AcClientSocketID))
 
                         lCommandUpdate.ExecuteNonQueryCommand()
                     Catch ex As Exception
@@ -305,8 +305,8 @@ Public Class cli20030SetupConnection
         Dim bResult As Boolean = False
         ' This replaces the shared SmartSQLClient.Instance even when only testing. Later calls
         ' through Instance use these possibly unsaved settings.
-        SmartAcc.ConnectionManager.SmartSQLClient.ReInitInstance(getConnectionString)
-        If SmartAcc.ConnectionManager.SmartSQLClient.Instance.TestConnection = True Then
+        SmartSQLClient.ReInitInstance(getConnectionString)
+        If SmartSQLClient.Instance.TestConnection = True Then
             RefreshLabelStatus("Success to connect to POS database: " & DatabaseName, True)
             bResult = True
         Else
@@ -323,9 +323,9 @@ Public Class cli20030SetupConnection
     Private Sub btnSaveStep2Setting_Click(sender As Object, e As EventArgs) Handles btnSaveStep2Setting.Click
         If MessageBox.Show("Are you sure you want to save the settings?", "Save Settings", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = Windows.Forms.DialogResult.Yes Then
             ' Step 2 settings are saved only when the connection test passes.
-            SmartAcc.ConnectionManager.SmartSQLClient.ReInitInstance(getConnectionString)
+            SmartSQLClient.ReInitInstance(getConnectionString)
 
-            If SmartAcc.ConnectionManager.SmartSQLClient.Instance.TestConnection = True Then
+            If SmartSQLClient.Instance.TestConnection = True Then
                 ' Integrated security is stored as "Y"/"N". The full connection string is stored
                 ' as well.
                 SmartClientEmbeddedDB.Instance.WritePropertyPOSConnectionDetail(DatabaseInstanceName, DatabaseName, UserName, Password, getYNFromBoolean(IsIntegratedSecurity), getConnectionString)
@@ -344,7 +344,7 @@ Public Class cli20030SetupConnection
         Try
             ' The LocationAtCompany alias must match the lookup column name in the designer. With
             ' SQL Server's default null handling, a NULL ID makes it NULL.
-            Dim lCommand As New SmartAcc.ConnectionManager.SmartCommand("Select a.AcLocationID, a.AcLocationDesc, a.AcCompanyID, b.AcCompanyName, a.AcLocationID + '@' + a.AcCompanyID As LocationAtCompany From AcLocation a JOIN AcCompany b ON a.AcCompanyID = b.AcCompanyID")
+            Dim lCommand As New SmartCommand("Select a.AcLocationID, a.AcLocationDesc, a.AcCompanyID, b.AcCompanyName, a.AcLocationID + '@' + a.AcCompanyID As LocationAtCompany From AcLocation a JOIN AcCompany b ON a.AcCompanyID = b.AcCompanyID")
 
 
             Dim lData As DataTable = lCommand.ExecuteDataTable(lErrMsg)
@@ -375,7 +375,7 @@ Public Class cli20030SetupConnection
 
             ' A failed duplicate check is reported, but registration continues to the later checks
             ' and the insert.
-            Dim lCommand As New SmartAcc.ConnectionManager.SmartCommand("Select 1 As Record From AcClientSocket Where AcClientSocketID = @AcClientSocketID#s")
+            Dim lCommand As New SmartCommand("Select 1 As Record From AcClientSocket Where AcClientSocketID = @AcClientSocketID#s")
             With lCommand
                 .SetParameter("AcClientSocketID", txtAcClientSocketID.EditValue.ToString)
                 Dim lData As DataTable = .ExecuteDataTable(lErrMsg)
@@ -405,7 +405,7 @@ Public Class cli20030SetupConnection
             Dim lErr As New SmartAccErrMsgList
             Try
                 ' Both dates come from the server's GetDate(). Stamp starts at 0.
-                Dim lCommandInsert As New SmartAcc.ConnectionManager.SmartCommand("Insert Into AcClientSocket(AcClientSocketID, AcClientSocketDesc, AcCompanyID, AcLocationID, TerminalID, IsAutoRun, AutoRunInMinute, IsFreshDownloadAll, CreateBy, CreateDate, EditBy, EditDate, Stamp) VALUES(@AcClientSocketID#s, @AcClientSocketDesc#s, @AcCompanyID#s, @AcLocationID#s, @TerminalID#s, @IsAutoRun#s, @AutoRunInMinute#n, @IsFreshDownloadAll#s,  @CreateBy#s, GetDate(), @EditBy#s, GetDate(), 0)")
+                Dim lCommandInsert As New SmartCommand("Insert Into AcClientSocket(AcClientSocketID, AcClientSocketDesc, AcCompanyID, AcLocationID, TerminalID, IsAutoRun, AutoRunInMinute, IsFreshDownloadAll, CreateBy, CreateDate, EditBy, EditDate, Stamp) VALUES(@AcClientSocketID#s, @AcClientSocketDesc#s, @AcCompanyID#s, @AcLocationID#s, @TerminalID#s, @IsAutoRun#s, @AutoRunInMinute#n, @IsFreshDownloadAll#s,  @CreateBy#s, GetDate(), @EditBy#s, GetDate(), 0)")
 
                 With lCommandInsert
                     .SetParameter("AcClientSocketID", txtAcClientSocketID.EditValue.ToString)

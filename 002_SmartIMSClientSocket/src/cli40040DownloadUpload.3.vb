@@ -36,58 +36,58 @@ Partial Public Class cli40040DownloadUpload
 
             ' Every base class gets the same query result, so all modules read their interval,
             ' auto-run flag and sync ID from one set of rows.
-            smartControlBase.SmartSyncControlBase.dtSetting = dtRes
-            smartControlBase.SmartSyncControlBaseUploadOnly.dtSetting = dtRes
-            smartControlBase.SmartSyncControlBaseMemberOnly.dtSetting = dtRes
-            smartControlBase.SmartSyncControlBaseUploadPOSTerminalShift.dtSetting = dtRes
-            smartControlBase.SmartSyncControlBaseUploadPOSDataBackup.dtSetting = dtRes
-            smartControlBase.SmartSyncControlBaseUploadXilnexSalesSubmit.dtSetting = dtRes
-            smartControlBase.SmartSyncControlBasePOSUpdate.dtSetting = dtRes
+            SmartSyncControlBase.dtSetting = dtRes
+            SmartSyncControlBaseUploadOnly.dtSetting = dtRes
+            SmartSyncControlBaseMemberOnly.dtSetting = dtRes
+            SmartSyncControlBaseUploadPOSTerminalShift.dtSetting = dtRes
+            SmartSyncControlBaseUploadPOSDataBackup.dtSetting = dtRes
+            SmartSyncControlBaseUploadXilnexSalesSubmit.dtSetting = dtRes
+            SmartSyncControlBasePOSUpdate.dtSetting = dtRes
             'add PK
-            If Not smartControlBase.SmartSyncControlBase.dtSetting Is Nothing Then
+            If Not SmartSyncControlBase.dtSetting Is Nothing Then
                 ' The key is set only when none exists, so a second call does not replace it. It
                 ' makes AcClientSocketSyncID the key for row lookups. If that column holds
                 ' duplicate or null values, setting the key throws, and the Catch closes the
                 ' screen.
-                If smartControlBase.SmartSyncControlBase.dtSetting.PrimaryKey.Length = 0 Then
+                If SmartSyncControlBase.dtSetting.PrimaryKey.Length = 0 Then
 
-                    smartControlBase.SmartSyncControlBase.dtSetting.PrimaryKey = New DataColumn() {smartControlBase.SmartSyncControlBase.dtSetting.Columns("AcClientSocketSyncID")}
+                    SmartSyncControlBase.dtSetting.PrimaryKey = New DataColumn() {SmartSyncControlBase.dtSetting.Columns("AcClientSocketSyncID")}
                 End If
             End If
-                If Not smartControlBase.SmartSyncControlBaseUploadOnly.dtSetting Is Nothing Then
-                    If smartControlBase.SmartSyncControlBaseUploadOnly.dtSetting.PrimaryKey.Length = 0 Then
+                If Not SmartSyncControlBaseUploadOnly.dtSetting Is Nothing Then
+                    If SmartSyncControlBaseUploadOnly.dtSetting.PrimaryKey.Length = 0 Then
 
-                        smartControlBase.SmartSyncControlBaseUploadOnly.dtSetting.PrimaryKey = New DataColumn() {smartControlBase.SmartSyncControlBaseUploadOnly.dtSetting.Columns("AcClientSocketSyncID")}
+                        SmartSyncControlBaseUploadOnly.dtSetting.PrimaryKey = New DataColumn() {SmartSyncControlBaseUploadOnly.dtSetting.Columns("AcClientSocketSyncID")}
                     End If
                 End If
-                If Not smartControlBase.SmartSyncControlBaseMemberOnly.dtSetting Is Nothing Then
-                    If smartControlBase.SmartSyncControlBaseMemberOnly.dtSetting.PrimaryKey.Length = 0 Then
+                If Not SmartSyncControlBaseMemberOnly.dtSetting Is Nothing Then
+                    If SmartSyncControlBaseMemberOnly.dtSetting.PrimaryKey.Length = 0 Then
 
-                        smartControlBase.SmartSyncControlBaseMemberOnly.dtSetting.PrimaryKey = New DataColumn() {smartControlBase.SmartSyncControlBaseMemberOnly.dtSetting.Columns("AcClientSocketSyncID")}
+                        SmartSyncControlBaseMemberOnly.dtSetting.PrimaryKey = New DataColumn() {SmartSyncControlBaseMemberOnly.dtSetting.Columns("AcClientSocketSyncID")}
                     End If
                 End If
-                If Not smartControlBase.SmartSyncControlBaseUploadPOSTerminalShift.dtSetting Is Nothing Then
-                    If smartControlBase.SmartSyncControlBaseUploadPOSTerminalShift.dtSetting.PrimaryKey.Length = 0 Then
+                If Not SmartSyncControlBaseUploadPOSTerminalShift.dtSetting Is Nothing Then
+                    If SmartSyncControlBaseUploadPOSTerminalShift.dtSetting.PrimaryKey.Length = 0 Then
 
-                        smartControlBase.SmartSyncControlBaseUploadPOSTerminalShift.dtSetting.PrimaryKey = New DataColumn() {smartControlBase.SmartSyncControlBaseUploadPOSTerminalShift.dtSetting.Columns("AcClientSocketSyncID")}
+                        SmartSyncControlBaseUploadPOSTerminalShift.dtSetting.PrimaryKey = New DataColumn() {SmartSyncControlBaseUploadPOSTerminalShift.dtSetting.Columns("AcClientSocketSyncID")}
                     End If
                 End If
-                If Not smartControlBase.SmartSyncControlBaseUploadPOSDataBackup.dtSetting Is Nothing Then
-                    If smartControlBase.SmartSyncControlBaseUploadPOSDataBackup.dtSetting.PrimaryKey.Length = 0 Then
+                If Not SmartSyncControlBaseUploadPOSDataBackup.dtSetting Is Nothing Then
+                    If SmartSyncControlBaseUploadPOSDataBackup.dtSetting.PrimaryKey.Length = 0 Then
 
-                        smartControlBase.SmartSyncControlBaseUploadPOSDataBackup.dtSetting.PrimaryKey = New DataColumn() {smartControlBase.SmartSyncControlBaseUploadPOSDataBackup.dtSetting.Columns("AcClientSocketSyncID")}
+                        SmartSyncControlBaseUploadPOSDataBackup.dtSetting.PrimaryKey = New DataColumn() {SmartSyncControlBaseUploadPOSDataBackup.dtSetting.Columns("AcClientSocketSyncID")}
                     End If
                 End If
-                If Not smartControlBase.SmartSyncControlBaseUploadXilnexSalesSubmit.dtSetting Is Nothing Then
-                    If smartControlBase.SmartSyncControlBaseUploadXilnexSalesSubmit.dtSetting.PrimaryKey.Length = 0 Then
+                If Not SmartSyncControlBaseUploadXilnexSalesSubmit.dtSetting Is Nothing Then
+                    If SmartSyncControlBaseUploadXilnexSalesSubmit.dtSetting.PrimaryKey.Length = 0 Then
 
-                        smartControlBase.SmartSyncControlBaseUploadXilnexSalesSubmit.dtSetting.PrimaryKey = New DataColumn() {smartControlBase.SmartSyncControlBaseUploadXilnexSalesSubmit.dtSetting.Columns("AcClientSocketSyncID")}
+                        SmartSyncControlBaseUploadXilnexSalesSubmit.dtSetting.PrimaryKey = New DataColumn() {SmartSyncControlBaseUploadXilnexSalesSubmit.dtSetting.Columns("AcClientSocketSyncID")}
                     End If
                 End If
-                If Not smartControlBase.SmartSyncControlBasePOSUpdate.dtSetting Is Nothing Then
-                    If smartControlBase.SmartSyncControlBasePOSUpdate.dtSetting.PrimaryKey.Length = 0 Then
+                If Not SmartSyncControlBasePOSUpdate.dtSetting Is Nothing Then
+                    If SmartSyncControlBasePOSUpdate.dtSetting.PrimaryKey.Length = 0 Then
 
-                        smartControlBase.SmartSyncControlBasePOSUpdate.dtSetting.PrimaryKey = New DataColumn() {smartControlBase.SmartSyncControlBasePOSUpdate.dtSetting.Columns("AcClientSocketSyncID")}
+                        SmartSyncControlBasePOSUpdate.dtSetting.PrimaryKey = New DataColumn() {SmartSyncControlBasePOSUpdate.dtSetting.Columns("AcClientSocketSyncID")}
                     End If
                 End If
             If mErrList.Count > 0 Then

@@ -1,6 +1,6 @@
 Imports SmartAccLibrary
 Imports SmartAccLibrary.BOClientLibrary
-Imports SmartSyncControl
+Imports SmartIMSClientSocket.SmartSyncControl
 Imports RemObjects.DataAbstract
 Imports RemObjects.DataAbstract.Linq
 Imports System.Data.SqlClient

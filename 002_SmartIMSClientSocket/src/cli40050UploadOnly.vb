@@ -48,6 +48,8 @@ Public Class cli40050UploadOnly
             ' dtSetting is shared by every sync control on this form. It must be filled before any
             ' LoadSetting call below.
             SmartSyncControlBase.dtSetting = dt1
+            SmartSyncControlBaseMemberOnly.dtSetting = dt1
+            SmartSyncControlBaseUploadOnly.dtSetting = dt1
 
             If SmartSyncControlBase.dtSetting IsNot Nothing Then
                 ' Rows are keyed by AcClientSocketSyncID, the same IDs set on each control in the
@@ -209,7 +211,7 @@ Public Class cli40050UploadOnly
                 Try
 
                     Dim poscounterdnload As String = SmartSQLClient.Instance.GetPOSCounterDownload()
-                    Dim pos90parm As DataTable = SmartSQLClient.Instance.GetPOSSysParam()
+                    SmartSQLClient.Instance.GetPOSSysParam()
 
                     ' Versions are compared as strings, so the order only holds while both sides
                     ' keep the "yyyy.n Build nnnn" form with fixed-width numbers. These exits log
@@ -227,7 +229,7 @@ Public Class cli40050UploadOnly
 
                     End If
 
-                    Dim dtAcSystem As DataTable = SmartSQLClient.Instance.GetiCenterAcSystem
+                    SmartSQLClient.Instance.GetiCenterAcSystem()
 
                     If SmartUpdaterInfo.Instance.iCenterSocketCompatibleVersion > "2024.3 Build 0008" Then
                         SmartLib.CloseAllMDI(Me)

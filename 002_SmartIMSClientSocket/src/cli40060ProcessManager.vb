@@ -74,6 +74,9 @@ Public Class cli40060ProcessManager
             ' DoInitTask and before the timer can start any task. A key on AcClientSocketSyncID is
             ' added only when the table has none, so rows can be found by that ID.
             SmartSyncControlBase.dtSetting = dtSetting
+            SmartSyncControlBaseMemberOnly.dtSetting = dtSetting
+            SmartSyncControlBaseUploadOnly.dtSetting = dtSetting
+            SmartSyncControlBasePOSUpdate.dtSetting = dtSetting
             If SmartSyncControlBase.dtSetting IsNot Nothing Then
                 If SmartSyncControlBase.dtSetting.PrimaryKey.Length = 0 Then
                     SmartSyncControlBase.dtSetting.PrimaryKey = New DataColumn() {SmartSyncControlBase.dtSetting.Columns("AcClientSocketSyncID")}
@@ -364,7 +367,7 @@ Public Class cli40060ProcessManager
 
                 DoCleanUpControlAndHandler()
 
-                Dim newSyncCtrl As SmartSyncControlBase = Nothing
+                Dim newSyncCtrl As Object = Nothing
                 ' An ID with no branch here leaves newSyncCtrl as Nothing, and the AddHandler line
                 ' below then throws into the Catch block.
                 If sTaskID = "POSDiscountType" Then
@@ -452,7 +455,7 @@ Public Class cli40060ProcessManager
                 End If
                 ' The handler is attached before LoadSetting and the property setup, so any
                 ' ProcessFinalizedEvent raised from here on reaches DoProcessFinalized.
-                AddHandler newSyncCtrl.ProcessFinalizedEvent, AddressOf DoProcessFinalized
+                newSyncCtrl.GetType().GetEvent("ProcessFinalizedEvent").AddEventHandler(newSyncCtrl, New EventHandler(AddressOf DoProcessFinalized))
                 With newSyncCtrl
                     .Dock = DockStyle.Left
                     .LoadSetting()
@@ -577,7 +580,7 @@ Public Class cli40060ProcessManager
 
             ' sender must be a SmartSyncControlBase. DirectCast throws otherwise, and the Catch
             ' block then only logs.
-            Dim sSyncCtrl As SmartSyncControlBase = DirectCast(sender, SmartSyncControlBase)
+            Dim sSyncCtrl As Object = sender
             ' The row is found by the control's own AcClientSocketSyncID, not by
             ' FMySyncTask.TaskID. If no row matches, the grid is left as it was, but FMySyncTask
             ' is still updated below.

@@ -80,6 +80,9 @@ Public Class cli40070ProcessManagerVisual
             ' The setting rows are shared through SmartSyncControlBase.dtSetting. They are keyed
             ' on AcClientSocketSyncID so lookups by that ID can use Rows.Find.
             SmartSyncControlBase.dtSetting = dtSetting
+            SmartSyncControlBaseMemberOnly.dtSetting = dtSetting
+            SmartSyncControlBaseUploadOnly.dtSetting = dtSetting
+            SmartSyncControlBasePOSUpdate.dtSetting = dtSetting
             If (Not SmartSyncControlBase.dtSetting Is Nothing AndAlso SmartSyncControlBase.dtSetting.PrimaryKey.Length = 0) Then
                 SmartSyncControlBase.dtSetting.PrimaryKey = New DataColumn() {SmartSyncControlBase.dtSetting.Columns("AcClientSocketSyncID")}
             End If
@@ -385,7 +388,7 @@ Public Class cli40070ProcessManagerVisual
                 Me.tmrTaskExecutor.Enabled = False
                 Me.DoCleanUpControlAndHandler()
 
-                Dim mySyncControl As SmartSyncControlBase = Nothing
+                Dim mySyncControl As Object = Nothing
                 If (_pTaskID = "POSDiscountType") Then
                     mySyncControl = New cli90010SyncDiscountType()
                 ElseIf (_pTaskID = "POSPaymentType") Then
@@ -472,9 +475,9 @@ Public Class cli40070ProcessManagerVisual
 
                 ' Every task ID needs a branch in the chain above. Without one, mySyncControl
                 ' stays Nothing, this line throws, and the Catch below handles it.
-                AddHandler CType(mySyncControl, SmartSyncControlBase).ProcessFinalizedEvent, AddressOf DoProcessFinalized
+                mySyncControl.GetType().GetEvent("ProcessFinalizedEvent").AddEventHandler(mySyncControl, New EventHandler(AddressOf DoProcessFinalized))
 
-                With CType(mySyncControl, SmartSyncControlBase)
+                With mySyncControl
 
                     .Dock = DockStyle.Left
 
@@ -603,7 +606,7 @@ Public Class cli40070ProcessManagerVisual
 
             Me.gvMaster.BeginDataUpdate()
 
-            Dim oSyncControl As SmartSyncControlBase = CType(sender, SmartSyncControlBase)
+            Dim oSyncControl As Object = sender
             ' TaskID is the table's primary key, so Find looks up by AcClientSocketSyncID. If the
             ' ID is not in the table, no row is updated and the executed count starts from 1.
             Dim drCurrent As DataRow = Me.dsMaster.Tables(cli40070ProcessManagerVisual.FTableTaskManager).Rows.Find(oSyncControl.AcClientSocketSyncID)

@@ -75,6 +75,7 @@ Partial Public Class cli40080UploadSalesOnly
                 Throw New ApplicationException(String.Format("Exception Occured: {0}", lx_ErrMsgList.Text))
             Else
                 SmartSyncControlBase.dtSetting = dtSetting
+                SmartSyncControlBaseUploadOnly.dtSetting = dtSetting
 
                 ' The key is added only when the table has none. If the rows repeat an
                 ' AcClientSocketSyncID, setting the key throws, and the Catch below closes the

@@ -2,7 +2,10 @@
 ' rows through the columns of its main GridView (caption, width, format, check / button editors, read-only),
 ' raises the view's InitNewRow when the user adds a row, an editor button's ButtonClick when a button cell is
 ' clicked, and paints the view's format rules; the embedded navigator's Append/Remove allow adding/deleting rows.
+' Where Mono's BindingSource drops a DataMember set during designer initialisation, the grid sets it again to
+' the DataSet table that holds the view's fields.
 Imports System.ComponentModel
+Imports System.Data
 Imports System.Drawing
 Imports System.Text.RegularExpressions
 Imports System.Windows.Forms
@@ -43,6 +46,8 @@ Namespace DevExpress.XtraGrid
         Public Property ColumnApplyTo As GridColumn
         Public Property Rule As FormatConditionRuleValue
 
+        Private FItalicFont As Font
+
         Friend Sub Apply(ByVal value As Object, ByVal style As DataGridViewCellStyle)
             If Rule Is Nothing OrElse Rule.Condition <> FormatCondition.Equal OrElse Not Object.Equals(Convert.ToString(value), Convert.ToString(Rule.Value1)) Then Return
             If Rule.PredefinedName.StartsWith("Green") Then
@@ -52,7 +57,8 @@ Namespace DevExpress.XtraGrid
                 style.BackColor = Color.FromArgb(255, 199, 206)
                 style.ForeColor = Color.FromArgb(156, 0, 6)
             ElseIf Rule.PredefinedName.StartsWith("Italic") Then
-                style.Font = New Font(If(style.Font, Control.DefaultFont), FontStyle.Italic)
+                If FItalicFont Is Nothing Then FItalicFont = New Font(If(style.Font, Control.DefaultFont), FontStyle.Italic)
+                style.Font = FItalicFont
             End If
         End Sub
     End Class
@@ -88,6 +94,8 @@ Namespace DevExpress.XtraGrid
 
         Public Sub New()
             AutoGenerateColumns = False
+            AllowUserToAddRows = False
+            AllowUserToDeleteRows = False
             MultiSelect = False
             BackgroundColor = SystemColors.Window
         End Sub
@@ -155,6 +163,18 @@ Namespace DevExpress.XtraGrid
             If pd IsNot Nothing Then pd.SetValue(row.DataBoundItem, value)
         End Sub
 
+        Private Sub ResolveDataMember()
+            Dim bs As BindingSource = TryCast(DataSource, BindingSource)
+            Dim view As GridView = TryCast(FMainView, GridView)
+            If bs Is Nothing OrElse view Is Nothing OrElse Not TypeOf bs.DataSource Is DataSet OrElse TypeOf bs.List Is DataView Then Return
+            For Each table As DataTable In CType(bs.DataSource, DataSet).Tables
+                If view.Columns.All(Function(c) c.UnboundExpression <> "" OrElse table.Columns.Contains(c.FieldName)) Then
+                    bs.DataMember = table.TableName
+                    Return
+                End If
+            Next
+        End Sub
+
         Protected Overrides Sub OnUserAddedRow(e As DataGridViewRowEventArgs)
             MyBase.OnUserAddedRow(e)
             Dim view As GridView = TryCast(FMainView, GridView)
@@ -184,6 +204,7 @@ Namespace DevExpress.XtraGrid
         Friend Sub SyncChecks(ByVal firstRow As Integer, ByVal count As Integer)
             FSyncingChecks = True
             For i As Integer = firstRow To Math.Min(firstRow + count, Rows.Count) - 1
+                If Rows(i).IsNewRow Then Continue For
                 For Each chk As DataGridViewCheckBoxColumn In Columns.OfType(Of DataGridViewCheckBoxColumn)()
                     Rows(i).Cells(chk.Index).Value = Object.Equals(Convert.ToString(GetRowValue(Rows(i), CType(chk.Tag, GridColumn).FieldName)), Convert.ToString(chk.TrueValue))
                 Next
@@ -226,6 +247,13 @@ Namespace DevExpress.XtraGrid
         Public Sub EndInit() Implements ISupportInitialize.EndInit
             FInitializing = False
             BuildColumns()
+            Dim bs As BindingSource = TryCast(DataSource, BindingSource)
+            Dim ds As DataSet = If(bs Is Nothing, Nothing, TryCast(bs.DataSource, DataSet))
+            If ds Is Nothing OrElse ds.IsInitialized Then
+                ResolveDataMember()
+            Else
+                AddHandler ds.Initialized, Sub() ResolveDataMember()
+            End If
         End Sub
 
     End Class
@@ -406,16 +434,12 @@ Namespace DevExpress.XtraGrid.Views.Grid
             End Get
         End Property
 
-        Public Property FocusedRowHandle As Integer
+        Public ReadOnly Property FocusedRowHandle As Integer
             Get
                 If GridControl Is Nothing OrElse GridControl.CurrentRow Is Nothing Then Return XtraGrid.GridControl.InvalidRowHandle
                 If GridControl.CurrentRow.IsNewRow Then Return XtraGrid.GridControl.NewItemRowHandle
                 Return GridControl.CurrentRow.Index
             End Get
-            Set(value As Integer)
-                If GridControl Is Nothing OrElse value < 0 OrElse value >= GridControl.Rows.Count OrElse GridControl.Columns.Count = 0 Then Return
-                GridControl.CurrentCell = GridControl.Rows(value).Cells(If(GridControl.FirstDisplayedCell Is Nothing, 0, GridControl.FirstDisplayedCell.ColumnIndex))
-            End Set
         End Property
 
         Public Function GetFocusedRowCellValue(ByVal fieldName As String) As Object

@@ -76,7 +76,7 @@ Namespace DevExpress.XtraWizard
             End Get
         End Property
 
-        Public Property SelectedPage As BaseWizardPage
+        Private Property SelectedPage As BaseWizardPage
             Get
                 Return FSelectedPage
             End Get

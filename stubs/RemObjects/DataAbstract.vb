@@ -17,9 +17,8 @@ Namespace RemObjects.DataAbstract
 
     <Flags>
     Public Enum StreamerInitialization
-        Read = 1
-        Write = 2
-        Specialized = 4
+        Write = 1
+        Specialized = 2
     End Enum
 
 #Region " Data streamers "

@@ -17,7 +17,6 @@ Namespace RemObjects.SDK.Server
 
     Public Enum ClientAccessPolicyType
         None
-        AllowAll
     End Enum
 
     Public Interface IServerChannelInfo

@@ -19,8 +19,6 @@ Namespace RemObjects.SDK
 
     Public Enum ParameterDirection
         [In]
-        Out
-        InOut
         Result
     End Enum
 
