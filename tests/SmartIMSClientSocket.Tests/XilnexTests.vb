@@ -9,6 +9,7 @@ Public Class XilnexTests
 
 #Region "Local Xilnex API"
     Private Class ReceivedRequest
+        Public Listener As HttpListener
         Public Method As String
         Public RawUrl As String
         Public ContentType As String
@@ -33,31 +34,32 @@ Public Class XilnexTests
     ''' </summary>
     Private Shared Function Serve(ByVal StatusCode As Integer, ByVal ReplyJSON As String, ByRef Port As Integer) As Task(Of ReceivedRequest)
         Port = FreePort()
-        Dim vListener As New HttpListener()
-        vListener.Prefixes.Add(String.Format("http://127.0.0.1:{0}/", Port))
-        vListener.Start()
+        Dim vReceived As New ReceivedRequest With {.Listener = New HttpListener()}
+        vReceived.Listener.Prefixes.Add(String.Format("http://127.0.0.1:{0}/", Port))
+        vReceived.Listener.Start()
         Return Task.Run(Function()
-                            Try
-                                Dim vContext As HttpListenerContext = vListener.GetContext()
-                                Dim vReceived As New ReceivedRequest With {.Method = vContext.Request.HttpMethod, .RawUrl = vContext.Request.RawUrl, .ContentType = vContext.Request.ContentType, .Headers = vContext.Request.Headers}
-                                Using vReader As New StreamReader(vContext.Request.InputStream, Encoding.UTF8)
-                                    vReceived.Body = vReader.ReadToEnd()
-                                End Using
-                                Dim vReply As Byte() = Encoding.UTF8.GetBytes(ReplyJSON)
-                                vContext.Response.StatusCode = StatusCode
-                                vContext.Response.ContentType = "application/json"
-                                vContext.Response.ContentLength64 = vReply.Length
-                                vContext.Response.OutputStream.Write(vReply, 0, vReply.Length)
-                                vContext.Response.Close()
-                                Return vReceived
-                            Finally
-                                vListener.Close()
-                            End Try
+                            Dim vContext As HttpListenerContext = vReceived.Listener.GetContext()
+                            vReceived.Method = vContext.Request.HttpMethod
+                            vReceived.RawUrl = vContext.Request.RawUrl
+                            vReceived.ContentType = vContext.Request.ContentType
+                            vReceived.Headers = vContext.Request.Headers
+                            Using vReader As New StreamReader(vContext.Request.InputStream, Encoding.UTF8)
+                                vReceived.Body = vReader.ReadToEnd()
+                            End Using
+                            Dim vReply As Byte() = Encoding.UTF8.GetBytes(ReplyJSON)
+                            vContext.Response.StatusCode = StatusCode
+                            vContext.Response.KeepAlive = False
+                            vContext.Response.ContentType = "application/json"
+                            vContext.Response.ContentLength64 = vReply.Length
+                            vContext.Response.OutputStream.Write(vReply, 0, vReply.Length)
+                            vContext.Response.Close()
+                            Return vReceived
                         End Function)
     End Function
 
     Private Shared Function Received(ByVal Served As Task(Of ReceivedRequest)) As ReceivedRequest
         Assert.True(Served.Wait(20000), "the local API got no request")
+        Served.Result.Listener.Close()
         Return Served.Result
     End Function
 #End Region
