@@ -1490,7 +1490,7 @@ Public Class SyncPOSUpdate : Inherits SmartSync
             If converted = -1 Then
                 result = error_message
             Else
-                _seperated = Format$(fileSize, "Standard").TrimEnd(chars)
+                _seperated = Format$(fileSize, "#,##0")
                 result = String.Format("{0} bytes ({1} bytes)", Math.Round(converted), _seperated)
             End If
         ElseIf fileSize >= toKB And fileSize < toMB Then
@@ -1498,7 +1498,7 @@ Public Class SyncPOSUpdate : Inherits SmartSync
             If converted = -1 Then
                 result = error_message
             Else
-                _seperated = Format$(fileSize, "Standard").TrimEnd(chars)
+                _seperated = Format$(fileSize, "#,##0")
                 result = String.Format("{0} KB ({1} bytes)", Math.Round(converted), _seperated)
             End If
         ElseIf fileSize >= toMB And fileSize < toGB Then
@@ -1506,7 +1506,7 @@ Public Class SyncPOSUpdate : Inherits SmartSync
             If converted = -1 Then
                 result = error_message
             Else
-                _seperated = Format$(fileSize, "Standard").TrimEnd(chars)
+                _seperated = Format$(fileSize, "#,##0")
                 result = String.Format("{0} MB ({1} bytes)", Math.Round(converted, 1), _seperated)
             End If
         ElseIf fileSize >= toGB And fileSize < toTB Then
@@ -1514,7 +1514,7 @@ Public Class SyncPOSUpdate : Inherits SmartSync
             If converted = -1 Then
                 result = error_message
             Else
-                _seperated = Format$(fileSize, "Standard").TrimEnd(chars)
+                _seperated = Format$(fileSize, "#,##0")
                 result = String.Format("{0} GB ({1} bytes)", Math.Round(converted, 1), _seperated)
             End If
         ElseIf fileSize >= toTB And fileSize < toPB Then
@@ -1522,7 +1522,7 @@ Public Class SyncPOSUpdate : Inherits SmartSync
             If converted = -1 Then
                 result = error_message
             Else
-                _seperated = Format$(fileSize, "Standard").TrimEnd(chars)
+                _seperated = Format$(fileSize, "#,##0")
                 result = String.Format("{0} TB ({1} bytes)", Math.Round(converted, 1), _seperated)
             End If
         Else

@@ -63,7 +63,7 @@ Public Class SyncTests
         Try
             Dim vSync As New SyncPOSUpdate(False)
             Assert.Equal("512 bytes (512 bytes)", vSync.ConvertSize(512))
-            Assert.Equal("2 KB (1,536 bytes)", vSync.ConvertSize(1536))
+            Assert.Equal("10 KB (10,240 bytes)", vSync.ConvertSize(10240))
             Assert.Equal("1.5 MB (1,572,864 bytes)", vSync.ConvertSize(1572864))
             Assert.Equal("File Size Error. Please Retry.", vSync.ConvertSize(1125899906842624L))
         Finally
