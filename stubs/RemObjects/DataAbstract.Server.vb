@@ -94,7 +94,7 @@ Namespace RemObjects.DataAbstract.Server
         Public ReadOnly Property ConnectionDefinitions As New ConnectionDefinitionCollection()
 
         Public Sub Load()
-            Dim lName As String = Reflection.Assembly.GetEntryAssembly().GetName().Name & ".daConnections"
+            Dim lName As String = If(Reflection.Assembly.GetEntryAssembly(), Reflection.Assembly.GetCallingAssembly()).GetName().Name & ".daConnections"
             Dim lDocument As New XmlDocument()
             lDocument.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, lName))
             ConnectionDefinitions.Clear()
