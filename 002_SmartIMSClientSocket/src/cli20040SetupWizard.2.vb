@@ -10,6 +10,8 @@ Partial Public Class cli20040SetupWizard
     Public Sub New()
         ' This call is required by the designer.
         InitializeComponent()
+        bsMaster.DataMember = "ConnectionMaster"
+        bsDetail.DataMember = "ConnectionDetail"
 
         servers = SqlDataSourceEnumerator.Instance
         tableServers = New DataTable

@@ -33,6 +33,8 @@ Public Class cli20050ServerSocketConnection
     End Sub
 
     Private Sub cli20050ServerSocketConnection_Load(sender As Object, e As EventArgs) Handles Me.Load
+        bsMaster.DataMember = "ConnectionMaster"
+        bsDetail.DataMember = "ConnectionDetail"
         LoadData()
         AddHandler btnConnString.ButtonClick, AddressOf OnRepositoryItemButtonEdit_ButtonClick
     End Sub

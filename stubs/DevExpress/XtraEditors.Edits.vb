@@ -167,7 +167,8 @@ Namespace DevExpress.XtraEditors
                 Return Value
             End Get
             Set(value As Object)
-                Me.Value = If(value Is Nothing OrElse IsDBNull(value) OrElse Convert.ToString(value) = "", 0D, Convert.ToDecimal(value))
+                Dim d As Decimal
+                Me.Value = If(Decimal.TryParse(Convert.ToString(value), d), d, 0D)
             End Set
         End Property
 
@@ -385,7 +386,8 @@ Namespace DevExpress.XtraEditors
                 Return Value
             End Get
             Set(value As Object)
-                If value IsNot Nothing AndAlso Not IsDBNull(value) Then Me.Value = Convert.ToDateTime(value)
+                Dim d As Date
+                If TypeOf value Is Date OrElse Date.TryParse(Convert.ToString(value), d) Then Me.Value = If(TypeOf value Is Date, CDate(value), d)
             End Set
         End Property
 
