@@ -99,7 +99,7 @@ Public Class SmartSQLClient
     ''' and the result is ignored.
     ''' </summary>
     Private Sub New(ByVal strConnectionString As String)
-        Me.FSmartSQLClientConnectionString = strConnectionString
+        Me.FSmartSQLClientConnectionString = strConnectionString.Replace("Asynchronous Processing = True", "MultipleActiveResultSets = True")
         Me.FSmartSQLClientConnection = New SqlConnection(Me.SmartSQLClientConnectionString)
         Me.TestConnection()
     End Sub

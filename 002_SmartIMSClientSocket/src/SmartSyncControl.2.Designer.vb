@@ -31,7 +31,7 @@ Partial Class SmartSyncControl
         Me.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Default
         Me.Appearance.TextOptions.WordWrap = DevExpress.Utils.WordWrap.Default
         resources.ApplyResources(Me, "$this")
-        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.LookAndFeel.Style = DevExpress.LookAndFeel.LookAndFeelStyle.Skin
         Me.Name = "SmartSyncControl"
         Me.ResumeLayout(False)

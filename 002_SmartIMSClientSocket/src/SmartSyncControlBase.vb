@@ -68,6 +68,11 @@ Public Class SmartSyncControlBase
         End If
     End Sub
     Public Event ProcessFinalizedEvent As EventHandler
+
+    Public Overrides Sub DoProcessFinalized()
+        MyBase.DoProcessFinalized()
+        RaiseEvent ProcessFinalizedEvent(Me, EventArgs.Empty)
+    End Sub
     ''' <summary>
     ''' Runs on a thread-pool thread via Task.Run. All UI changes go through the InvokeIfRequired
     ''' helpers.

@@ -77,6 +77,15 @@ Public Class SmartSyncControlBaseMemberOnly
 
     Public Event ProcessFinalizedEvent As EventHandler
 
+
+    Public Overrides Sub DoProcessFinalized()
+
+        MyBase.DoProcessFinalized()
+
+        RaiseEvent ProcessFinalizedEvent(Me, EventArgs.Empty)
+
+    End Sub
+
     Protected Overrides Sub DoSyncTask()
         Try
             ' Auto-run off and a timer trigger: ProcessNextRunTime is pinned to Now, so the

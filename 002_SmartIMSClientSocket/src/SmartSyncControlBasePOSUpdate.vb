@@ -80,6 +80,15 @@ Public Class SmartSyncControlBasePOSUpdate
 
     Public Event ProcessFinalizedEvent As EventHandler
 
+
+    Public Overrides Sub DoProcessFinalized()
+
+        MyBase.DoProcessFinalized()
+
+        RaiseEvent ProcessFinalizedEvent(Me, EventArgs.Empty)
+
+    End Sub
+
     ''' <summary>
     ''' Runs when auto-run is on, or when the trigger is anything other than Auto. Even a manual
     ''' trigger only proceeds once ProcessNextRunTime has passed.

@@ -124,6 +124,11 @@ Public Class SmartSyncControlBaseUploadOnly
     ''' </summary>
     Private Shared syncSemaphore As SemaphoreSlim = New SemaphoreSlim(1, 1)
     Public Event ProcessFinalizedEvent As EventHandler
+
+    Public Overrides Sub DoProcessFinalized()
+        MyBase.DoProcessFinalized()
+        RaiseEvent ProcessFinalizedEvent(Me, EventArgs.Empty)
+    End Sub
     Protected Overrides Sub DoSyncTask()
         Try
 

@@ -101,6 +101,15 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
 
   Public Event ProcessFinalizedEvent As EventHandler
 
+
+  Public Overrides Sub DoProcessFinalized()
+
+      MyBase.DoProcessFinalized()
+
+      RaiseEvent ProcessFinalizedEvent(Me, EventArgs.Empty)
+
+  End Sub
+
   ''' <summary>
   ''' Runs when auto-run is on, or when a manual trigger set a non-Auto ProcessTriggerMethod. Even
   ''' then, it only runs once ProcessNextRunTime has been reached. ProcessNextRunTime is pushed

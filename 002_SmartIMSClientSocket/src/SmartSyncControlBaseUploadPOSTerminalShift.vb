@@ -97,6 +97,15 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
     End Sub
 
     Public Event ProcessFinalizedEvent As EventHandler
+
+
+    Public Overrides Sub DoProcessFinalized()
+
+        MyBase.DoProcessFinalized()
+
+        RaiseEvent ProcessFinalizedEvent(Me, EventArgs.Empty)
+
+    End Sub
     ''' <summary>
     ''' Runs when auto-run is on, or when the trigger is not Auto, which means a manual trigger runs
     ''' even with auto-run off. A run happens only once Now reaches ProcessNextRunTime, and it needs

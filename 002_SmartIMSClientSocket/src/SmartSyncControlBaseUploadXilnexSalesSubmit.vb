@@ -85,6 +85,11 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
         End If
     End Sub
     Public Event ProcessFinalizedEvent As EventHandler
+
+    Public Overrides Sub DoProcessFinalized()
+        MyBase.DoProcessFinalized()
+        RaiseEvent ProcessFinalizedEvent(Me, EventArgs.Empty)
+    End Sub
     Protected Overrides Sub DoSyncTask()
         Try
             ' Auto-run being off blocks only timer-driven runs. Any other trigger method still

@@ -32,9 +32,13 @@ Public Class cli20050ServerSocketConnection
 
     End Sub
 
-    Private Sub cli20050ServerSocketConnection_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Public Sub New()
+        InitializeComponent()
         bsMaster.DataMember = "ConnectionMaster"
         bsDetail.DataMember = "ConnectionDetail"
+    End Sub
+
+    Private Sub cli20050ServerSocketConnection_Load(sender As Object, e As EventArgs) Handles Me.Load
         LoadData()
         AddHandler btnConnString.ButtonClick, AddressOf OnRepositoryItemButtonEdit_ButtonClick
     End Sub

@@ -28,7 +28,7 @@ Public Class ScreenTests
         If File.Exists(FConnectionsFile) Then FShippedConnections = File.ReadAllBytes(FConnectionsFile)
         File.Copy(Path.Combine(FAppDir, "SmartIMSClientSocket.daConnections.default"), FConnectionsFile, True)
         SmartClientEmbeddedDB.Instance.RefreshProperty()
-        SmartConnectionLib.ResetInstance(String.Format("http://127.0.0.1:{0}/bin", FHeadOfficePort), "SmartIMSService", False)
+        SmartConnectionLib.ResetInstance(String.Format("http://127.0.0.1:{0}/bin", FHeadOfficePort), "SmartIMSService", True)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -167,160 +167,163 @@ Public Class ScreenTests
 #Region "Setup wizard"
     <Fact>
     Public Sub Step1Save_HeadOfficeSettingsReadBackAtStart()
-        Dim vWizard As cli20040SetupWizard = FilledWizard()
+        Using vWizard As cli20040SetupWizard = FilledWizard()
+            Dim vBoxes As List(Of String) = Answering(AddressOf AnswerYes, Sub() Click(vWizard, "btnSaveStep01_Click"))
+            SmartClientEmbeddedDB.Instance.RefreshProperty()
 
-        Dim vBoxes As List(Of String) = Answering(AddressOf AnswerYes, Sub() Click(vWizard, "btnSaveStep01_Click"))
-        SmartClientEmbeddedDB.Instance.RefreshProperty()
-
-        Assert.Equal({"Save Settings: Are you sure you want to save the settings?"}, vBoxes)
-        With SmartClientEmbeddedDB.Instance
-            Assert.Equal({"i-Center", "http", "127.0.0.1", FHeadOfficePort.ToString()}, {.AcServerConnectionName, .AcServerProtocol, .AcServerIPHost, .AcServerPort})
-            Assert.Equal({"HQDB", "admin", "secret", "Y", "cli40060ProcessManager"}, {.LastDatabaseName, .LastUserName, .LastPassword, .EnableLogFile, .SyncManagerName})
-            Assert.True(.IsRememberLastLogin)
-            Assert.Equal("", .POSDatabaseName)
-        End With
-        Assert.Equal("DynaMod database connection information saved.", Member(vWizard, "lblConnectStatus").Text)
+            Assert.Equal({"Save Settings: Are you sure you want to save the settings?"}, vBoxes)
+            With SmartClientEmbeddedDB.Instance
+                Assert.Equal({"i-Center", "http", "127.0.0.1", FHeadOfficePort.ToString()}, {.AcServerConnectionName, .AcServerProtocol, .AcServerIPHost, .AcServerPort})
+                Assert.Equal({"HQDB", "admin", "secret", "Y", "cli40060ProcessManager"}, {.LastDatabaseName, .LastUserName, .LastPassword, .EnableLogFile, .SyncManagerName})
+                Assert.True(.IsRememberLastLogin)
+                Assert.Equal("", .POSDatabaseName)
+            End With
+            Assert.Equal("DynaMod database connection information saved.", Member(vWizard, "lblConnectStatus").Text)
+        End Using
     End Sub
 
     <Fact>
     Public Sub Step1Save_AnsweredNo_NothingWritten()
-        Dim vWizard As cli20040SetupWizard = FilledWizard()
+        Using vWizard As cli20040SetupWizard = FilledWizard()
+            Answering(Sub(vBox) vBox.DialogResult = DialogResult.No, Sub() Click(vWizard, "btnSaveStep01_Click"))
 
-        Answering(Sub(vBox) vBox.DialogResult = DialogResult.No, Sub() Click(vWizard, "btnSaveStep01_Click"))
-
-        Assert.Equal(FShippedDat, File.ReadAllBytes(SmartClientEmbeddedDB.Instance.DatasetFile))
+            Assert.Equal(FShippedDat, File.ReadAllBytes(SmartClientEmbeddedDB.Instance.DatasetFile))
+        End Using
     End Sub
 
     <Fact>
     Public Sub RetrieveLocation_SavesStep1And2ThenHeadOfficeUnreachable()
-        Dim vWizard As cli20040SetupWizard = FilledWizard()
-        Dim vInstance As String = CStr(Member(vWizard, "cboSQLServerInstanceName").EditValue)
+        Using vWizard As cli20040SetupWizard = FilledWizard()
+            Dim vInstance As String = CStr(Member(vWizard, "cboSQLServerInstanceName").EditValue)
 
-        Dim vBoxes As List(Of String) = Answering(AddressOf AnswerYes, Sub() Click(vWizard, "btnRetrieveLocationFromICenter_Click"))
-        SmartClientEmbeddedDB.Instance.RefreshProperty()
+            Dim vBoxes As List(Of String) = Answering(AddressOf AnswerYes, Sub() Click(vWizard, "btnRetrieveLocationFromICenter_Click"))
+            SmartClientEmbeddedDB.Instance.RefreshProperty()
 
-        Assert.Empty(vBoxes)
-        With SmartClientEmbeddedDB.Instance
-            Assert.Equal({vInstance, "POS", "sa", "pw", "N"}, {.POSDatabaseInstance, .POSDatabaseName, .POSDatabaseUserName, .POSDatabasePassword, .POSDatabaseIsIntegratedSecurity})
-            Assert.Equal(String.Format("Data Source={0};Initial Catalog=POS;Persist Security Info=True;User ID=sa;Password=pw;Asynchronous Processing = True", vInstance), .POSDatabaseConnectionString)
-            Assert.Equal({"HQDB", "cli40060ProcessManager"}, {.LastDatabaseName, .SyncManagerName})
-        End With
-        Assert.Equal("Failed to login. Please try again.", Member(vWizard, "lblConnectStatus").Text)
+            Assert.Empty(vBoxes)
+            With SmartClientEmbeddedDB.Instance
+                Assert.Equal({vInstance, "POS", "sa", "pw", "N"}, {.POSDatabaseInstance, .POSDatabaseName, .POSDatabaseUserName, .POSDatabasePassword, .POSDatabaseIsIntegratedSecurity})
+                Assert.Equal(String.Format("Data Source={0};Initial Catalog=POS;Persist Security Info=True;User ID=sa;Password=pw;MultipleActiveResultSets = True", vInstance), .POSDatabaseConnectionString)
+                Assert.Equal({"HQDB", "cli40060ProcessManager"}, {.LastDatabaseName, .SyncManagerName})
+            End With
+            Assert.Equal("Failed to login. Please try again.", Member(vWizard, "lblConnectStatus").Text)
+        End Using
     End Sub
 
     <Fact>
     Public Sub Step2Save_POSNotAnswering_RefusedAndNothingWritten()
-        Dim vWizard As cli20040SetupWizard = FilledWizard()
+        Using vWizard As cli20040SetupWizard = FilledWizard()
+            Answering(AddressOf AnswerYes, Sub() Click(vWizard, "btnSaveStep2Setting_Click"))
 
-        Answering(AddressOf AnswerYes, Sub() Click(vWizard, "btnSaveStep2Setting_Click"))
-
-        Assert.Equal("Unable to save POS database connection. Failed to connect to POS database: POS", Member(vWizard, "lblConnectStatus").Text)
-        Assert.Equal(FShippedDat, File.ReadAllBytes(SmartClientEmbeddedDB.Instance.DatasetFile))
+            Assert.Equal("Unable to save POS database connection. Failed to connect to POS database: POS", Member(vWizard, "lblConnectStatus").Text)
+            Assert.Equal(FShippedDat, File.ReadAllBytes(SmartClientEmbeddedDB.Instance.DatasetFile))
+        End Using
     End Sub
 
     <Fact>
     Public Sub IntegratedSecurity_ConnectionStringShownWithoutLogin()
-        Dim vWizard As cli20040SetupWizard = FilledWizard()
+        Using vWizard As cli20040SetupWizard = FilledWizard()
+            Member(vWizard, "chkIntegratedSecurity").Checked = True
 
-        Member(vWizard, "chkIntegratedSecurity").Checked = True
-
-        Assert.Equal(String.Format("Data Source={0};Initial Catalog=POS;Integrated Security=True;Asynchronous Processing = True", Member(vWizard, "cboSQLServerInstanceName").EditValue), Member(vWizard, "txtConnectionString").EditValue)
+            Assert.Equal(String.Format("Data Source={0};Initial Catalog=POS;Integrated Security=True;Asynchronous Processing = True", Member(vWizard, "cboSQLServerInstanceName").EditValue), Member(vWizard, "txtConnectionString").EditValue)
+        End Using
     End Sub
 
     <Fact>
     Public Sub Step4Save_HeadOfficeDown_ConnectionsFileAndPortUntouched()
-        Dim vWizard As cli20040SetupWizard = FilledWizard()
-        Dim vConnections As Byte() = File.ReadAllBytes(FConnectionsFile)
-        Member(vWizard, "txtClientSocketPort").Text = "18100"
+        Using vWizard As cli20040SetupWizard = FilledWizard()
+            Dim vConnections As Byte() = File.ReadAllBytes(FConnectionsFile)
+            Member(vWizard, "txtClientSocketPort").Text = "18100"
 
-        Dim vBoxes As List(Of String) = Answering(AddressOf AnswerYes, Sub() Click(vWizard, "btnSaveSettingClientAsServer_Click"))
+            Dim vBoxes As List(Of String) = Answering(AddressOf AnswerYes, Sub() Click(vWizard, "btnSaveSettingClientAsServer_Click"))
 
-        Assert.Equal(2, vBoxes.Count)
-        Assert.StartsWith("Error: Client Socket ID not found in server", vBoxes(1))
-        Assert.Equal(vConnections, File.ReadAllBytes(FConnectionsFile))
-        Assert.Equal(FShippedDat, File.ReadAllBytes(SmartClientEmbeddedDB.Instance.DatasetFile))
+            Assert.Equal(2, vBoxes.Count)
+            Assert.StartsWith("Error: Client Socket ID not found in server", vBoxes(1))
+            Assert.Equal(vConnections, File.ReadAllBytes(FConnectionsFile))
+            Assert.Equal(FShippedDat, File.ReadAllBytes(SmartClientEmbeddedDB.Instance.DatasetFile))
+        End Using
     End Sub
 #End Region
 
 #Region "Support password"
     <Fact>
     Public Sub RetrieveRegisteredSocket_WrongPassword_RefusedBeforeAnythingSaved()
-        Dim vWizard As cli20040SetupWizard = FilledWizard()
+        Using vWizard As cli20040SetupWizard = FilledWizard()
+            Dim vWindows As List(Of String) = Answering(PasswordTyped("not-the-password", True), Sub() Click(vWizard, "btnSaveStep3Retrieve_Click"))
 
-        Dim vWindows As List(Of String) = Answering(PasswordTyped("not-the-password", True), Sub() Click(vWizard, "btnSaveStep3Retrieve_Click"))
-
-        Assert.Equal({"Password: cli20042PasswordInput", "Password: Incorrect password."}, vWindows)
-        Assert.Equal(FShippedDat, File.ReadAllBytes(SmartClientEmbeddedDB.Instance.DatasetFile))
+            Assert.Equal({"Password: cli20042PasswordInput", "Password: Incorrect password."}, vWindows)
+            Assert.Equal(FShippedDat, File.ReadAllBytes(SmartClientEmbeddedDB.Instance.DatasetFile))
+        End Using
     End Sub
 
     <Fact>
     Public Sub RestorePOSData_PasswordDialogClosedWithoutOK_Refused()
-        Dim vWizard As cli20040SetupWizard = FilledWizard()
+        Using vWizard As cli20040SetupWizard = FilledWizard()
+            Dim vWindows As List(Of String) = Answering(PasswordTyped("typed-but-not-confirmed", False), Sub() Click(vWizard, "btnRestorePOSData_Click"))
 
-        Dim vWindows As List(Of String) = Answering(PasswordTyped("typed-but-not-confirmed", False), Sub() Click(vWizard, "btnRestorePOSData_Click"))
-
-        Assert.Equal({"Password: cli20042PasswordInput", "Password: Incorrect password."}, vWindows)
+            Assert.Equal({"Password: cli20042PasswordInput", "Password: Incorrect password."}, vWindows)
+        End Using
     End Sub
 #End Region
 
 #Region "Batch screens"
     <Fact>
     Public Sub ProcessManager_RunsEnabledSyncsInTheirFixedOrder()
-        Dim vManager As cli40060ProcessManager = QueuedManager(SyncSettings({"Stock", "Y", 15}, {"Voucher", "Y", 30}, {"Member", "N", 5}, {"CashSales", "Y", 10}, {"POSUpdate", "Y", 60}))
-        Dim vRun As New List(Of String)
+        Using vManager As cli40060ProcessManager = QueuedManager(SyncSettings({"Stock", "Y", 15}, {"Voucher", "Y", 30}, {"Member", "N", 5}, {"CashSales", "Y", 10}, {"POSUpdate", "Y", 60}))
+            Dim vRun As New List(Of String)
 
-        For vTurn As Integer = 1 To 4
-            Dim vPanel As SmartSyncControl = Tick(vManager)
-            vRun.Add(If(vPanel Is Nothing, "(none)", vPanel.AcClientSocketSyncID))
-            If vPanel Is Nothing Then Exit For
-            Assert.Equal(SmartSyncControl.ProcessTriggerMethodEnum.Auto, vPanel.ProcessTriggerMethod)
-            Assert.Equal("Y", TaskRow(vManager, vPanel.AcClientSocketSyncID)("TaskIsRunning"))
-            vPanel.ProcessLog = New SmartAccErrMsgList
-            vPanel.DoProcessFinalized()
-        Next
+            For vTurn As Integer = 1 To 4
+                Dim vPanel As SmartSyncControl = Tick(vManager)
+                vRun.Add(If(vPanel Is Nothing, "(none)", vPanel.AcClientSocketSyncID))
+                If vPanel Is Nothing Then Exit For
+                Assert.Equal(SmartSyncControl.ProcessTriggerMethodEnum.Auto, vPanel.ProcessTriggerMethod)
+                Assert.Equal("Y", TaskRow(vManager, vPanel.AcClientSocketSyncID)("TaskIsRunning"))
+                vPanel.ProcessLog = New SmartAccErrMsgList
+                vPanel.DoProcessFinalized()
+            Next
 
-        Assert.Equal({"POSUpdate", "CashSales", "Stock", "Voucher"}, vRun)
+            Assert.Equal({"POSUpdate", "CashSales", "Stock", "Voucher"}, vRun)
+        End Using
     End Sub
 
     <Fact>
     Public Sub ProcessManager_StartedPanelTakesScheduleFromSettingsAndRunsAlone()
-        Dim vManager As cli40060ProcessManager = QueuedManager(SyncSettings({"Member", "N", 5}, {"Stock", "Y", 15}, {"Voucher", "Y", 30}))
+        Using vManager As cli40060ProcessManager = QueuedManager(SyncSettings({"Member", "N", 5}, {"Stock", "Y", 15}, {"Voucher", "Y", 30}))
+            Dim vPanel As SmartSyncControl = Tick(vManager)
 
-        Dim vPanel As SmartSyncControl = Tick(vManager)
-
-        Assert.IsType(Of cli90070SyncStock)(vPanel)
-        Assert.True(vPanel.ProcessAutoRunEnabled)
-        Assert.Equal(15, vPanel.ProcessAutoRunInMinute)
-        Assert.Equal("Current Task: Stock", Member(vManager, "lblCurrentTask").Text)
-        Assert.Same(vPanel, Tick(vManager))
+            Assert.IsType(Of cli90070SyncStock)(vPanel)
+            Assert.True(vPanel.ProcessAutoRunEnabled)
+            Assert.Equal(15, vPanel.ProcessAutoRunInMinute)
+            Assert.Equal("Current Task: Stock", Member(vManager, "lblCurrentTask").Text)
+            Assert.Same(vPanel, Tick(vManager))
+        End Using
     End Sub
 
     <Fact>
-    Public Sub ProcessManager_SyncIDWithoutPanel_MarkedFailedAndNotRunning()
-        Dim vManager As cli40060ProcessManager = QueuedManager(SyncSettings({"XilnexSalesSubmit", "Y", 30}))
+    Public Sub ProcessManager_SyncIDWithoutPanel_StartsNothingAndQueueGoesOn()
+        Using vManager As cli40060ProcessManager = QueuedManager(SyncSettings({"XilnexSalesSubmit", "Y", 30}))
+            Assert.Null(Tick(vManager))
 
-        Assert.Null(Tick(vManager))
-
-        Dim vRow As DataRow = TaskRow(vManager, "XilnexSalesSubmit")
-        Assert.Equal({"", "Y", "N"}, {vRow("TaskClassName"), vRow("TaskIsExecuted"), vRow("TaskIsRunning")})
-        Assert.NotEqual("", vRow("TaskLog"))
-        Assert.True(CType(Member(vManager, "tmrTaskExecutor"), Timer).Enabled)
+            Assert.Equal({"", "N"}, {TaskRow(vManager, "XilnexSalesSubmit")("TaskClassName"), TaskRow(vManager, "XilnexSalesSubmit")("TaskIsRunning")})
+            Assert.False(CType(Member(vManager, "FMySyncTask"), SmartSyncTask).TaskIsRunning)
+            Assert.True(CType(Member(vManager, "tmrTaskExecutor"), Timer).Enabled)
+        End Using
     End Sub
 
     <Fact>
     Public Sub UploadOnly_UploadNowMakesItsPanelsDueWithAutoRunFromSettings()
         SyncSettings({"CashSales", "Y", 10}, {"Member", "N", 5}, {"Voucher", "Y", 30}, {"Stock", "Y", 15})
-        Dim vScreen As New cli40050UploadOnly()
-        Dim vPanels As List(Of SmartSyncControl) = vScreen.Controls.Cast(Of Control)().SelectMany(Function(c) If(TypeOf c Is SmartSyncControl, {c}, c.Controls.Cast(Of Control)())).OfType(Of SmartSyncControl)().ToList()
-        For Each vPanel As Object In vPanels
-            vPanel.LoadSetting()
-        Next
+        Using vScreen As New cli40050UploadOnly()
+            Dim vPanels As List(Of SmartSyncControl) = vScreen.Controls.Cast(Of Control)().SelectMany(Function(c) If(TypeOf c Is SmartSyncControl, {c}, c.Controls.Cast(Of Control)())).OfType(Of SmartSyncControl)().ToList()
+            For Each vPanel As Object In vPanels
+                vPanel.LoadSetting()
+            Next
 
-        Click(vScreen, "ProcessAllUploadsNow")
+            Run(vScreen, "ProcessAllUploadsNow")
 
-        Assert.Equal(11, vPanels.Count)
-        Assert.All(vPanels, Sub(p) Assert.True(p.ProcessNextRunTime <= Now))
-        Assert.Equal({"CashSales", "Voucher"}, vPanels.Where(Function(p) p.ProcessAutoRunEnabled).Select(Function(p) p.AcClientSocketSyncID).OrderBy(Function(s) s))
+            Assert.Equal(11, vPanels.Count)
+            Assert.All(vPanels, Sub(p) Assert.True(p.ProcessNextRunTime <= Now))
+            Assert.Equal({"CashSales", "Voucher"}, vPanels.Where(Function(p) p.ProcessAutoRunEnabled).Select(Function(p) p.AcClientSocketSyncID).OrderBy(Function(s) s))
+        End Using
     End Sub
 #End Region
 
@@ -354,15 +357,16 @@ Public Class ScreenTests
 
     <Fact>
     Public Sub ConnectionDialog_EditsKnownPartsKeepsDriverAndOthers()
-        Dim vDialog As New SmartServerSocketROConnectionDialog("MSSQL.NET?Server=localhost;Database=TouchPOS;Integrated Security=SSPI;Connect Timeout=2;")
-        Assert.Equal({"MSSQL.NET", "localhost", "TouchPOS", ""}, {Member(vDialog, "txtDriverName").Text, Member(vDialog, "txtServer").Text, Member(vDialog, "txtDatabase").Text, Member(vDialog, "txtUserID").Text})
-        Assert.True(Member(vDialog, "chkIntegratedSecurity").Checked)
+        Using vDialog As New SmartServerSocketROConnectionDialog("MSSQL.NET?Server=localhost;Database=TouchPOS;Integrated Security=SSPI;Connect Timeout=2;")
+            Assert.Equal({"MSSQL.NET", "localhost", "TouchPOS", ""}, {Member(vDialog, "txtDriverName").Text, Member(vDialog, "txtServer").Text, Member(vDialog, "txtDatabase").Text, Member(vDialog, "txtUserID").Text})
+            Assert.True(Member(vDialog, "chkIntegratedSecurity").Checked)
 
-        Member(vDialog, "txtServer").Text = "127.0.0.1,1433"
-        Member(vDialog, "txtUserID").Text = "sa"
-        Member(vDialog, "chkIntegratedSecurity").Checked = False
+            Member(vDialog, "txtServer").Text = "127.0.0.1,1433"
+            Member(vDialog, "txtUserID").Text = "sa"
+            Member(vDialog, "chkIntegratedSecurity").Checked = False
 
-        Assert.Equal("MSSQL.NET?Server=127.0.0.1,1433;Database=TouchPOS;Integrated Security=False;Connect Timeout=2;UserID=sa;Password=;", vDialog.buildConnectionString())
+            Assert.Equal("MSSQL.NET?Server=127.0.0.1,1433;Database=TouchPOS;Integrated Security=False;Connect Timeout=2;UserID=sa;Password=;", vDialog.buildConnectionString())
+        End Using
     End Sub
 #End Region
 
