@@ -454,6 +454,15 @@ Namespace DevExpress.XtraEditors
             RaiseEvent EditValueChanged(Me, EventArgs.Empty)
         End Sub
 
+        ' Click is raised while Checked still holds the state from before the click, then the box toggles.
+        Protected Overrides Sub OnClick(ByVal e As EventArgs)
+            Dim vToggle As Boolean = AutoCheck
+            AutoCheck = False
+            MyBase.OnClick(e)
+            AutoCheck = vToggle
+            If vToggle Then Checked = Not Checked
+        End Sub
+
         Private Sub ApplyProperties()
             FProperties.Appearance.ApplyTo(Me)
             Text = FProperties.Caption
