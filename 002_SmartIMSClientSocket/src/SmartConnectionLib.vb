@@ -213,8 +213,7 @@ Public Class SmartConnectionLib
 
     ''' <summary>
     ''' With IsNew True a new instance is always built with the given values. Otherwise an existing
-    ''' instance only gets a new channel target: its ServerURL and ServiceName properties keep their
-    ''' earlier values.
+    ''' instance gets the new channel target, ServerURL and ServiceName.
     ''' </summary>
     Public Shared Function ResetInstance(ByVal sTargetURL As String, ByVal sServiceName As String, Optional IsNew As Boolean = False) As SmartConnectionLib
         If IsNew = True AndAlso Not FInstance Is Nothing Then
@@ -227,6 +226,8 @@ Public Class SmartConnectionLib
             With FSmartClientChannel
                 .TargetUrl = sTargetURL
             End With
+            FInstance.ServerURL = sTargetURL
+            FInstance.ServiceName = sServiceName
         End If
         Return FInstance
     End Function

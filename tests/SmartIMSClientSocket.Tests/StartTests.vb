@@ -92,13 +92,17 @@ Public Class StartTests
         vHeadOffice.Open()
         Try
             SaveSetup(vHeadOffice.Port, 1433, "N")
+            SmartConnectionLib.ResetInstance(String.Format("http://127.0.0.1:{0}/bin", FreePort()), "SmartIMSService", True)
             With SmartClientEmbeddedDB.Instance
-                SmartConnectionLib.ResetInstance(String.Format("{2}://{0}:{1}/bin", .AcServerIPHost, .AcServerPort, .AcServerProtocol), "SmartIMSService", True)
+                SmartConnectionLib.ResetInstance(String.Format("{2}://{0}:{1}/bin", .AcServerIPHost, .AcServerPort, .AcServerProtocol), "SmartIMSService", False)
             End With
             Dim vErrors As New SmartAccErrMsgList()
+            Dim vCommandErrors As New SmartAccErrMsgList()
 
             Assert.Equal(0, SmartConnectionLib.Instance.DBExecuteSQL("UPDATE SysSetting SET DownCounter = DownCounter", vErrors))
             Assert.Contains("DBExecuteSQL Exception with message: Unknown service ""SmartIMSService""", vErrors.Text)
+            Call New SmartCommand("UPDATE SysSetting SET DownCounter = DownCounter").ExecuteNonQueryCommand(vCommandErrors)
+            Assert.Contains("Unknown service", vCommandErrors.Text)
         Finally
             vComponents.Dispose()
         End Try
