@@ -148,7 +148,7 @@ Partial Class cli40040DownloadUpload
         ' 
         ' myCli90430SyncXilnexSetting
         ' 
-        myCli90430SyncXilnexSetting.AcClientSocketSyncID = "POSSetting"
+        myCli90430SyncXilnexSetting.AcClientSocketSyncID = "XilnexSetting"
         myCli90430SyncXilnexSetting.EnabledSyncThreadToken = True
         myCli90430SyncXilnexSetting.Location = New Point(754, 1315)
         myCli90430SyncXilnexSetting.Name = "myCli90430SyncXilnexSetting"
