@@ -11,7 +11,6 @@ Partial Public Class cli20040SetupWizard
         ' This call is required by the designer.
         InitializeComponent()
         bsMaster.DataMember = "ConnectionMaster"
-        bsDetail.DataMember = "ConnectionDetail"
 
         servers = SqlDataSourceEnumerator.Instance
         tableServers = New DataTable

@@ -35,7 +35,6 @@ Public Class cli20050ServerSocketConnection
     Public Sub New()
         InitializeComponent()
         bsMaster.DataMember = "ConnectionMaster"
-        bsDetail.DataMember = "ConnectionDetail"
     End Sub
 
     Private Sub cli20050ServerSocketConnection_Load(sender As Object, e As EventArgs) Handles Me.Load

@@ -26,9 +26,7 @@ Public Class cli20060RestoreWizard
     Public Sub New()
         ' This call is required by the designer.
         Me.InitializeComponent()
-        bsAcRestoreRuleD.DataMember = FTableAcRestoreRuleD
         bsAcRestoreProcessM.DataMember = FTableAcRestoreProcessM
-        bsAcRestoreProcessD.DataMember = FTableAcRestoreProcessD
         ' Holds one DataTable per target table, named after that table. DoAnalyseRestorableData
         ' fills it and DoRestore_Table reads from it.
         FdsRestorable = New DataSet("Restorable")

@@ -90,6 +90,7 @@ Namespace DevExpress.XtraGrid
         Private FMainView As BaseView
         Private FInitializing As Boolean
         Private FSyncingChecks As Boolean
+        Private FAddingRow As Boolean
 #End Region
 
         Public Sub New()
@@ -176,7 +177,13 @@ Namespace DevExpress.XtraGrid
         End Sub
 
         Protected Overrides Sub OnUserAddedRow(e As DataGridViewRowEventArgs)
-            MyBase.OnUserAddedRow(e)
+            If FAddingRow OrElse Not ContainsFocus Then Return
+            FAddingRow = True
+            Try
+                MyBase.OnUserAddedRow(e)
+            Finally
+                FAddingRow = False
+            End Try
             Dim view As GridView = TryCast(FMainView, GridView)
             If view IsNot Nothing Then view.RaiseInitNewRow(e.Row.Index)
         End Sub
