@@ -1482,7 +1482,6 @@ Public Class SyncPOSUpdate : Inherits SmartSync
         Dim result, error_message As String
         error_message = "File Size Error. Please Retry."
         result = String.Empty
-        Dim chars() As Char = New Char() {"0"c, "."c}
         Dim converted As Double
         Dim _seperated As String
         If fileSize < toKB Then
