@@ -1,7 +1,9 @@
 ' Stands in for DevExpress.XtraGrid here: GridControl is a WinForms DataGridView that shows its DataSource's
 ' rows through the columns of its main GridView (caption, width, format, check / button editors, read-only),
-' raises the view's InitNewRow when the user adds a row, an editor button's ButtonClick when a button cell is
-' clicked, and paints the view's format rules; the embedded navigator's Append/Remove allow adding/deleting rows.
+' raises an editor button's ButtonClick when a button cell is clicked, and paints the view's format rules; the
+' embedded navigator's Append/Remove allow adding/deleting rows. Entering the new row adds an item through the
+' BindingSource; the view's InitNewRow is raised when the user starts editing it, and the row is committed when
+' the user leaves it (an error asks to correct the value or drop the row), or dropped when left untouched.
 ' Where Mono's BindingSource drops a DataMember set during designer initialisation, the grid sets it again to
 ' the DataSet table that holds the view's fields.
 Imports System.ComponentModel
@@ -90,7 +92,9 @@ Namespace DevExpress.XtraGrid
         Private FMainView As BaseView
         Private FInitializing As Boolean
         Private FSyncingChecks As Boolean
-        Private FAddingRow As Boolean
+        Private FEndingRow As Boolean
+        Private FNewRow As DataGridViewRow
+        Private FNewRowInit As Boolean
 #End Region
 
         Public Sub New()
@@ -177,15 +181,63 @@ Namespace DevExpress.XtraGrid
         End Sub
 
         Protected Overrides Sub OnUserAddedRow(e As DataGridViewRowEventArgs)
-            If FAddingRow OrElse Not ContainsFocus Then Return
-            FAddingRow = True
-            Try
-                MyBase.OnUserAddedRow(e)
-            Finally
-                FAddingRow = False
-            End Try
+            Dim bs As BindingSource = TryCast(DataSource, BindingSource)
+            If FEndingRow OrElse FNewRow IsNot Nothing OrElse bs Is Nothing OrElse Not (ContainsFocus OrElse FindForm()?.ActiveControl Is Me) Then Return
+            bs.AddNew()
+            FNewRow = Rows(bs.Count - 1)
+            FNewRowInit = False
+            CurrentCell = FNewRow.Cells(CurrentCell.ColumnIndex)
+        End Sub
+
+        Private Sub InitNewRow()
+            If FNewRow Is Nothing OrElse FNewRowInit OrElse CurrentRow IsNot FNewRow Then Return
+            FNewRowInit = True
             Dim view As GridView = TryCast(FMainView, GridView)
-            If view IsNot Nothing Then view.RaiseInitNewRow(e.Row.Index)
+            If view IsNot Nothing Then view.RaiseInitNewRow(FNewRow.Index)
+        End Sub
+
+        Private Function EndRowEdit(ByVal canCancel As Boolean) As Boolean
+            Dim bs As BindingSource = TryCast(DataSource, BindingSource)
+            Dim row As DataGridViewRow = FNewRow
+            If bs Is Nothing Then Return True
+            If Not EndEdit() Then Return False
+            FEndingRow = True
+            FNewRow = Nothing
+            Try
+                If row IsNot Nothing AndAlso Not FNewRowInit Then
+                    bs.CancelEdit()
+                Else
+                    bs.EndEdit()
+                    If row IsNot Nothing Then bs.ResetBindings(False)
+                End If
+            Catch ex As Exception
+                If MessageBox.Show(ex.Message & If(canCancel, Environment.NewLine & "Do you want to correct the value?", ""), FindForm()?.Text, If(canCancel, MessageBoxButtons.YesNo, MessageBoxButtons.OK), MessageBoxIcon.Error) <> DialogResult.No Then
+                    FNewRow = row
+                    Return False
+                End If
+                bs.CancelEdit()
+            Finally
+                FEndingRow = False
+            End Try
+            Return True
+        End Function
+
+        Protected Overrides Function SetCurrentCellAddressCore(columnIndex As Integer, rowIndex As Integer, setAnchorCellAddress As Boolean, validateCurrentCell As Boolean, throughMouseClick As Boolean) As Boolean
+            If FNewRow IsNot Nothing AndAlso rowIndex <> FNewRow.Index Then
+                If rowIndex > FNewRow.Index AndAlso Not FNewRowInit Then Return False
+                If Not EndRowEdit(rowIndex < FNewRow.Index) Then Return False
+            End If
+            Return MyBase.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick)
+        End Function
+
+        Protected Overrides Sub OnValidating(e As CancelEventArgs)
+            MyBase.OnValidating(e)
+            If Not EndRowEdit(True) Then e.Cancel = True
+        End Sub
+
+        Protected Overrides Sub OnCellBeginEdit(e As DataGridViewCellCancelEventArgs)
+            InitNewRow()
+            MyBase.OnCellBeginEdit(e)
         End Sub
 
         Protected Overrides Sub OnCellContentClick(e As DataGridViewCellEventArgs)
@@ -193,7 +245,9 @@ Namespace DevExpress.XtraGrid
             If e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Return
             Dim col As GridColumn = TryCast(Columns(e.ColumnIndex).Tag, GridColumn)
             Dim ri As RepositoryItemButtonEdit = If(col Is Nothing, Nothing, TryCast(col.ColumnEdit, RepositoryItemButtonEdit))
-            If ri IsNot Nothing Then ri.RaiseButtonClick(Me, New ButtonPressedEventArgs(If(ri.Buttons.Count > 0, ri.Buttons(0), Nothing)))
+            If ri Is Nothing Then Return
+            InitNewRow()
+            ri.RaiseButtonClick(Me, New ButtonPressedEventArgs(If(ri.Buttons.Count > 0, ri.Buttons(0), Nothing)))
         End Sub
 
         Protected Overrides Sub OnCellFormatting(e As DataGridViewCellFormattingEventArgs)
