@@ -52,14 +52,6 @@ Public Class RemoteServiceTests
         File.Delete(FConnectionsFile)
     End Sub
 
-    Private Shared Function FreePort() As Integer
-        Dim vListener As New TcpListener(IPAddress.Loopback, 0)
-        vListener.Start()
-        Dim vPort As Integer = CType(vListener.LocalEndpoint, IPEndPoint).Port
-        vListener.Stop()
-        Return vPort
-    End Function
-
     Private Shared Function ErrorText(ByVal Call_ As Func(Of Object)) As String
         Dim vError As Exception = Assert.ThrowsAny(Of Exception)(Function() Call_())
         While TypeOf vError Is AggregateException

@@ -39,14 +39,6 @@ Public Class ScreenTests
     End Sub
 
 #Region "Helpers"
-    Private Shared Function FreePort() As Integer
-        Dim vListener As New TcpListener(IPAddress.Loopback, 0)
-        vListener.Start()
-        Dim vPort As Integer = CType(vListener.LocalEndpoint, IPEndPoint).Port
-        vListener.Stop()
-        Return vPort
-    End Function
-
     ''' <summary>A designer control or private field of a screen.</summary>
     Private Shared Function Member(ByVal Target As Object, ByVal Name As String) As Object
         Dim vProperty As PropertyInfo = Target.GetType().GetProperty(Name, AnyMember)

@@ -26,14 +26,6 @@ Public Class StartTests
         SmartClientEmbeddedDB.Instance.RefreshProperty()
     End Sub
 
-    Private Shared Function FreePort() As Integer
-        Dim vListener As New TcpListener(IPAddress.Loopback, 0)
-        vListener.Start()
-        Dim vPort As Integer = CType(vListener.LocalEndpoint, IPEndPoint).Port
-        vListener.Stop()
-        Return vPort
-    End Function
-
     ''' <summary>Saves the settings in the order cli20040SetupWizard's steps do, then re-reads them.</summary>
     Private Shared Sub SaveSetup(ByVal HQPort As Integer, ByVal POSPort As Integer, ByVal EnableLogFile As String)
         With SmartClientEmbeddedDB.Instance

@@ -13,14 +13,6 @@ Public Class SyncTests
 #Region "Settings"
     Private Const DatFormat As String = "<NewDataSet><AcApplication><LastAcServerConnectionName>HQ</LastAcServerConnectionName><RememberLastLogin>Y</RememberLastLogin><LastUserName>admin</LastUserName><LastPassword>pw</LastPassword><LastDatabaseName>HQDB</LastDatabaseName><AcClientSocketID>CS01</AcClientSocketID><POSDatabaseInstance /><POSDatabaseName /><POSDatabaseUserName /><POSDatabasePassword /><POSDatabaseIsIntegratedSecurity /><POSDatabaseConnectionString /><POSDatabaseDownloadAll /><POSDatabaseAutoSync /><POSDatabaseAutoSyncInMinute>0</POSDatabaseAutoSyncInMinute><AcClientSocketDescription /><TerminalID /><EnableLogFile>N</EnableLogFile>{0}</AcApplication><AcServerConnection><AcServerConnectionName>HQ</AcServerConnectionName><AcServerIPHost>127.0.0.1</AcServerIPHost><AcServerPort>{1}</AcServerPort><AcServerSequenceNo>0</AcServerSequenceNo><AcServerProtocol>http</AcServerProtocol></AcServerConnection></NewDataSet>"
 
-    Private Shared Function FreePort() As Integer
-        Dim vListener As New TcpListener(IPAddress.Loopback, 0)
-        vListener.Start()
-        Dim vPort As Integer = CType(vListener.LocalEndpoint, IPEndPoint).Port
-        vListener.Stop()
-        Return vPort
-    End Function
-
     ''' <summary>
     ''' Points SmartClientEmbeddedDB at a .dat written from DatFormat, runs Action, and restores the file name.
     ''' </summary>

@@ -17,14 +17,6 @@ Public Class XilnexTests
         Public Body As String
     End Class
 
-    Private Shared Function FreePort() As Integer
-        Dim vListener As New TcpListener(IPAddress.Loopback, 0)
-        vListener.Start()
-        Dim vPort As Integer = CType(vListener.LocalEndpoint, IPEndPoint).Port
-        vListener.Stop()
-        Return vPort
-    End Function
-
     Private Shared Function Store(ByVal Port As Integer) As SmartXilnexStore
         Return New SmartXilnexStore With {.XilnexAPIUrl = String.Format("http://127.0.0.1:{0}/logic/v2", Port), .XilnexAPIKeyAppID = "app-1", .XilnexAPIKeyToken = "token-1", .XilnexAPIKeyAuth = "auth-1", .XilnexAPIKeyIdempotencyKey = "idem-1"}
     End Function
