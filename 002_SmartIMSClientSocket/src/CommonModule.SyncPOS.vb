@@ -28,6 +28,9 @@ Partial Public Class SyncPOSDataBackup
         Dim oErrMsg As New SmartAccErrMsgList
         Dim cmd As New SmartSQLClientCommand("EXEC pfSyncBackupSysLogRMSTNGTerminalSelect ")
         Dim tbl As DataTable = cmd.ExecuteDataTable(oErrMsg)
+        If oErrMsg.Count > 0 Then
+            erscMaster.Add(oErrMsg.Text)
+        End If
         ' If an earlier step has already recorded an error in erscMaster, this whole table is
         ' skipped.
         If erscMaster.Count = 0 Then
@@ -93,14 +96,14 @@ Partial Public Class SyncPOSDataBackup
                 Dim erSC As New SmartAccErrMsgList
                 Try
                     Dim sccmd As New SmartCommand(myBuilder.ToString)
-                    ' Server errors are added straight to erscMaster, and that count decides the
-                    ' next step.
+                    Dim vErrCountBefore As Integer = erscMaster.Count
+                    ' Server errors are added straight to erscMaster, and this row's share of them
+                    ' decides the next step.
                     sccmd.ExecuteNonQueryCommand(erscMaster)
 
-                    ' The local flag is written only while erscMaster is still empty. A row is
-                    ' marked only if no error has been recorded in this run before it, so a row
-                    ' whose copy failed keeps its old flag.
-                    If erscMaster.Count = 0 Then
+                    ' The local flag is written only when this row's copy added no error to
+                    ' erscMaster, so a row whose copy failed keeps its old flag.
+                    If erscMaster.Count = vErrCountBefore Then
                         Using cmdUpdate As New SqlClient.SqlCommand With {.CommandType = CommandType.Text,
                                                                           .CommandText = "UPDATE SysLogRMSTNGTerminal SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE RecordID = @RecordID"}
                             cmdUpdate.Parameters.Add("@RecordID", SqlDbType.BigInt).Value = Convert.ToInt64(row("RecordID"))
@@ -135,6 +138,9 @@ Partial Public Class SyncPOSDataBackup
         Dim oErrMsg As New SmartAccErrMsgList
         Dim cmd As New SmartSQLClientCommand("EXEC pfSyncBackupSysLogUserLoginSelect ")
         Dim tbl As DataTable = cmd.ExecuteDataTable(oErrMsg)
+        If oErrMsg.Count > 0 Then
+            erscMaster.Add(oErrMsg.Text)
+        End If
         ' Skipped entirely when erscMaster already holds an error from an earlier step.
         If erscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -191,11 +197,11 @@ Partial Public Class SyncPOSDataBackup
                 Dim erSC As New SmartAccErrMsgList
                 Try
                     Dim sccmd As New SmartCommand(myBuilder.ToString)
+                    Dim vErrCountBefore As Integer = erscMaster.Count
                     sccmd.ExecuteNonQueryCommand(erscMaster)
 
-                    ' The row is flagged only if no error has reached erscMaster so far in this
-                    ' run.
-                    If erscMaster.Count = 0 Then
+                    ' The row is flagged only if its own copy added no error to erscMaster.
+                    If erscMaster.Count = vErrCountBefore Then
                         Using cmdUpdate As New SqlClient.SqlCommand With {.CommandType = CommandType.Text,
                                                                           .CommandText = "UPDATE SysLogUserLogin SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE RecordID = @RecordID"}
                             ' RecordID is bound as BigInt, so the row's RecordID must convert to
@@ -228,6 +234,9 @@ Partial Public Class SyncPOSDataBackup
         Dim oErrMsg As New SmartAccErrMsgList
         Dim cmd As New SmartSQLClientCommand("EXEC pfSyncBackupSysTerminalCounterHistSelect ")
         Dim tbl As DataTable = cmd.ExecuteDataTable(oErrMsg)
+        If oErrMsg.Count > 0 Then
+            erscMaster.Add(oErrMsg.Text)
+        End If
         ' Skipped entirely when erscMaster already holds an error from an earlier step.
         If erscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -281,11 +290,11 @@ Partial Public Class SyncPOSDataBackup
                 Dim erSC As New SmartAccErrMsgList
                 Try
                     Dim sccmd As New SmartCommand(myBuilder.ToString)
+                    Dim vErrCountBefore As Integer = erscMaster.Count
                     sccmd.ExecuteNonQueryCommand(erscMaster)
 
-                    ' The row is flagged only if no error has reached erscMaster so far in this
-                    ' run.
-                    If erscMaster.Count = 0 Then
+                    ' The row is flagged only if its own copy added no error to erscMaster.
+                    If erscMaster.Count = vErrCountBefore Then
                         Using cmdUpdate As New SqlClient.SqlCommand With {.CommandType = CommandType.Text,
                                                                           .CommandText = "UPDATE SysTerminalCounterHist SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE RecordID = @RecordID"}
                             cmdUpdate.Parameters.Add("@RecordID", SqlDbType.BigInt).Value = Convert.ToInt64(row("RecordID"))
@@ -317,6 +326,9 @@ Partial Public Class SyncPOSDataBackup
         Dim oErrMsg As New SmartAccErrMsgList
         Dim cmd As New SmartSQLClientCommand("EXEC pfSyncBackupSysTerminalCounterShiftHistSelect ")
         Dim tbl As DataTable = cmd.ExecuteDataTable(oErrMsg)
+        If oErrMsg.Count > 0 Then
+            erscMaster.Add(oErrMsg.Text)
+        End If
         ' Skipped entirely when erscMaster already holds an error from an earlier step.
         If erscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -370,11 +382,11 @@ Partial Public Class SyncPOSDataBackup
                 Dim erSC As New SmartAccErrMsgList
                 Try
                     Dim sccmd As New SmartCommand(myBuilder.ToString)
+                    Dim vErrCountBefore As Integer = erscMaster.Count
                     sccmd.ExecuteNonQueryCommand(erscMaster)
 
-                    ' The row is flagged only if no error has reached erscMaster so far in this
-                    ' run.
-                    If erscMaster.Count = 0 Then
+                    ' The row is flagged only if its own copy added no error to erscMaster.
+                    If erscMaster.Count = vErrCountBefore Then
                         ' The WHERE matches on ShiftNo, so every local row sharing that ShiftNo is
                         ' flagged together.
                         Using cmdUpdate As New SqlClient.SqlCommand With {.CommandType = CommandType.Text,
@@ -409,6 +421,9 @@ Partial Public Class SyncPOSDataBackup
         Dim oErrMsg As New SmartAccErrMsgList
         Dim cmd As New SmartSQLClientCommand("EXEC pfSyncBackupSysTerminalSettingSelect ")
         Dim tbl As DataTable = cmd.ExecuteDataTable(oErrMsg)
+        If oErrMsg.Count > 0 Then
+            erscMaster.Add(oErrMsg.Text)
+        End If
         ' Skipped entirely when erscMaster already holds an error from an earlier step.
         If erscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -462,11 +477,11 @@ Partial Public Class SyncPOSDataBackup
                 Dim erSC As New SmartAccErrMsgList
                 Try
                     Dim sccmd As New SmartCommand(myBuilder.ToString)
+                    Dim vErrCountBefore As Integer = erscMaster.Count
                     sccmd.ExecuteNonQueryCommand(erscMaster)
 
-                    ' The row is flagged only if no error has reached erscMaster so far in this
-                    ' run.
-                    If erscMaster.Count = 0 Then
+                    ' The row is flagged only if its own copy added no error to erscMaster.
+                    If erscMaster.Count = vErrCountBefore Then
                         ' The WHERE matches on Terminal, so every local setting row for that
                         ' terminal is flagged together.
                         Using cmdUpdate As New SqlClient.SqlCommand With {.CommandType = CommandType.Text,
