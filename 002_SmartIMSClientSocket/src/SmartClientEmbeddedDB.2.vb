@@ -114,6 +114,9 @@ Public Class SmartClientEmbeddedDB
     End Property
     Public Property POSDatabaseConnectionString() As String
         Get
+            If FPOSDatabaseConnectionString Is Nothing Then
+                Return FPOSDatabaseConnectionString
+            End If
             FPOSDatabaseConnectionString = FPOSDatabaseConnectionString.Replace("Asynchronous Processing = True", "MultipleActiveResultSets = True")
             If Not (FPOSDatabaseConnectionString.Contains("MultipleActiveResultSets")) Then
                 FPOSDatabaseConnectionString = String.Format("{0}; MultipleActiveResultSets = True ", FPOSDatabaseConnectionString)
