@@ -144,6 +144,9 @@ Public Class SmartClientEmbeddedDB
     End Property
     Public Property POSDatabaseConnectionString() As String
         Get
+            If FPOSDatabaseConnectionString Is Nothing Then
+                Return FPOSDatabaseConnectionString
+            End If
             FPOSDatabaseConnectionString = FPOSDatabaseConnectionString.Replace("Asynchronous Processing = True", "MultipleActiveResultSets = True")
             If FPOSDatabaseConnectionString.Contains("MultipleActiveResultSets") = False Then
                 FPOSDatabaseConnectionString = String.Format("{0}; MultipleActiveResultSets = True ", FPOSDatabaseConnectionString)
