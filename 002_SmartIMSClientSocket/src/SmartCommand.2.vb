@@ -208,42 +208,43 @@ Public Class SmartCommand
             Dim sqlstr As String = String.Format("ParameterName='{0}'", ParamName)
             Dim drs() As DataRow = Me.DtParameter.[Select](sqlstr)
             If drs.Length > 0 Then
+                Dim rowValue As Object = ParamValue(ParamName)
                 Select Case drs(0).Item("Type").ToString
                     Case "s", "S" 'string
-                        If IsDBNull(ParamValue) Then
+                        If IsDBNull(rowValue) Then
                             drs(0).Item("value") = String.Format("{0}", "NULL")
                         Else
-                            Me.SetParameter(ParamName, ParamValue.ToString)
+                            Me.SetParameter(ParamName, rowValue.ToString)
                         End If
                     Case "n", "N" 'numeric
-                        If IsDBNull(ParamValue) Then
+                        If IsDBNull(rowValue) Then
                             drs(0).Item("value") = "NULL"
                         Else
-                            Me.SetParameter(ParamName, Convert.ToDecimal(ParamValue))
+                            Me.SetParameter(ParamName, Convert.ToDecimal(rowValue))
                         End If
                     Case "l", "L" 'long
-                        If IsDBNull(ParamValue) Then
+                        If IsDBNull(rowValue) Then
                             drs(0).Item("value") = "NULL"
                         Else
-                            Me.SetParameter(ParamName, Convert.ToInt64(ParamValue))
+                            Me.SetParameter(ParamName, Convert.ToInt64(rowValue))
                         End If
                     Case "d", "D" 'date
-                        If IsDBNull(ParamValue) Then
+                        If IsDBNull(rowValue) Then
                             drs(0).Item("value") = "NULL"
                         Else
-                            Me.SetParameter(ParamName, Convert.ToDateTime(ParamValue))
+                            Me.SetParameter(ParamName, Convert.ToDateTime(rowValue))
                         End If
                     Case "t", "T" 'datetime
-                        If IsDBNull(ParamValue) Then
+                        If IsDBNull(rowValue) Then
                             drs(0).Item("value") = "NULL"
                         Else
-                            Me.SetParameter(ParamName, Convert.ToDateTime(ParamValue))
+                            Me.SetParameter(ParamName, Convert.ToDateTime(rowValue))
                         End If
                     Case Else
-                        If IsDBNull(ParamValue) Then
+                        If IsDBNull(rowValue) Then
                             drs(0).Item("value") = "NULL"
                         Else
-                            drs(0).Item("value") = String.Format("'{0}'", ParamValue.ToString.Replace("'", "''"))
+                            drs(0).Item("value") = String.Format("'{0}'", rowValue.ToString.Replace("'", "''"))
                         End If
                 End Select
             Else
@@ -267,7 +268,9 @@ Public Class SmartCommand
                         ElseIf Not IsNumeric(tmp) Then
                             drs(0).Item("value") = DBNull.Value
                         Else
-                            drs(0).Item("value") = tmp
+                            Dim n As Decimal
+                            If Not Decimal.TryParse(tmp, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, n) Then n = CDec(tmp)
+                            drs(0).Item("value") = n.ToString(System.Globalization.CultureInfo.InvariantCulture)
                         End If
                     Case "l", "L" 'long
                         If tmp = String.Empty Then
@@ -275,7 +278,9 @@ Public Class SmartCommand
                         ElseIf Not IsNumeric(tmp) Then
                             drs(0).Item("value") = DBNull.Value
                         Else
-                            drs(0).Item("value") = tmp
+                            Dim n As Decimal
+                            If Not Decimal.TryParse(tmp, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, n) Then n = CDec(tmp)
+                            drs(0).Item("value") = n.ToString(System.Globalization.CultureInfo.InvariantCulture)
                         End If
                     Case "d", "D" 'date
                         If tmp = String.Empty Then
@@ -300,6 +305,7 @@ Public Class SmartCommand
                 System.Windows.Forms.MessageBox.Show(String.Format("Parameter {0} is not exists in the command.{1}{1}{2}", ParamName, Chr(13) & Chr(10), Me.SQL), "Command Error", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.[Error])
             End If
         Catch Ex As Exception
+            System.Windows.Forms.MessageBox.Show(String.Format("Parameter {0} could not be set.{1}{1}{2}", ParamName, Chr(13) & Chr(10), Ex.Message), "Command Error", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.[Error])
         End Try
     End Sub
     Public Sub SetParameter(ByVal ParamName As String, ByVal ParamValue As DateTime)
@@ -340,9 +346,9 @@ Public Class SmartCommand
                     Case "l", "L" 'long
                         drs(0).Item("value") = ParamValue
                     Case "d", "D" 'date
-                        drs(0).Item("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd"))
+                        drs(0).Item("value") = DBNull.Value
                     Case "t", "T" 'datetime
-                        drs(0).Item("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd HH:mm:ss"))
+                        drs(0).Item("value") = DBNull.Value
                     Case Else
                         drs(0).Item("value") = String.Format("'{0}'", ParamValue)
                 End Select
@@ -365,9 +371,9 @@ Public Class SmartCommand
                     Case "l", "L" 'long
                         drs(0).Item("value") = ParamValue
                     Case "d", "D" 'date
-                        drs(0).Item("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd"))
+                        drs(0).Item("value") = DBNull.Value
                     Case "t", "T" 'datetime
-                        drs(0).Item("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd HH:mm:ss"))
+                        drs(0).Item("value") = DBNull.Value
                     Case Else
                         drs(0).Item("value") = String.Format("'{0}'", ParamValue)
                 End Select
@@ -386,13 +392,13 @@ Public Class SmartCommand
                     Case "s", "S" 'string
                         drs(0).Item("value") = String.Format("'{0}'", ParamValue)
                     Case "n", "N" 'numeric
-                        drs(0).Item("value") = ParamValue
+                        drs(0).Item("value") = ParamValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
                     Case "l", "L" 'long
-                        drs(0).Item("value") = ParamValue
+                        drs(0).Item("value") = ParamValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
                     Case "d", "D" 'date
-                        drs(0).Item("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd"))
+                        drs(0).Item("value") = DBNull.Value
                     Case "t", "T" 'datetime
-                        drs(0).Item("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd HH:mm:ss"))
+                        drs(0).Item("value") = DBNull.Value
                     Case Else
                         drs(0).Item("value") = String.Format("'{0}'", ParamValue)
                 End Select
