@@ -197,42 +197,43 @@ Public Class SmartCommand
             Dim myFilter As String = String.Format("ParameterName='{0}'", ParamName)
             dr = DtParameter.Select(myFilter)
             If dr.Length > 0 Then
+                Dim rowValue As Object = ParamValue(ParamName)
                 Select Case dr(0)("Type").ToString
                     Case "s", "S"
-                        If IsDBNull(ParamValue) Then
+                        If IsDBNull(rowValue) Then
                             dr(0)("value") = String.Format("{0}", "NULL")
                         Else
-                            SetParameter(ParamName, ParamValue.ToString)
+                            SetParameter(ParamName, rowValue.ToString)
                         End If
                     Case "n", "N"
-                        If IsDBNull(ParamValue) Then
+                        If IsDBNull(rowValue) Then
                             dr(0)("value") = "NULL"
                         Else
-                            SetParameter(ParamName, Convert.ToDouble(Convert.ToDecimal(ParamValue)))
+                            SetParameter(ParamName, Convert.ToDouble(Convert.ToDecimal(rowValue)))
                         End If
                     Case "l", "L"
-                        If IsDBNull(ParamValue) Then
+                        If IsDBNull(rowValue) Then
                             dr(0)("value") = "NULL"
                         Else
-                            SetParameter(ParamName, Convert.ToInt64(ParamValue))
+                            SetParameter(ParamName, Convert.ToInt64(rowValue))
                         End If
                     Case "d", "D"
-                        If IsDBNull(ParamValue) Then
+                        If IsDBNull(rowValue) Then
                             dr(0)("value") = "NULL"
                         Else
-                            SetParameter(ParamName, Convert.ToDateTime(ParamValue))
+                            SetParameter(ParamName, Convert.ToDateTime(rowValue))
                         End If
                     Case "t", "T"
-                        If IsDBNull(ParamValue) Then
+                        If IsDBNull(rowValue) Then
                             dr(0)("value") = "NULL"
                         Else
-                            SetParameter(ParamName, Convert.ToDateTime(ParamValue))
+                            SetParameter(ParamName, Convert.ToDateTime(rowValue))
                         End If
                     Case Else
-                        If IsDBNull(ParamValue) Then
+                        If IsDBNull(rowValue) Then
                             dr(0)("value") = "NULL"
                         Else
-                            dr(0)("value") = String.Format("'{0}'", ParamValue.ToString.Replace("'", "''"))
+                            dr(0)("value") = String.Format("'{0}'", rowValue.ToString.Replace("'", "''"))
                         End If
                 End Select
             Else
@@ -287,6 +288,7 @@ Public Class SmartCommand
                 MessageBox.Show(String.Format("Parameter {0} is not exists in the command.{1}{1}{2}", ParamName, vbCrLf, SQL), "Command Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
         Catch ex As Exception
+            MessageBox.Show(String.Format("Parameter {0} could not be set.{1}{1}{2}", ParamName, vbCrLf, ex.Message), "Command Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
@@ -332,9 +334,9 @@ Public Class SmartCommand
                     Case "l", "L"
                         dr(0)("value") = ParamValue
                     Case "d", "D"
-                        dr(0)("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd"))
+                        dr(0)("value") = DBNull.Value
                     Case "t", "T"
-                        dr(0)("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd HH:mm:ss"))
+                        dr(0)("value") = DBNull.Value
                     Case Else
                         dr(0)("value") = String.Format("'{0}'", ParamValue)
                 End Select
@@ -361,9 +363,9 @@ Public Class SmartCommand
                     Case "l", "L"
                         dr(0)("value") = ParamValue
                     Case "d", "D"
-                        dr(0)("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd"))
+                        dr(0)("value") = DBNull.Value
                     Case "t", "T"
-                        dr(0)("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd HH:mm:ss"))
+                        dr(0)("value") = DBNull.Value
                     Case Else
                         dr(0)("value") = String.Format("'{0}'", ParamValue)
                 End Select
@@ -385,13 +387,13 @@ Public Class SmartCommand
                     Case "s", "S"
                         dr(0)("value") = String.Format("'{0}'", ParamValue)
                     Case "n", "N"
-                        dr(0)("value") = ParamValue
+                        dr(0)("value") = ParamValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
                     Case "l", "L"
-                        dr(0)("value") = ParamValue
+                        dr(0)("value") = ParamValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
                     Case "d", "D"
-                        dr(0)("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd"))
+                        dr(0)("value") = DBNull.Value
                     Case "t", "T"
-                        dr(0)("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd HH:mm:ss"))
+                        dr(0)("value") = DBNull.Value
                     Case Else
                         dr(0)("value") = String.Format("'{0}'", ParamValue)
                 End Select
