@@ -215,6 +215,8 @@ Public Class SmartConnectionLib
         If FInstance Is Nothing Then
             FInstance = New SmartConnectionLib(sTargetURL, sServiceName)
         Else
+            FInstance.ServerURL = sTargetURL
+            FInstance.ServiceName = sServiceName
             With FSmartClientChannel
                 .TargetUrl = sTargetURL
                 If sTargetURL.Substring(0, 5).ToLower().Equals("https") Then
