@@ -66,6 +66,7 @@ Public Class SmartDBInfo
         For Each pcssingle In pcsmultiple
             Dim pcssingletuple() As String
             pcssingletuple = pcssingle.Split(CChar("="))
+            If pcssingletuple.Length < 2 Then Continue For
             Dim left As String = pcssingletuple(0).ToLower
             Dim right As String = pcssingletuple(1)
             '"mssql.net?server=tcp:
