@@ -137,7 +137,7 @@ Public Class SmartDaConnection
         'path to file
         Dim strFileName As String = String.Format("{0}\{1}{2}", My.Application.Info.DirectoryPath, My.Application.Info.AssemblyName, ".daConnections")
 
-        Dim xw As XmlTextWriter
+        Dim xw As XmlTextWriter = Nothing
         Try
             xw = New XmlTextWriter(strFileName, System.Text.Encoding.UTF8)
 
@@ -166,7 +166,9 @@ Public Class SmartDaConnection
             xw.WriteEndElement()
             xw.Flush()
         Finally
-            xw.Close()
+            If xw IsNot Nothing Then
+                xw.Close()
+            End If
             xw = Nothing
         End Try
     End Sub
