@@ -19,7 +19,7 @@ Namespace SmartIMSClientSocketLibrary
 		Implements ISmartIMSClientSocketService
 
 		Private components As System.ComponentModel.IContainer
-		Private FDatabaseBackupProgress As Integer
+		Private Shared FDatabaseBackupProgress As Integer
 		Private Shared FDataSyncFolder As String = My.Application.Info.DirectoryPath & "\DataSync\"
 		''' <summary>
 		''' Creates a new instance of SmartIMSClientSocketService and initializes its streamer.
@@ -64,6 +64,7 @@ Namespace SmartIMSClientSocketLibrary
 				paramUploadForm = New cli40050UploadOnly
 				paramUploadForm.WindowState = FormWindowState.Normal
 				paramUploadForm.ShowDialog(paramParentForm)
+				paramUploadForm.Dispose()
 			End If
 		End Sub
 
@@ -321,13 +322,13 @@ Namespace SmartIMSClientSocketLibrary
 			Try
 				Dim dbInfo As New SmartDBInfo(sqlConnectionString)
 				Dim sqlBackupPath As String = DatabaseBackupDirectory()
-				DatabaseFileName = String.Format("{0}_{1}.bak", dbInfo.DatabaseName, Now.ToString("yyyyMMdd_hhmmss"))
+				DatabaseFileName = String.Format("{0}_{1}.bak", dbInfo.DatabaseName, Now.ToString("yyyyMMdd_HHmmss"))
 				Dim SqlBackupFileName As String = String.Format("{0}\{1}", sqlBackupPath, DatabaseFileName)
 				Dim sqlServerConnection As Microsoft.SqlServer.Management.Common.ServerConnection
 				If dbInfo.IsIntegratedSecurity Then
 					sqlServerConnection = New Microsoft.SqlServer.Management.Common.ServerConnection(dbInfo.InstanceName)
 				Else
-					sqlServerConnection = New Microsoft.SqlServer.Management.Common.ServerConnection(dbInfo.InstanceName, dbInfo.UserName, dbInfo.UserName)
+					sqlServerConnection = New Microsoft.SqlServer.Management.Common.ServerConnection(dbInfo.InstanceName, dbInfo.UserName, dbInfo.Password)
 				End If
 				Dim sqlServer As Microsoft.SqlServer.Management.Smo.Server = New Microsoft.SqlServer.Management.Smo.Server(sqlServerConnection)
 
@@ -367,7 +368,11 @@ Namespace SmartIMSClientSocketLibrary
 			Dim appSmartAccPath As String = "C:\SmartAcc\DynaMod Database Backup"
 
 			' Checking SmartAcc directory is exists or not
-			If Not Directory.Exists(appSmartAccPath) Then Directory.CreateDirectory(appSmartAccPath)
+			Try
+				If Not Directory.Exists(appSmartAccPath) Then Directory.CreateDirectory(appSmartAccPath)
+			Catch ex As Exception
+				' Folder cannot be created here; the startup folder is used below
+			End Try
 
 			If Directory.Exists(appSmartAccPath) Then
 				allowedInSmartAcc = True
@@ -507,7 +512,7 @@ Namespace SmartIMSClientSocketLibrary
 							SetCheckedState(paramIsEnabledAutoRun, myCheckForm.myCli90170SyncStaffMeal)
 							myCheckForm.myCli90170SyncStaffMeal.UpdateSynchronizeSettingsTriggerByCheckBox()
 						Case SmartSync.SystemSyncTask.Stock
-							myCheckForm.myCli90070SyncStock.chkSyncAutoRunEnabled.Checked = paramIsEnabledAutoRun
+							SetCheckedState(paramIsEnabledAutoRun, myCheckForm.myCli90070SyncStock)
 							myCheckForm.myCli90070SyncStock.UpdateSynchronizeSettingsTriggerByCheckBox()
 						Case SmartSync.SystemSyncTask.StockImage
 							SetCheckedState(paramIsEnabledAutoRun, myCheckForm.myCli90120SyncStockImage)
@@ -584,7 +589,7 @@ Namespace SmartIMSClientSocketLibrary
 							SetValueInteger(paramAutoRunMinute, myCheckForm.myCli90170SyncStaffMeal)
 							myCheckForm.myCli90170SyncStaffMeal.UpdateSynchronizeSettings()
 						Case SmartSync.SystemSyncTask.Stock
-							myCheckForm.myCli90070SyncStock.chkSyncAutoRunEnabled.Checked = If(paramAutoRunMinute = 0, False, True)
+							SetCheckedState(If(paramAutoRunMinute = 0, False, True), myCheckForm.myCli90070SyncStock)
 							myCheckForm.myCli90070SyncStock.UpdateSynchronizeSettings()
 						Case SmartSync.SystemSyncTask.StockImage
 							SetValueInteger(paramAutoRunMinute, myCheckForm.myCli90120SyncStockImage)
