@@ -21,7 +21,7 @@ Public Class SmartIMSClientSocketService
     'Required by the Component Designer 
     Private components As System.ComponentModel.IContainer
 
-    Dim FDatabaseBackupProgress As Integer
+    Private Shared FDatabaseBackupProgress As Integer
 
     Private WithEvents binDataStreamer As Bin2DataStreamer
 
@@ -71,6 +71,7 @@ Public Class SmartIMSClientSocketService
             paramUploadForm = New cli40050UploadOnly
             paramUploadForm.WindowState = FormWindowState.Normal
             paramUploadForm.ShowDialog(paramParentForm)
+            paramUploadForm.Dispose()
         End If
     End Sub
 
@@ -197,6 +198,10 @@ Public Class SmartIMSClientSocketService
     End Function
 
     Public Function CompressDataToFile(SQL As String, FileName As String, ConnectionString As String) As Boolean Implements ISmartIMSClientSocketService.CompressDataToFile
+        If Not AllowExecuteSQL Then
+            Throw New DAException("Execution of SQL has been disabled (CompressDataToFile)")
+        End If
+        TriggerValidateDirectSQLAccess(New DataAbstractServiceSQLValidationEventArgs(Me, Me.Connection, SQL, New String(-1) {}, New Object(-1) {}, True))
         Dim Result As Boolean = False
         Dim Connection As New SqlClient.SqlConnection
         Connection.ConnectionString = ConnectionString
@@ -226,6 +231,10 @@ Public Class SmartIMSClientSocketService
         Return Result
     End Function
     Public Function CompressDataToRecord(SQL As String, FileName As String, FileSource As String, ConnectionString As String) As Boolean Implements ISmartIMSClientSocketService.CompressDataToRecord
+        If Not AllowExecuteSQL Then
+            Throw New DAException("Execution of SQL has been disabled (CompressDataToRecord)")
+        End If
+        TriggerValidateDirectSQLAccess(New DataAbstractServiceSQLValidationEventArgs(Me, Me.Connection, SQL, New String(-1) {}, New Object(-1) {}, True))
         Dim Result As Boolean = False
         Dim Connection As New SqlClient.SqlConnection
         Connection.ConnectionString = ConnectionString
@@ -268,6 +277,9 @@ Public Class SmartIMSClientSocketService
     End Function
 
     Public Overridable Function GetFileList() As SmartIMSLibrary.TFileInfo() Implements ISmartIMSClientSocketService.GetFileList
+        If Not Directory.Exists(FDataSyncFolder) Then
+            Return New SmartIMSLibrary.TFileInfo() {}
+        End If
         Dim di As New DirectoryInfo(FDataSyncFolder)
         Dim fileList As FileInfo() = di.GetFiles("*.*")
         Dim aryCount As Integer = fileList.GetLength(0)
@@ -327,14 +339,14 @@ Public Class SmartIMSClientSocketService
         Try
             Dim dbInfo As New SmartDBInfo(ConnectionString)
             Dim BackupDirectory As String = DatabaseBackupDirectory()
-            DatabaseFileName = String.Format("{0}_{1}.bak", dbInfo.DatabaseName, Now.ToString("yyyyMMdd_hhmmss"))
+            DatabaseFileName = String.Format("{0}_{1}.bak", dbInfo.DatabaseName, Now.ToString("yyyyMMdd_HHmmss"))
             Dim FullBackupFile As String = String.Format("{0}\{1}", BackupDirectory, DatabaseFileName)
 
             Dim svrConn As ServerConnection
             If dbInfo.IsIntegratedSecurity = True Then
                 svrConn = New ServerConnection(dbInfo.InstanceName)
             Else
-                svrConn = New ServerConnection(dbInfo.InstanceName, dbInfo.UserName, dbInfo.UserName)
+                svrConn = New ServerConnection(dbInfo.InstanceName, dbInfo.UserName, dbInfo.Password)
             End If
             Dim svr As New Microsoft.SqlServer.Management.Smo.Server(svrConn)
 
@@ -378,9 +390,12 @@ Public Class SmartIMSClientSocketService
         Dim BackupDirectory As String = String.Empty
         Dim BackupDirectoryOk As Boolean = False
         Dim BackupDirectory1 As String = "C:\SmartAcc\GalsaRo Database Backup"
-        If Not Directory.Exists(BackupDirectory1) Then
-            Directory.CreateDirectory(BackupDirectory1)
-        End If
+        Try
+            If Not Directory.Exists(BackupDirectory1) Then
+                Directory.CreateDirectory(BackupDirectory1)
+            End If
+        Catch ex As Exception
+        End Try
         If Directory.Exists(BackupDirectory1) Then
             BackupDirectoryOk = True
         Else
