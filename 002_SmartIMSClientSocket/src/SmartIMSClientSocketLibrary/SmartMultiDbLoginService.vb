@@ -27,7 +27,7 @@ Namespace SmartIMSClientSocketLibrary
       AllowDynamicSelect = true
       AllowDynamicWhere = true
       AllowExecuteCommands = true
-      AllowExecuteSQL = true
+      AllowExecuteSQL = false
       AllowHttpSchemaAccess = true
       AllowSchemaAccess = true
       AllowUpdates = true
@@ -55,6 +55,7 @@ Namespace SmartIMSClientSocketLibrary
           Me.Session("DAConnectionName") = e.Connection
         End If
       Catch ex As Exception
+        e.LoginSuccessful = False
       End Try
     End Sub
 
