@@ -168,7 +168,7 @@ Public Class SmartLib
         For i As Integer = 0 To dataSet.Tables.Count - 1
             For j As Integer = 0 To dataSet.Tables(i).Rows.Count - 1
                 For k As Integer = 0 To dataSet.Tables(i).Columns.Count - 1
-                    If dataSet.Tables(i).Rows(j).RowState = DataRowState.Added Then
+                    If dataSet.Tables(i).Rows(j).RowState = DataRowState.Added OrElse dataSet.Tables(i).Rows(j).RowState = DataRowState.Deleted Then
                         Return True
                     End If
                     If Not dataSet.Tables(i).Rows(j)(k, DataRowVersion.Original).Equals(dataSet.Tables(i).Rows(j)(k, DataRowVersion.Current)) Then
@@ -207,9 +207,15 @@ Public Class SmartLib
             Using decompressor As New System.IO.Compression.GZipStream(stream, System.IO.Compression.CompressionMode.Decompress)
                 Dim bytesWritten As Byte() = New Byte(4096000) {}
 
-                Dim bytesRead As Integer = decompressor.Read(bytesWritten, 0, bytesWritten.Length)
+                Using output As New MemoryStream()
+                    Dim bytesRead As Integer = decompressor.Read(bytesWritten, 0, bytesWritten.Length)
+                    Do While bytesRead > 0
+                        output.Write(bytesWritten, 0, bytesRead)
+                        bytesRead = decompressor.Read(bytesWritten, 0, bytesWritten.Length)
+                    Loop
 
-                Return System.Text.Encoding.UTF8.GetString(bytesWritten, 0, bytesRead)
+                    Return System.Text.Encoding.UTF8.GetString(output.ToArray())
+                End Using
             End Using
         End Using
     End Function
