@@ -85,6 +85,7 @@ Public Class SmartSQLClient
     ''' </summary>
     Public Shared Sub ReInitInstance(ByVal strConnectionString As String)
         If FInstance IsNot Nothing Then
+            FInstance.SmartSQLClientConnection?.Close()
             FInstance = Nothing
         End If
 
@@ -93,6 +94,7 @@ Public Class SmartSQLClient
 
     Public Shared Sub ReInitInstance()
         If FInstance IsNot Nothing Then
+            FInstance.SmartSQLClientConnection?.Close()
             FInstance = Nothing
         End If
 
@@ -396,6 +398,9 @@ Public Class SmartSQLClient
         End If
         vSmartSocketCommand.SetParameter("BackupLog", paramERscMaster.Text)
         vSmartSocketCommand.ExecuteNonQueryCommand(paramItemReceived)
+        If paramItemReceived.Count > 0 Then
+            paramERscMaster.Add(paramItemReceived.Text)
+        End If
     End Sub
 
     ''' <summary>
@@ -434,7 +439,7 @@ Public Class SmartSQLClient
         Dim dt As DataTable = vSmartSQLClientCommand.ExecuteDataTable(itemIMSReceived)
 
         If dt.Rows.Count > 0 Then
-            SmartUpdaterInfo.Instance.iCenterVersion = dt.Rows(0).Item("iCenterVersion")
+            SmartUpdaterInfo.Instance.iCenterVersion = dt.Rows(0).Item("iCenterVersion").ToString
             SmartUpdaterInfo.Instance.iCenterSocketCompatibleVersion = dt.Rows(0).Item("ClientSocketCompatibleVersion")
             SmartUpdaterInfo.Instance.DynaModVersion = dt.Rows(0)("iCenterVersion").ToString()
             ' Example: an iCenterVersion of "2021.3 Build 0162" with SystemHotfixNumber "5" gives
