@@ -429,9 +429,12 @@ Public Class SmartSQLClient
             Command.SetParameter("BackupIsError", "N")
         End If
         Command.SetParameter("BackupLog", paramERscMaster.Text)
-        ' Errors from recording the result go into the local strErr and are not passed back. A
-        ' failed update is therefore invisible to the caller.
+        ' Errors from recording the result are added to paramERscMaster, so a failed update is
+        ' visible to the caller.
         Command.ExecuteNonQueryCommand(strErr)
+        If strErr.Count > 0 Then
+            paramERscMaster.Add(strErr.Text)
+        End If
     End Sub
 
     ''' <summary>
@@ -468,7 +471,7 @@ Public Class SmartSQLClient
         Dim DT As DataTable = Command.ExecuteDataTable(strErr)
 
         If DT.Rows.Count > 0 Then
-            SmartUpdaterInfo.Instance().iCenterVersion = DT.Rows(0).Item("iCenterVersion")
+            SmartUpdaterInfo.Instance().iCenterVersion = DT.Rows(0).Item("iCenterVersion").ToString
             SmartUpdaterInfo.Instance().iCenterSocketCompatibleVersion = DT.Rows(0).Item("ClientSocketCompatibleVersion")
             SmartUpdaterInfo.Instance().DynaModVersion = DT.Rows(0).Item("iCenterVersion").ToString
             ' With hotfix '2', this gives '5.03 Build 013 Hotfix 2'. A NULL hotfix turns into "",
