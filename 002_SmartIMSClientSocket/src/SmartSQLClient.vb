@@ -453,6 +453,9 @@ Public Class SmartSQLClient
         ' The whole message text is sent as BackupLog.
         objCommand.SetParameter("BackupLog", paramERscMaster.Text)
         objCommand.ExecuteNonQueryCommand(objErrMsgList)
+        If objErrMsgList.Count > 0 Then
+            paramERscMaster.Add(objErrMsgList.Text)
+        End If
     End Sub
 
     ''' <summary>
@@ -496,7 +499,7 @@ Public Class SmartSQLClient
             Dim objErrMsgList As New SmartAccErrMsgList
             Dim dtResult As DataTable = objSQLCom.ExecuteDataTable(objErrMsgList)
             If Not dtResult Is Nothing AndAlso dtResult.Rows.Count > 0 Then
-                SmartUpdaterInfo.Instance.iCenterVersion = dtResult.Rows(0).Item("iCenterVersion")
+                SmartUpdaterInfo.Instance.iCenterVersion = dtResult.Rows(0).Item("iCenterVersion").ToString
                 SmartUpdaterInfo.Instance.iCenterSocketCompatibleVersion = dtResult.Rows(0).Item("ClientSocketCompatibleVersion")
                 ' ToString turns a NULL iCenterVersion into "", so DynaModVersion can be empty
                 ' while the row still counts as found.
