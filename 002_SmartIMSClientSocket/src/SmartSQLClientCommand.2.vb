@@ -192,9 +192,9 @@ Public Class SmartSQLClientCommand
                     Case "N", "n"
                         foundRows(0).Item("value") = ParamValue
                     Case "D", "d"
-                        foundRows(0).Item("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd"))
+                        foundRows(0).Item("value") = String.Format("'{0}'", DateTime.FromOADate(ParamValue).ToString("yyyy-MM-dd"))
                     Case "T", "t"
-                        foundRows(0).Item("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd HH:mm:ss"))
+                        foundRows(0).Item("value") = String.Format("'{0}'", DateTime.FromOADate(ParamValue).ToString("yyyy-MM-dd HH:mm:ss"))
                     Case Else
                         foundRows(0).Item("value") = String.Format("'{0}'", ParamValue)
                 End Select
@@ -218,11 +218,11 @@ Public Class SmartSQLClientCommand
                     Case "S", "s"
                         foundRows(0).Item("value") = String.Format("'{0}'", ParamValue)
                     Case "N", "n"
-                        foundRows(0).Item("value") = ParamValue
+                        foundRows(0).Item("value") = ParamValue.ToString(CultureInfo.InvariantCulture)
                     Case "D", "d"
-                        foundRows(0).Item("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd"))
+                        foundRows(0).Item("value") = String.Format("'{0}'", DateTime.FromOADate(ParamValue).ToString("yyyy-MM-dd"))
                     Case "T", "t"
-                        foundRows(0).Item("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd HH:mm:ss"))
+                        foundRows(0).Item("value") = String.Format("'{0}'", DateTime.FromOADate(ParamValue).ToString("yyyy-MM-dd HH:mm:ss"))
                     Case Else
                         foundRows(0).Item("value") = String.Format("'{0}'", ParamValue)
                 End Select
@@ -266,7 +266,8 @@ Public Class SmartSQLClientCommand
 
     Public Sub ExecuteNonQueryCommand(ByRef strErrorMessage As String)
         Try
-            SmartSQLClient.Instance().ExecuteNonQuery(GenerateScript(Me.SQL))
+            Dim ErrorMessageList As SmartAccErrMsgList = SmartSQLClient.Instance().ExecuteNonQuery(GenerateScript(Me.SQL))
+            If ErrorMessageList IsNot Nothing AndAlso ErrorMessageList.Count > 0 Then strErrorMessage = ErrorMessageList.Text
         Catch ex As Exception
             strErrorMessage = $"Exception with message: {ex.Message}"
         End Try
