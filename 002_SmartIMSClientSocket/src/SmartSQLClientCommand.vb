@@ -253,9 +253,9 @@ Public Class SmartSQLClientCommand
                     Case "n", "N"
                         drs(0)("value") = ParamValue
                     Case "d", "D"
-                        drs(0)("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd"))
+                        drs(0)("value") = String.Format("'{0}'", DateTime.FromOADate(ParamValue).ToString("yyyy-MM-dd"))
                     Case "t", "T"
-                        drs(0)("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd HH:mm:ss"))
+                        drs(0)("value") = String.Format("'{0}'", DateTime.FromOADate(ParamValue).ToString("yyyy-MM-dd HH:mm:ss"))
                     Case Else
                         drs(0)("value") = String.Format("'{0}'", ParamValue)
                 End Select
@@ -278,11 +278,11 @@ Public Class SmartSQLClientCommand
                     Case "s", "S"
                         drs(0)("value") = String.Format("'{0}'", ParamValue)
                     Case "n", "N"
-                        drs(0)("value") = ParamValue
+                        drs(0)("value") = ParamValue.ToString(CultureInfo.InvariantCulture)
                     Case "d", "D"
-                        drs(0)("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd"))
+                        drs(0)("value") = String.Format("'{0}'", DateTime.FromOADate(ParamValue).ToString("yyyy-MM-dd"))
                     Case "t", "T"
-                        drs(0)("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd HH:mm:ss"))
+                        drs(0)("value") = String.Format("'{0}'", DateTime.FromOADate(ParamValue).ToString("yyyy-MM-dd HH:mm:ss"))
                     Case Else
                         drs(0)("value") = String.Format("'{0}'", ParamValue)
                 End Select
@@ -339,7 +339,10 @@ Public Class SmartSQLClientCommand
 
     Public Sub ExecuteNonQueryCommand(ByRef strErrorMessage As String)
         Try
-            SmartSQLClient.Instance().ExecuteNonQuery(Me.GenerateScript(Me.SQL))
+            Dim eRsc As SmartAccErrMsgList = SmartSQLClient.Instance().ExecuteNonQuery(Me.GenerateScript(Me.SQL))
+            If eRsc IsNot Nothing AndAlso eRsc.Count > 0 Then
+                strErrorMessage = eRsc.Text
+            End If
         Catch ex As Exception
             strErrorMessage = String.Format("Exception with message: {0}", ex.Message)
         End Try
