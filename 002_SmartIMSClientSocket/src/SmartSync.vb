@@ -155,6 +155,7 @@ Public Class SmartSync
             Case "TimeAttendance" : paraReturn = SystemSyncTask.TimeAttendance
             Case "Voucher" : paraReturn = SystemSyncTask.Voucher
             Case "Shoppe2GoStore" : paraReturn = SystemSyncTask.Shoppe2GoStore
+            Case "POSUpdate" : paraReturn = SystemSyncTask.POSUpdate
             Case "POSSetting" : paraReturn = SystemSyncTask.POSSetting
             Case "POSReportFormat" : paraReturn = SystemSyncTask.POSReportFormat
             Case "Survey" : paraReturn = SystemSyncTask.Survey
