@@ -14,6 +14,7 @@ Public Class SmartSyncControlBase
     ''' interval for one AcClientSocketSyncID.
     ''' </summary>
     Public Shared dtSetting As DataTable
+    Private FLoadingSetting As Boolean = False
     ''' <summary>
     ''' Shared by every instance, so only one DoSyncTask runs at a time across all sync controls in
     ''' the process. A timer tick or button press that finds it taken waits here instead of running
@@ -150,6 +151,7 @@ Public Class SmartSyncControlBase
                             Catch ex As Exception
                                 InvokeIfRequired_Label(Me.lblNextProcessTime, $"Process failed.")
 
+                                Me.ProcessLog.Add(ex.ToString)
                                 Me.ProcessLogDetail = $"Failed. {vbCrLf}{ex}"
                                 Me.ProcessStatus = ProcessStatusEnum.Failed
                                 InvokeIfRequired_btnProcessState_SetImageIndex(Me.btnProcessState, 1)
@@ -185,12 +187,12 @@ Public Class SmartSyncControlBase
                                     End If
 
                                 Catch ex As Exception
+                                    ErrLog.Add(ex.ToString)
                                     If ErrLog.Count > 0 Then
                                         SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {Me.AcClientSocketSyncID} - {ErrLog.Text}", $"Task: {Me.AcClientSocketSyncID} ({Me.FSyncProcessBatchID})", "", "")
                                         SmartDBLogger.Instance.WriteToLog($"Error Found {Me.AcClientSocketSyncID} - {ex.Message}", $"Task: {Me.AcClientSocketSyncID}", Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
                                     End If
 
-                                    ErrLog.Add(ex.ToString)
                                     ' If saving the process log to the server fails, ProcessLog is
                                     ' replaced by this error. The log button then shows the save
                                     ' failure instead of the sync result.
@@ -255,6 +257,7 @@ Public Class SmartSyncControlBase
     Public Sub LoadSetting()
         Dim ErrLog As SmartAccErrMsgList = New SmartAccErrMsgList
         Try
+            FLoadingSetting = True
 
             Me.ProcessAutoRunEnabled = Me.chkSyncAutoRunEnabled.Checked
             ' Fallback intervals used when no setting row exists: 5 minutes for Member and Stock,
@@ -299,6 +302,7 @@ Public Class SmartSyncControlBase
             ErrLog.Add(ex.ToString)
             Me.ProcessLog = ErrLog
         Finally
+            FLoadingSetting = False
             ' The first run is staggered by task: CashSales after 1 minute, Member and Stock after
             ' 3, others after 5. This applies even if loading failed.
             If Me.AcClientSocketSyncID = "CashSales" Then
@@ -351,7 +355,7 @@ Public Class SmartSyncControlBase
             Dim cmdAcClientSocket As SmartCommand = New SmartCommand("Exec pfSetAcClientSocketSyncAsSetting @AcClientSocketID#s, @AcClientSocketSyncID#s, @SyncAutoRunInMinute#n, @SyncAutoRunEnabled#s")
             cmdAcClientSocket.SetParameter("AcClientSocketID", SmartClientEmbeddedDB.Instance.AcClientSocketID)
             cmdAcClientSocket.SetParameter("AcClientSocketSyncID", Me.AcClientSocketSyncID)
-            cmdAcClientSocket.SetParameter("SyncAutoRunInMinute", Me.txtSyncAutoRunInMinute.EditValue)
+            cmdAcClientSocket.SetParameter("SyncAutoRunInMinute", If(Me.txtSyncAutoRunInMinute.EditValue > 0, Me.txtSyncAutoRunInMinute.EditValue, ProcessAutoRunInMinute))
             If Not Me.chkSyncAutoRunEnabled.Checked Then
                 ' Saves the opposite of the current Checked state, unlike
                 ' UpdateSynchronizeSettings. This must stay paired with the Click handler that
@@ -374,7 +378,7 @@ Public Class SmartSyncControlBase
         ' The local flag is also the inverse of Checked. It is set even when the server update
         ' failed.
         Me.ProcessAutoRunEnabled = Not Me.chkSyncAutoRunEnabled.Checked
-        Me.ProcessAutoRunInMinute = Me.txtSyncAutoRunInMinute.EditValue
+        If Me.txtSyncAutoRunInMinute.EditValue > 0 Then Me.ProcessAutoRunInMinute = Me.txtSyncAutoRunInMinute.EditValue
     End Sub
 
     Private Sub btnProcessState_Click(sender As Object, e As EventArgs) Handles btnProcessState.Click
@@ -394,7 +398,7 @@ Public Class SmartSyncControlBase
     Private Sub txtSyncAutoRunInMinute_ValueChanged(sender As Object, e As EventArgs) Handles txtSyncAutoRunInMinute.ValueChanged
         ' A value of zero or less is not saved. The designer's initial 0 therefore never writes to
         ' the server.
-        If Me.txtSyncAutoRunInMinute.EditValue > 0 Then
+        If Not FLoadingSetting AndAlso Me.txtSyncAutoRunInMinute.EditValue > 0 Then
             Me.UpdateSynchronizeSettings()
         End If
 
