@@ -11,6 +11,7 @@ Public Class SmartSyncControlBase
     ''' Shared: one settings table for all panels, looked up by AcClientSocketSyncID in LoadSetting.
     ''' </summary>
     Public Shared dtSetting As DataTable
+    Private FLoadingSetting As Boolean = False
     Dim tmrMaster As System.Timers.Timer
     Dim FEnabledSyncThreadToken As Boolean = True
     Private FSyncProcessBatchID As String
@@ -147,10 +148,11 @@ Public Class SmartSyncControlBase
 
                             Catch ex As Exception
                                 InvokeIfRequired_Label(lblNextProcessTime, "Process failed.")
+                                ProcessLog.Add(ex.ToString)
                                 ProcessLogDetail = String.Format("Failed. {0}{1}", vbCrLf, ex)
                                 ProcessStatus = ProcessStatusEnum.Failed
                                 InvokeIfRequired_btnProcessState_SetImageIndex(btnProcessState, 1)
-                                SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", AcClientSocketSyncID, ex.Message), String.Format("Task: {0} ({1})", AcClientSocketSyncID, FSyncProcessBatchID), "", "")
+                                SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, ex.Message), String.Format("Task: {0} ({1})", AcClientSocketSyncID, FSyncProcessBatchID), "", "")
                                 SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", AcClientSocketSyncID), AcClientSocketSyncID, SyncProcessBatchID, True)
                             Finally
                                 DoProcessFinalized()
@@ -172,21 +174,21 @@ Public Class SmartSyncControlBase
                                         .ExecuteNonQueryCommand(ErrorLog)
                                     End With
                                     If ErrorLog.Count > 0 Then
-                                        SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", AcClientSocketSyncID, ErrorLog.Text), String.Format("Task: {0} ({1})", AcClientSocketSyncID, FSyncProcessBatchID), "", "")
+                                        SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, ErrorLog.Text), String.Format("Task: {0} ({1})", AcClientSocketSyncID, FSyncProcessBatchID), "", "")
                                         SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, ErrorLog.Text), String.Format("Task: {0}", AcClientSocketSyncID), AcClientSocketSyncID, SyncProcessBatchID, True)
                                     End If
                                 Catch ex As Exception
-                                    If ErrorLog.Count > 0 Then
-                                        SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", AcClientSocketSyncID, ErrorLog.Text), String.Format("Task: {0} ({1})", AcClientSocketSyncID, FSyncProcessBatchID), "", "")
-                                        SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", AcClientSocketSyncID), AcClientSocketSyncID, SyncProcessBatchID, True)
-                                    End If
                                     ErrorLog.Add(ex.ToString)
+                                    If ErrorLog.Count > 0 Then
+                                        SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1} - {2}", AcClientSocketSyncID, ErrorLog.Text, ex.Message), String.Format("Task: {0} ({1})", AcClientSocketSyncID, FSyncProcessBatchID), "", "")
+                                        SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1} - {2}", AcClientSocketSyncID, ErrorLog.Text, ex.Message), String.Format("Task: {0}", AcClientSocketSyncID), AcClientSocketSyncID, SyncProcessBatchID, True)
+                                    End If
                                     ProcessLog = ErrorLog
                                 End Try
                                 ProcessTriggerMethod = ProcessTriggerMethodEnum.Auto
                             End Try
                         Catch ex As Exception
-                            SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", AcClientSocketSyncID, ex.Message), String.Format("Task: {0} ({1})", AcClientSocketSyncID, FSyncProcessBatchID), "", "")
+                            SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, ex.Message), String.Format("Task: {0} ({1})", AcClientSocketSyncID, FSyncProcessBatchID), "", "")
                             SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", AcClientSocketSyncID), AcClientSocketSyncID, SyncProcessBatchID, True)
                             InvokeIfRequired_Label(lblNextProcessTime, String.Format("Next run: {0}", ProcessNextRunTime.ToString))
                             Application.DoEvents()
@@ -236,6 +238,7 @@ Public Class SmartSyncControlBase
     Public Sub LoadSetting()
         Dim ErrorLog As New SmartAccErrMsgList
         Try
+            FLoadingSetting = True
             ProcessAutoRunEnabled = False
             ' These defaults are used when no setting row exists: 5 minutes for Member and Stock,
             ' 30 for everything else. Auto-run is off by default.
@@ -276,6 +279,7 @@ Public Class SmartSyncControlBase
             ErrorLog.Add(ex.ToString)
             ProcessLog = ErrorLog
         Finally
+            FLoadingSetting = False
             ' The first run is staggered by task: CashSales after 1 minute, Member and Stock after
             ' 3, the rest after 5. This is in Finally, so it applies even when loading fails.
             If AcClientSocketSyncID = "CashSales" Then
@@ -328,7 +332,7 @@ Public Class SmartSyncControlBase
             With smcm
                 .SetParameter("AcClientSocketID", SmartClientEmbeddedDB.Instance.AcClientSocketID)
                 .SetParameter("AcClientSocketSyncID", AcClientSocketSyncID)
-                .SetParameter("SyncAutoRunInMinute", txtSyncAutoRunInMinute.EditValue)
+                .SetParameter("SyncAutoRunInMinute", If(txtSyncAutoRunInMinute.EditValue > 0, txtSyncAutoRunInMinute.EditValue, ProcessAutoRunInMinute))
                 If Not chkSyncAutoRunEnabled.Checked Then
                     .SetParameter("SyncAutoRunEnabled", "Y")
                 Else
@@ -349,7 +353,7 @@ Public Class SmartSyncControlBase
         ' must only be called while Checked still holds the value from before the click, as it is
         ' from chkSyncAutoRunEnabled_Click.
         ProcessAutoRunEnabled = Not chkSyncAutoRunEnabled.Checked
-        ProcessAutoRunInMinute = CType(txtSyncAutoRunInMinute.EditValue, Integer)
+        If txtSyncAutoRunInMinute.EditValue > 0 Then ProcessAutoRunInMinute = CType(txtSyncAutoRunInMinute.EditValue, Integer)
     End Sub
 
     Private Sub btnProcessState_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnProcessState.Click
@@ -367,7 +371,7 @@ Public Class SmartSyncControlBase
     Private Sub txtSyncAutoRunInMinute_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtSyncAutoRunInMinute.ValueChanged
         ' An interval of zero or less is never stored. With 0, AddMinutes(0) would make the task
         ' due again at the very next tick.
-        If txtSyncAutoRunInMinute.EditValue > 0 Then
+        If Not FLoadingSetting AndAlso txtSyncAutoRunInMinute.EditValue > 0 Then
             UpdateSynchronizeSettings()
         End If
     End Sub
