@@ -12,6 +12,8 @@ Public Class SmartSyncControlBaseMemberOnly
     ''' </summary>
     Public Shared dtSetting As DataTable
 
+    Private FLoadingSetting As Boolean = False
+
     Public Sub New()
         InitializeComponent()
 
@@ -162,10 +164,11 @@ Public Class SmartSyncControlBaseMemberOnly
 
                             Catch ex As Exception
                                 Me.InvokeIfRequired_Label(lblNextProcessTime, "Process failed.")
+                                Me.ProcessLog.Add(ex.ToString)
                                 Me.ProcessLogDetail = String.Format("Failed. {0}{1}", vbNewLine, ex)
                                 Me.ProcessStatus = ProcessStatusEnum.Failed
                                 Me.InvokeIfRequired_btnProcessState_SetImageIndex(btnProcessState, 1)
-                                SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", AcClientSocketSyncID, ex.Message), String.Format("Task: {0} ({1})", AcClientSocketSyncID, FSyncProcessBatchID), "", "")
+                                SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, ex.Message), String.Format("Task: {0} ({1})", AcClientSocketSyncID, FSyncProcessBatchID), "", "")
                                 SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", AcClientSocketSyncID), AcClientSocketSyncID, FSyncProcessBatchID, True)
                             Finally
                                 ' Runs whether the steps completed or threw.
@@ -192,15 +195,15 @@ Public Class SmartSyncControlBaseMemberOnly
                                     acComm.SetParameter("SyncLog", Me.ProcessLog.Text)
                                     acComm.ExecuteNonQueryCommand(AccErrMsgList)
                                     If AccErrMsgList.Count > 0 Then
-                                        SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", AcClientSocketSyncID, AccErrMsgList.Text), String.Format("Task: {0} ({1})", AcClientSocketSyncID, FSyncProcessBatchID), "", "")
+                                        SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, AccErrMsgList.Text), String.Format("Task: {0} ({1})", AcClientSocketSyncID, FSyncProcessBatchID), "", "")
                                         SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, AccErrMsgList.Text), String.Format("Task: {0}", AcClientSocketSyncID), AcClientSocketSyncID, FSyncProcessBatchID, True)
                                     End If
                                 Catch ex As Exception
+                                    AccErrMsgList.Add(ex.ToString)
                                     If AccErrMsgList.Count > 0 Then
-                                        SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", AcClientSocketSyncID, AccErrMsgList.Text), String.Format("Task: {0} ({1})", AcClientSocketSyncID, FSyncProcessBatchID), "", "")
+                                        SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, AccErrMsgList.Text), String.Format("Task: {0} ({1})", AcClientSocketSyncID, FSyncProcessBatchID), "", "")
                                         SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", AcClientSocketSyncID), AcClientSocketSyncID, FSyncProcessBatchID, True)
                                     End If
-                                    AccErrMsgList.Add(ex.ToString)
                                     Me.ProcessLog = AccErrMsgList
                                 End Try
 
@@ -210,7 +213,7 @@ Public Class SmartSyncControlBaseMemberOnly
                             End Try
 
                         Catch ex As Exception
-                            SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", AcClientSocketSyncID, ex.Message), String.Format("Task: {0} ({1})", AcClientSocketSyncID, FSyncProcessBatchID), "", "")
+                            SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, ex.Message), String.Format("Task: {0} ({1})", AcClientSocketSyncID, FSyncProcessBatchID), "", "")
                             SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", AcClientSocketSyncID), AcClientSocketSyncID, FSyncProcessBatchID, True)
 
                             Me.InvokeIfRequired_Label(lblNextProcessTime, String.Format("Next run: {0}", Me.ProcessNextRunTime.ToString))
@@ -260,6 +263,7 @@ Public Class SmartSyncControlBaseMemberOnly
     Public Sub LoadSetting()
         Dim acErrMsgList As New SmartAccErrMsgList
         Try
+            FLoadingSetting = True
             Me.ProcessAutoRunEnabled = chkSyncAutoRunEnabled.Checked
             If Me.AcClientSocketSyncID = "Member" Or Me.AcClientSocketSyncID = "Stock" Then
                 Me.ProcessAutoRunInMinute = 5
@@ -295,6 +299,7 @@ Public Class SmartSyncControlBaseMemberOnly
             acErrMsgList.Add(ex.ToString)
             Me.ProcessLog = acErrMsgList
         Finally
+            FLoadingSetting = False
             ' The first run is staggered by task: CashSales after 1 minute, Member and Stock after
             ' 3, the rest after 5. This ignores the interval and applies even when loading failed.
             If Me.AcClientSocketSyncID = "CashSales" Then
@@ -351,7 +356,7 @@ Public Class SmartSyncControlBaseMemberOnly
             Dim acComm As New SmartCommand("Exec pfSetAcClientSocketSyncAsSetting @AcClientSocketID#s, @AcClientSocketSyncID#s, @SyncAutoRunInMinute#n, @SyncAutoRunEnabled#s")
             acComm.SetParameter("AcClientSocketID", SmartClientEmbeddedDB.Instance.AcClientSocketID)
             acComm.SetParameter("AcClientSocketSyncID", Me.AcClientSocketSyncID)
-            acComm.SetParameter("SyncAutoRunInMinute", Me.txtSyncAutoRunInMinute.EditValue)
+            acComm.SetParameter("SyncAutoRunInMinute", If(Me.txtSyncAutoRunInMinute.EditValue > 0, Me.txtSyncAutoRunInMinute.EditValue, ProcessAutoRunInMinute))
             If Me.chkSyncAutoRunEnabled.Checked = False Then
                 acComm.SetParameter("SyncAutoRunEnabled", "Y")
             Else
@@ -368,7 +373,7 @@ Public Class SmartSyncControlBaseMemberOnly
             Me.ProcessLog = acErrMsgList
         End Try
         Me.ProcessAutoRunEnabled = Not chkSyncAutoRunEnabled.Checked
-        Me.ProcessAutoRunInMinute = CInt(Me.txtSyncAutoRunInMinute.EditValue)
+        If Me.txtSyncAutoRunInMinute.EditValue > 0 Then Me.ProcessAutoRunInMinute = CInt(Me.txtSyncAutoRunInMinute.EditValue)
     End Sub
 
     ''' <summary>
@@ -389,8 +394,10 @@ Public Class SmartSyncControlBaseMemberOnly
     Private Sub txtSyncAutoRunInMinute_ValueChanged(sender As Object, e As EventArgs) Handles txtSyncAutoRunInMinute.ValueChanged
         ' Zero or lower is never saved or applied, so the interval cannot be set to 0 from the
         ' editor.
-        If Me.txtSyncAutoRunInMinute.EditValue > 0 Then
-            UpdateSynchronizeSettings()
+        If Not FLoadingSetting Then
+            If Me.txtSyncAutoRunInMinute.EditValue > 0 Then
+                UpdateSynchronizeSettings()
+            End If
         End If
     End Sub
 
