@@ -5,6 +5,7 @@ Public Class SmartSyncControlBaseMemberOnly
     Inherits SmartSyncControl
 
     Public Shared dtSetting As DataTable
+    Private FLoadingSetting As Boolean = False
     Private tmrMaster As System.Timers.Timer
     Private FEnabledSyncThreadToken As Boolean = True
     Private FSyncProcessBatchID As String
@@ -149,10 +150,11 @@ Public Class SmartSyncControlBaseMemberOnly
                         SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed {0}", Me.AcClientSocketSyncID), String.Format("Task: {0}", Me.AcClientSocketSyncID), Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
                     Catch ex As Exception
                         InvokeIfRequired_Label(lblNextProcessTime, "Process failed.")
+                        ProcessLog.Add(ex.ToString)
                         ProcessLogDetail = String.Format("Failed. {0}{1}", vbNewLine, ex)
                         ProcessStatus = ProcessStatusEnum.Failed
                         InvokeIfRequired_btnProcessState_SetImageIndex(btnProcessState, 1)
-                        SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID))
+                        SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID))
                         SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", Me.AcClientSocketSyncID), Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
                     Finally
                         DoProcessFinalized()
@@ -177,15 +179,15 @@ Public Class SmartSyncControlBaseMemberOnly
                                 .ExecuteNonQueryCommand(errMsgs)
                             End With
                             If errMsgs.Count > 0 Then
-                                SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", Me.AcClientSocketSyncID, errMsgs.Text), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID))
+                                SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, errMsgs.Text), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID))
                                 SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, errMsgs.Text), String.Format("Task: {0}", Me.AcClientSocketSyncID), Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
                             End If
                         Catch ex As Exception
+                            errMsgs.Add(ex.ToString)
                             If errMsgs.Count > 0 Then
-                                SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", Me.AcClientSocketSyncID, errMsgs.Text), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID))
+                                SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, errMsgs.Text), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID))
                                 SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", Me.AcClientSocketSyncID), Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
                             End If
-                            errMsgs.Add(ex.ToString)
                             ' If the log write throws, ProcessLog is replaced, so the dialog shows
                             ' this error rather than the run's own log.
                             ProcessLog = errMsgs
@@ -196,7 +198,7 @@ Public Class SmartSyncControlBaseMemberOnly
                         ProcessTriggerMethod = ProcessTriggerMethodEnum.Auto
                     End Try
                 Catch ex As Exception
-                    SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID))
+                    SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID))
                     SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", Me.AcClientSocketSyncID), Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
                     InvokeIfRequired_Label(lblNextProcessTime, String.Format("Next run: {0}", ProcessNextRunTime.ToString))
                     System.Windows.Forms.Application.DoEvents()
@@ -235,6 +237,7 @@ SkipProcess:
     Public Sub LoadSetting()
         Dim errMsgs As SmartAccErrMsgList = New SmartAccErrMsgList
         Try
+            FLoadingSetting = True
             ProcessAutoRunEnabled = False
             ' These are defaults used when no setting row is found for this sync ID.
             If Me.AcClientSocketSyncID = "Member" Or Me.AcClientSocketSyncID = "Stock" Then
@@ -274,6 +277,7 @@ SkipProcess:
             errMsgs.Add(ex.ToString)
             ProcessLog = errMsgs
         Finally
+            FLoadingSetting = False
             ' The first run delay depends only on the sync ID and applies even after an error: 1
             ' minute for CashSales, 3 for Member and Stock, 5 for the rest.
             If Me.AcClientSocketSyncID = "CashSales" Then
@@ -322,7 +326,7 @@ SkipProcess:
             With CMD
                 .SetParameter("AcClientSocketID", SmartClientEmbeddedDB.Instance.AcClientSocketID)
                 .SetParameter("AcClientSocketSyncID", Me.AcClientSocketSyncID)
-                .SetParameter("SyncAutoRunInMinute", Me.txtSyncAutoRunInMinute.EditValue)
+                .SetParameter("SyncAutoRunInMinute", If(Me.txtSyncAutoRunInMinute.EditValue > 0, Me.txtSyncAutoRunInMinute.EditValue, ProcessAutoRunInMinute))
                 If Me.chkSyncAutoRunEnabled.Checked = False Then
                     .SetParameter("SyncAutoRunEnabled", "Y")
                 Else
@@ -339,7 +343,7 @@ SkipProcess:
             ProcessLog = errMsgs
         End Try
         ProcessAutoRunEnabled = Not Me.chkSyncAutoRunEnabled.Checked
-        ProcessAutoRunInMinute = CType(Me.txtSyncAutoRunInMinute.EditValue, Integer)
+        If Me.txtSyncAutoRunInMinute.EditValue > 0 Then ProcessAutoRunInMinute = CType(Me.txtSyncAutoRunInMinute.EditValue, Integer)
     End Sub
 
     Private Sub btnProcessState_Click(sender As Object, e As EventArgs) Handles btnProcessState.Click
@@ -362,7 +366,7 @@ SkipProcess:
     Private Sub txtSyncAutoRunInMinute_ValueChanged(sender As Object, e As EventArgs) Handles txtSyncAutoRunInMinute.ValueChanged
         ' Only positive values are saved. Zero, the designer default, never reaches the server or
         ' ProcessAutoRunInMinute.
-        If Me.txtSyncAutoRunInMinute.EditValue > 0 Then
+        If Not FLoadingSetting AndAlso Me.txtSyncAutoRunInMinute.EditValue > 0 Then
             UpdateSynchronizeSettings()
         End If
     End Sub
