@@ -6,6 +6,7 @@ Public Class SmartSyncControlBasePOSUpdate
     ''' table serves all panels.
     ''' </summary>
     Public Shared dtSetting As System.Data.DataTable
+    Private FLoadingSetting As Boolean = False
     Private tmrMaster As System.Timers.Timer
     ''' <summary>
     ''' When False, timer ticks neither update the countdown nor start scheduled runs. The DoXxxNow
@@ -139,10 +140,11 @@ Public Class SmartSyncControlBasePOSUpdate
                                 SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed {0}", Me.AcClientSocketSyncID), String.Format("Task: {0}", Me.AcClientSocketSyncID), Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
                             Catch ex As Exception
                                 Me.InvokeIfRequired_Label(lblNextProcessTime, "Process failed.")
+                                Me.ProcessLog.Add(ex.ToString)
                                 Me.ProcessLogDetail = String.Format("Failed. {0}{1}", vbCrLf, ex)
                                 Me.ProcessStatus = SmartSyncControl.ProcessStatusEnum.Failed
                                 Me.InvokeIfRequired_btnProcessState_SetImageIndex(btnProcessState, 1)
-                                SmartIMSClientSocket.SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID), "", "")
+                                SmartIMSClientSocket.SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID), "", "")
                                 SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", Me.AcClientSocketSyncID), Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
                             Finally
                                 ' Runs after success and after an exception alike, so
@@ -170,14 +172,12 @@ Public Class SmartSyncControlBasePOSUpdate
                                     ' A failed history write is logged, but it does not change
                                     ' ProcessStatus.
                                     If errlist.Count > 0 Then
-                                        SmartIMSClientSocket.SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", Me.AcClientSocketSyncID, errlist.Text), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID), "", "")
+                                        SmartIMSClientSocket.SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, errlist.Text), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID), "", "")
                                         SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, errlist.Text), String.Format("Task: {0}", Me.AcClientSocketSyncID), Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
                                     End If
                                 Catch ex As Exception
-                                    If errlist.Count > 0 Then
-                                        SmartIMSClientSocket.SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", Me.AcClientSocketSyncID, errlist.Text), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID), "", "")
-                                        SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", Me.AcClientSocketSyncID), Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
-                                    End If
+                                    SmartIMSClientSocket.SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID), "", "")
+                                    SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", Me.AcClientSocketSyncID), Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
                                     errlist.Add(ex.ToString)
                                     ' If writing the history throws, ProcessLog is replaced with
                                     ' the write error. The status dialog then shows that error
@@ -191,7 +191,7 @@ Public Class SmartSyncControlBasePOSUpdate
                             ' Jumps past the handler below; the Finally still runs.
                             Exit Try
                         Catch ex As Exception
-                            SmartIMSClientSocket.SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID), "", "")
+                            SmartIMSClientSocket.SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID), "", "")
                             SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", Me.AcClientSocketSyncID), Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
                             Me.InvokeIfRequired_Label(lblNextProcessTime, String.Format("Next run: {0}", Me.ProcessNextRunTime.ToString))
                             Application.DoEvents()
@@ -236,6 +236,7 @@ Public Class SmartSyncControlBasePOSUpdate
     Public Sub LoadSetting()
         Dim lErrList As SmartAccErrMsgList = New SmartAccErrMsgList
         Try
+            FLoadingSetting = True
             ' The checkbox value and the per-ID default interval apply whenever no setting row is
             ' found. Member and Stock default to 5 minutes, everything else to 30.
             Me.ProcessAutoRunEnabled = Me.chkSyncAutoRunEnabled.Checked
@@ -258,8 +259,8 @@ Public Class SmartSyncControlBasePOSUpdate
                         ' any values set before the throw are kept.
                         Me.ProcessAutoRunInMinute = Convert.ToInt32(drAc.Item("SyncAutoRunInMinute"))
                         Me.chkSyncAutoRunEnabled.Checked = Me.ProcessAutoRunEnabled
-                        ' Assigning EditValue can raise ValueChanged, which saves the setting back
-                        ' to the server when it is above 0.
+                        ' Assigning EditValue can raise ValueChanged, which does not save while
+                        ' the setting is being loaded.
                         Me.txtSyncAutoRunInMinute.EditValue = Me.ProcessAutoRunInMinute
                     End If
                 Else
@@ -277,6 +278,7 @@ Public Class SmartSyncControlBasePOSUpdate
             lErrList.Add(ex.ToString)
             Me.ProcessLog = lErrList
         Finally
+            FLoadingSetting = False
             ' The first run is staggered by sync ID, even after a load error. CashSales starts
             ' after 1 minute, Member and Stock after 3, others after 5.
             If Me.AcClientSocketSyncID = "CashSales" Then
@@ -330,7 +332,7 @@ Public Class SmartSyncControlBasePOSUpdate
             Dim cmdUpdateSetting As SmartIMSClientSocket.SmartCommand = New SmartIMSClientSocket.SmartCommand("Exec pfSetAcClientSocketSyncAsSetting @AcClientSocketID#s, @AcClientSocketSyncID#s, @SyncAutoRunInMinute#n, @SyncAutoRunEnabled#s")
             cmdUpdateSetting.SetParameter("AcClientSocketID", SmartIMSClientSocket.SmartClientEmbeddedDB.Instance.AcClientSocketID)
             cmdUpdateSetting.SetParameter("AcClientSocketSyncID", Me.AcClientSocketSyncID)
-            cmdUpdateSetting.SetParameter("SyncAutoRunInMinute", Me.txtSyncAutoRunInMinute.EditValue)
+            cmdUpdateSetting.SetParameter("SyncAutoRunInMinute", If(Me.txtSyncAutoRunInMinute.EditValue > 0, Me.txtSyncAutoRunInMinute.EditValue, ProcessAutoRunInMinute))
             ' This is inverted compared with UpdateSynchronizeSettings. It reads Checked as it
             ' stands when Click is raised, then saves and applies the opposite.
             If Me.chkSyncAutoRunEnabled.Checked = False Then
@@ -352,7 +354,7 @@ Public Class SmartSyncControlBasePOSUpdate
         End Try
         ' Matches the inverted value sent above, so the local flag and the saved flag agree.
         Me.ProcessAutoRunEnabled = Not Me.chkSyncAutoRunEnabled.Checked
-        Me.ProcessAutoRunInMinute = Me.txtSyncAutoRunInMinute.EditValue
+        If Me.txtSyncAutoRunInMinute.EditValue > 0 Then Me.ProcessAutoRunInMinute = Me.txtSyncAutoRunInMinute.EditValue
     End Sub
 
     Private Sub btnProcessState_Click(sender As Object, e As EventArgs) Handles btnProcessState.Click
@@ -371,7 +373,7 @@ Public Class SmartSyncControlBasePOSUpdate
     Private Sub txtSyncAutoRunInMinute_ValueChanged(sender As Object, e As EventArgs) Handles txtSyncAutoRunInMinute.ValueChanged
         ' Zero or below is never saved. This covers the designer default of 0 before LoadSetting
         ' fills in a value.
-        If Me.txtSyncAutoRunInMinute.EditValue > 0 Then
+        If Not FLoadingSetting AndAlso Me.txtSyncAutoRunInMinute.EditValue > 0 Then
             Me.UpdateSynchronizeSettings()
         End If
     End Sub
