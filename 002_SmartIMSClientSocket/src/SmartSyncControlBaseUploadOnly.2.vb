@@ -40,6 +40,7 @@ Public Class SmartSyncControlBaseUploadOnly : Inherits SmartSyncControl
     ''' apply; otherwise the defaults are shown and a log line is written.
     ''' </summary>
     Public Shared dtSetting As DataTable
+    Private FLoadingSetting As Boolean = False
     Public Delegate Sub SetFormAccessCallBack(ByVal paramForm As cli00000)
     ''' <summary>
     ''' Auto-run starts off with a 30 minute interval until LoadSetting applies stored values.
@@ -70,14 +71,14 @@ Public Class SmartSyncControlBaseUploadOnly : Inherits SmartSyncControl
             Try
                 ' Built with "CashSales" for every instance, whatever this instance's
                 ' AcClientSocketSyncID is. If it throws, the watcher keeps no path and the failure
-                ' is swallowed.
+                ' is logged.
                 Me.FMySmartSyncFileManager = New SmartSyncFileManager("CashSales")
                 With Me.fsWatcherBatchCommand
                     .Path = Me.FMySmartSyncFileManager.TargetSyncCommandDirectory
                     .EnableRaisingEvents = True
                 End With
             Catch ex As Exception
-
+                SmartFileLogger.Instance.WriteToLog(String.Format("Failed to start batch command watcher. Task: {0}{1}{2}", Me.AcClientSocketSyncID, vbNewLine, ex.Message), "SmartSyncControlBaseUploadOnly_Load", "", "")
             End Try
             ' System.Timers.Timer with no synchronizing object, so Elapsed runs off the UI thread.
             ' This is why every control update goes through the InvokeIfRequired helpers.
@@ -159,10 +160,11 @@ Public Class SmartSyncControlBaseUploadOnly : Inherits SmartSyncControl
 
                             Catch ex As Exception
                                 InvokeIfRequired_Label(Me.lblNextProcessTime, "Process failed.")
+                                Me.ProcessLog.Add(ex.ToString)
                                 Me.ProcessLogDetail = String.Format("Failed. {0}{1}", vbNewLine, ex.ToString())
                                 Me.ProcessStatus = ProcessStatusEnum.Failed
                                 InvokeIfRequired_btnProcessState_SetImageIndex(Me.btnProcessState, 1)
-                                SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID), "", "")
+                                SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID), "", "")
 
                                 SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", Me.AcClientSocketSyncID), Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
 
@@ -189,15 +191,15 @@ Public Class SmartSyncControlBaseUploadOnly : Inherits SmartSyncControl
                                     ' change ProcessStatus.
                                     aSmartCommand.ExecuteNonQueryCommand(aSmartAccErrMsgList)
                                     If aSmartAccErrMsgList.Count > 0 Then
-                                        SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", Me.AcClientSocketSyncID, aSmartAccErrMsgList.Text), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID), "", "")
+                                        SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, aSmartAccErrMsgList.Text), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID), "", "")
                                         SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, aSmartAccErrMsgList.Text), String.Format("Task: {0}", Me.AcClientSocketSyncID), Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
                                     End If
                                 Catch ex As Exception
+                                    aSmartAccErrMsgList.Add(ex.ToString())
                                     If aSmartAccErrMsgList.Count > 0 Then
-                                        SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", Me.AcClientSocketSyncID, aSmartAccErrMsgList.Text), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID), "", "")
+                                        SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, aSmartAccErrMsgList.Text), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID), "", "")
                                         SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", Me.AcClientSocketSyncID), Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
                                     End If
-                                    aSmartAccErrMsgList.Add(ex.ToString())
                                     ' Only an exception from the logging command replaces the
                                     ' run's ProcessLog. That log then holds the logging error, not
                                     ' the run's errors.
@@ -208,7 +210,7 @@ Public Class SmartSyncControlBaseUploadOnly : Inherits SmartSyncControl
                                 Me.ProcessTriggerMethod = ProcessTriggerMethodEnum.Auto
                             End Try
                         Catch ex As Exception
-                            SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID), "", "")
+                            SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID), "", "")
                             SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", Me.AcClientSocketSyncID), Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
                             InvokeIfRequired_Label(Me.lblNextProcessTime, String.Format("Next run: {0}", Me.ProcessNextRunTime.ToString))
                             Application.DoEvents()
@@ -256,6 +258,7 @@ Public Class SmartSyncControlBaseUploadOnly : Inherits SmartSyncControl
     Public Sub LoadSetting()
         Dim aSmartAccErrMsgList As New SmartAccErrMsgList
         Try
+            FLoadingSetting = True
 
             Me.ProcessAutoRunEnabled = Me.chkSyncAutoRunEnabled.Checked
             ' Defaults used when no stored setting applies: 5 minutes for Member and Stock, 30 for
@@ -296,6 +299,7 @@ Public Class SmartSyncControlBaseUploadOnly : Inherits SmartSyncControl
             aSmartAccErrMsgList.Add(ex.ToString)
             Me.ProcessLog = aSmartAccErrMsgList
         Finally
+            FLoadingSetting = False
             If Me.AcClientSocketSyncID = "CashSales" Then
                 Me.ProcessNextRunTime = Now.AddMinutes(1)
             ElseIf Me.AcClientSocketSyncID = "Member" Or Me.AcClientSocketSyncID = "Stock" Then
@@ -342,7 +346,7 @@ Public Class SmartSyncControlBaseUploadOnly : Inherits SmartSyncControl
             Dim aSmartCommand As New SmartCommand("Exec pfSetAcClientSocketSyncAsSetting @AcClientSocketID#s, @AcClientSocketSyncID#s, @SyncAutoRunInMinute#n, @SyncAutoRunEnabled#s")
             aSmartCommand.SetParameter("AcClientSocketID", SmartClientEmbeddedDB.Instance.AcClientSocketID)
             aSmartCommand.SetParameter("AcClientSocketSyncID", Me.AcClientSocketSyncID)
-            aSmartCommand.SetParameter("SyncAutoRunInMinute", Me.txtSyncAutoRunInMinute.EditValue)
+            aSmartCommand.SetParameter("SyncAutoRunInMinute", If(Me.txtSyncAutoRunInMinute.EditValue > 0, Me.txtSyncAutoRunInMinute.EditValue, ProcessAutoRunInMinute))
             If Me.chkSyncAutoRunEnabled.Checked = False Then
                 aSmartCommand.SetParameter("SyncAutoRunEnabled", "Y")
             Else
@@ -360,7 +364,7 @@ Public Class SmartSyncControlBaseUploadOnly : Inherits SmartSyncControl
             Me.ProcessLog = aSmartAccErrMsgList
         End Try
         Me.ProcessAutoRunEnabled = Not (Me.chkSyncAutoRunEnabled.Checked)
-        Me.ProcessAutoRunInMinute = CInt(Me.txtSyncAutoRunInMinute.EditValue)
+        If Me.txtSyncAutoRunInMinute.EditValue > 0 Then Me.ProcessAutoRunInMinute = CInt(Me.txtSyncAutoRunInMinute.EditValue)
     End Sub
 
     ''' <summary>
@@ -380,7 +384,7 @@ Public Class SmartSyncControlBaseUploadOnly : Inherits SmartSyncControl
 
     Private Sub txtSyncAutoRunInMinute_ValueChanged(sender As Object, e As EventArgs) Handles txtSyncAutoRunInMinute.ValueChanged
         ' An interval of 0 or less is never saved. The designer's starting EditValue is 0.
-        If Me.txtSyncAutoRunInMinute.EditValue > 0 Then
+        If Not FLoadingSetting AndAlso Me.txtSyncAutoRunInMinute.EditValue > 0 Then
             Me.UpdateSynchronizeSettings()
         End If
     End Sub
