@@ -11,6 +11,7 @@ Public Class SmartSyncControlBaseUploadOnly
     ''' Shared by all tiles and looked up by AcClientSocketSyncID in LoadSetting.
     ''' </summary>
     Public Shared dtSetting As DataTable
+    Private FLoadingSetting As Boolean = False
     ''' <summary>
     ''' System.Timers.Timer raises Elapsed on thread-pool threads, so every UI update from the sync
     ''' path goes through the InvokeIfRequired helpers.
@@ -85,7 +86,7 @@ Public Class SmartSyncControlBaseUploadOnly
 
             Try
                 ' The command directory always comes from the "CashSales" file manager, whatever
-                ' this tile's AcClientSocketSyncID is. Failure is swallowed, and the watcher is
+                ' this tile's AcClientSocketSyncID is. Failure is logged, and the watcher is
                 ' then left without that path.
                 FMySmartSyncFileManager = New SmartSyncFileManager("CashSales")
                 With Me.fsWatcherBatchCommand
@@ -93,7 +94,7 @@ Public Class SmartSyncControlBaseUploadOnly
                     .EnableRaisingEvents = True
                 End With
             Catch ex As Exception
-
+                SmartFileLogger.Instance().WriteToLog($"Failed to start batch command watcher. Task: {AcClientSocketSyncID}{vbCrLf}{ex.Message}", "SmartSyncControlBaseUploadOnly_Load")
             End Try
 
             ' The one-second tick drives both the countdown label and the due check in DoSyncTask.
@@ -215,6 +216,7 @@ Public Class SmartSyncControlBaseUploadOnly
 
                                 Catch ex As Exception
                                     InvokeIfRequired_Label(lblNextProcessTime, $"Process failed.")
+                                    ProcessLog.Add(ex.ToString)
                                     ProcessLogDetail = $"Failed. {vbCrLf}{ex}"
 
                                     ProcessStatus = ProcessStatusEnum.Failed
@@ -262,6 +264,7 @@ Public Class SmartSyncControlBaseUploadOnly
                                         End If
 
                                     Catch ex As Exception
+                                        ProcessLogSave.Add(ex.ToString)
                                         If ProcessLogSave.Count > 0 Then
 
                                             'V1.1
@@ -271,7 +274,6 @@ Public Class SmartSyncControlBaseUploadOnly
                                         ' If saving the run log itself throws, ProcessLog is
                                         ' replaced by the save errors. The state button then shows
                                         ' those instead of the run's own entries.
-                                        ProcessLogSave.Add(ex.ToString)
                                         Me.ProcessLog = ProcessLogSave
 
                                     End Try
@@ -342,6 +344,7 @@ Public Class SmartSyncControlBaseUploadOnly
         Dim ProcessLogSave As SmartAccErrMsgList = New SmartAccErrMsgList
 
         Try
+            FLoadingSetting = True
 
             Me.ProcessAutoRunEnabled = False
             ' Fallback interval when no setting row is found: 5 minutes for Member and Stock, 30
@@ -384,6 +387,7 @@ Public Class SmartSyncControlBaseUploadOnly
             ProcessLogSave.Add(ex.ToString())
             Me.ProcessLog = ProcessLogSave
         Finally
+            FLoadingSetting = False
             ' Staggers the first run per sync type: CashSales after 1 minute, Member and Stock
             ' after 3, others after 5. This runs even when loading failed.
             If AcClientSocketSyncID = "CashSales" Then
@@ -445,7 +449,7 @@ Public Class SmartSyncControlBaseUploadOnly
                 .SetParameter("AcClientSocketID", SmartClientEmbeddedDB.Instance().AcClientSocketID)
                 .SetParameter("AcClientSocketSyncID", AcClientSocketSyncID)
 
-                .SetParameter("SyncAutoRunInMinute", Me.txtSyncAutoRunInMinute.EditValue)
+                .SetParameter("SyncAutoRunInMinute", If(Me.txtSyncAutoRunInMinute.EditValue > 0, Me.txtSyncAutoRunInMinute.EditValue, ProcessAutoRunInMinute))
                 ' Stores and applies the inverse of Checked; the same inversion is used for
                 ' ProcessAutoRunEnabled below so the two agree. Keep it in step with the Click
                 ' handler.
@@ -466,7 +470,7 @@ Public Class SmartSyncControlBaseUploadOnly
         End Try
 
         Me.ProcessAutoRunEnabled = Not Me.chkSyncAutoRunEnabled.Checked
-        Me.ProcessAutoRunInMinute = Me.txtSyncAutoRunInMinute.EditValue
+        If Me.txtSyncAutoRunInMinute.EditValue > 0 Then Me.ProcessAutoRunInMinute = Me.txtSyncAutoRunInMinute.EditValue
     End Sub
 
     Private Sub btnProcessState_Click(sender As Object, e As EventArgs) Handles btnProcessState.Click
@@ -488,7 +492,7 @@ Public Class SmartSyncControlBaseUploadOnly
     Private Sub txtSyncAutoRunInMinute_ValueChanged(sender As Object, e As EventArgs) Handles txtSyncAutoRunInMinute.ValueChanged
         ' Zero is not saved. An interval of 0 would make each run schedule the next one
         ' immediately.
-        If Me.txtSyncAutoRunInMinute.EditValue > 0 Then
+        If Not FLoadingSetting AndAlso Me.txtSyncAutoRunInMinute.EditValue > 0 Then
             UpdateSynchronizeSettings()
         End If
     End Sub
