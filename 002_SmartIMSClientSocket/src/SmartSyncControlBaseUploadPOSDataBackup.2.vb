@@ -8,6 +8,7 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
     ''' set there are used and the missing setting is logged.
     ''' </summary>
     Public Shared dtSetting As DataTable
+    Private FLoadingSetting As Boolean = False
 
     Dim tmrMaster As Timers.Timer
     Dim FMySmartSyncFileManager As SmartSyncFileManager
@@ -65,13 +66,15 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
             FEnabledSyncThreadToken = True
             Try
                 ' If creating the file manager or setting the watcher path fails, the error is
-                ' swallowed and the timer still starts.
+                ' logged and the timer still starts.
                 FMySmartSyncFileManager = New SmartSyncFileManager("POSDataBackup")
                 With fsWatcherBatchCommand
                     .Path = FMySmartSyncFileManager.TargetSyncCommandDirectory
                     .EnableRaisingEvents = True
                 End With
             Catch oErr As Exception
+                SmartFileLogger.Instance.WriteToLog($"Failed to start batch command watcher. Task: {AcClientSocketSyncID}{vbNewLine}{oErr.ToString}",
+                                                    "Load")
             End Try
             ' A System.Timers.Timer without a SynchronizingObject raises Elapsed on a pool thread,
             ' which is why every UI update goes through the InvokeIfRequired helpers.
@@ -173,6 +176,7 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
 
                             Catch oErr As Exception
                                 InvokeIfRequired_Label(lblNextProcessTime, "Process failed.")
+                                ProcessLog.Add(oErr.ToString)
                                 ProcessLogDetail = $"Failed. {vbNewLine}{oErr.ToString}"
                                 ProcessStatus = ProcessStatusEnum.Failed
                                 InvokeIfRequired_btnProcessState_SetImageIndex(btnProcessState, 1)
@@ -215,6 +219,7 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
                                                                           SyncProcessBatchID, True)
                                     End If
                                 Catch Ex As Exception
+                                    lErr.Add(Ex.ToString)
                                     If lErr.Count > 0 Then
                                         SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID}, {lErr.Text}",
                                                                             $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})")
@@ -223,7 +228,6 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
                                                                           AcClientSocketSyncID,
                                                                           SyncProcessBatchID, True)
                                     End If
-                                    lErr.Add(Ex.ToString)
                                     ProcessLog = lErr
                                 End Try
                                 ' Resetting the trigger to Auto means a manual trigger applies to
@@ -295,6 +299,7 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
     Sub LoadSetting()
         Dim lErr As New SmartAccErrMsgList
         Try
+            FLoadingSetting = True
             ' The defaults are auto run off, with an interval of 5 minutes for Member and Stock
             ' and 30 minutes for everything else.
             ProcessAutoRunEnabled = False
@@ -338,6 +343,7 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
             lErr.Add(oErr.ToString)
             ProcessLog = lErr
         Finally
+            FLoadingSetting = False
             ' The first run is staggered by task: CashSales after 1 minute, Member and Stock after
             ' 3, and all others after 5.
             If AcClientSocketSyncID = "CashSales" Then
@@ -390,7 +396,7 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
             oCmd = New SmartCommand("Exec pfSetAcClientSocketSyncAsSetting @AcClientSocketID#s, @AcClientSocketSyncID#s, @SyncAutoRunInMinute#n, @SyncAutoRunEnabled#s")
             oCmd.SetParameter("AcClientSocketID", SmartClientEmbeddedDB.Instance.AcClientSocketID)
             oCmd.SetParameter("AcClientSocketSyncID", AcClientSocketSyncID)
-            oCmd.SetParameter("SyncAutoRunInMinute", txtSyncAutoRunInMinute.EditValue)
+            oCmd.SetParameter("SyncAutoRunInMinute", If(txtSyncAutoRunInMinute.EditValue > 0, txtSyncAutoRunInMinute.EditValue, ProcessAutoRunInMinute))
             If chkSyncAutoRunEnabled.Checked = False Then
                 oCmd.SetParameter("SyncAutoRunEnabled", "Y")
             Else
@@ -410,7 +416,7 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
         ' Both the value saved and the value applied are the opposite of Checked as read here.
         ' This method is only called from the checkbox Click handler.
         ProcessAutoRunEnabled = Not chkSyncAutoRunEnabled.Checked
-        ProcessAutoRunInMinute = CInt(txtSyncAutoRunInMinute.EditValue)
+        If txtSyncAutoRunInMinute.EditValue > 0 Then ProcessAutoRunInMinute = CInt(txtSyncAutoRunInMinute.EditValue)
     End Sub
 
     Private Sub btnProcessState_Click(ByVal sender As System.Object, e As EventArgs) Handles btnProcessState.Click
@@ -429,7 +435,7 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
     Private Sub txtSyncAutoRunInMinute_ValueChanged(sender As Object, e As EventArgs) Handles txtSyncAutoRunInMinute.ValueChanged
         ' Zero is neither saved nor applied, so the running interval keeps its last positive
         ' value.
-        If txtSyncAutoRunInMinute.EditValue > 0 Then
+        If Not FLoadingSetting AndAlso txtSyncAutoRunInMinute.EditValue > 0 Then
             UpdateSynchronizeSettings()
         End If
 
