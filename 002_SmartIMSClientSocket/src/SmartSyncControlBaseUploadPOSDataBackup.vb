@@ -16,6 +16,7 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
   ''' Shared by all instances. LoadSetting looks up each control's row by AcClientSocketSyncID.
   ''' </summary>
   Public Shared dtSetting As DataTable
+  Private FLoadingSetting As Boolean = False
 
   Private tmrMaster As System.Timers.Timer
   Private FMySmartSyncFileManager As SmartSyncFileManager
@@ -68,7 +69,7 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
 
   ''' <summary>
   ''' The watcher and timer are started only at runtime. If the watcher setup fails, the error is
-  ''' ignored and the timer still starts.
+  ''' logged and the timer still starts.
   ''' </summary>
   Private Sub SmartSyncControlBaseUploadPOSDataBackup_Load(sender As Object, e As EventArgs) Handles Me.Load
     If Not Me.DesignMode Then
@@ -81,7 +82,7 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
           .EnableRaisingEvents = True
         End With
       Catch ex As Exception
-
+        SmartFileLogger.Instance.WriteToLog(String.Format("Failed to start batch command watcher. Task: {0}{1}{2}", Me.AcClientSocketSyncID, vbCrLf, ex.Message), "Load", "", "")
       End Try
 
       tmrMaster = New System.Timers.Timer(1000)
@@ -177,11 +178,12 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
                   Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
               Catch ex As Exception
                 Me.InvokeIfRequired_Label(lblNextProcessTime, "Process failed.")
+                Me.ProcessLog.Add(ex.ToString)
                 Me.ProcessLogDetail = String.Format("Failed. {0}{1}", vbCrLf, ex)
                 Me.ProcessStatus = ProcessStatusEnum.Failed
                 Me.InvokeIfRequired_btnProcessState_SetImageIndex(btnProcessState, 1)
                 Dim exToString As String = ex.Message
-                SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", Me.AcClientSocketSyncID, exToString),
+                SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, exToString),
                   String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, FSyncProcessBatchID), "", "")
                 SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, exToString),
                   String.Format("Task: {0}", Me.AcClientSocketSyncID),
@@ -210,15 +212,16 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
                     .ExecuteNonQueryCommand(FSetAcClientSocketSyncLog)
                   End With
                   If FSetAcClientSocketSyncLog.Count > 0 Then
-                    SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", Me.AcClientSocketSyncID, FSetAcClientSocketSyncLog.Text),
+                    SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, FSetAcClientSocketSyncLog.Text),
                       String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, FSyncProcessBatchID), "", "")
                     SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, FSetAcClientSocketSyncLog.Text),
                       String.Format("Task: {0}", Me.AcClientSocketSyncID),
                       Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
                   End If
                 Catch ex As Exception
+                  FSetAcClientSocketSyncLog.Add(ex.ToString)
                   If FSetAcClientSocketSyncLog.Count > 0 Then
-                    SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", Me.AcClientSocketSyncID, FSetAcClientSocketSyncLog.Text),
+                    SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, FSetAcClientSocketSyncLog.Text),
                         String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, FSyncProcessBatchID), "", "")
                     SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message),
                       String.Format("Task: {0}", Me.AcClientSocketSyncID),
@@ -226,7 +229,6 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
                   End If
                   ' If the server log write itself fails, ProcessLog is replaced by this list. The
                   ' status button then shows this error rather than the run's own log.
-                  FSetAcClientSocketSyncLog.Add(ex.ToString)
                   Me.ProcessLog = FSetAcClientSocketSyncLog
                 End Try
 
@@ -235,7 +237,7 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
                 Me.ProcessTriggerMethod = ProcessTriggerMethodEnum.Auto
               End Try
             Catch ex As Exception
-              SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0}", Me.AcClientSocketSyncID, ex.Message),
+              SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message),
                    String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, FSyncProcessBatchID), "", "")
               SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message),
                   String.Format("Task: {0}", Me.AcClientSocketSyncID),
@@ -291,6 +293,7 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
   Public Sub LoadSetting()
     Dim FLog As New SmartAccErrMsgList
     Try
+      FLoadingSetting = True
       ProcessAutoRunEnabled = False
       If Me.AcClientSocketSyncID = "Member" Or Me.AcClientSocketSyncID = "Stock" Then
         ProcessAutoRunInMinute = 5
@@ -308,8 +311,8 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
             Me.ProcessAutoRunEnabled = FRow.Item("SyncAutoRunEnabled").ToString.Equals("Y")
             Me.ProcessAutoRunInMinute = Convert.ToInt32(FRow.Item("SyncAutoRunInMinute"))
             Me.chkSyncAutoRunEnabled.Checked = Me.ProcessAutoRunEnabled
-            ' Setting EditValue raises ValueChanged. A positive value writes the setting straight
-            ' back to the server through UpdateSynchronizeSettings.
+            ' Setting EditValue raises ValueChanged, which does not save while the setting is
+            ' being loaded.
             Me.txtSyncAutoRunInMinute.EditValue = Me.ProcessAutoRunInMinute
           End If
         Else
@@ -331,6 +334,7 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
       Me.ProcessLog = FLog
       Exit Sub
     Finally
+      FLoadingSetting = False
       ' This runs even after the Exit Sub in the Catch, so the first run is always delayed.
       ' CashSales waits 1 minute, Member and Stock 3, others 5, which staggers the controls at
       ' startup.
@@ -385,7 +389,7 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
       With FCommand
         .SetParameter("AcClientSocketID", SmartClientEmbeddedDB.Instance.AcClientSocketID)
         .SetParameter("AcClientSocketSyncID", Me.AcClientSocketSyncID)
-        .SetParameter("SyncAutoRunInMinute", Me.txtSyncAutoRunInMinute.EditValue)
+        .SetParameter("SyncAutoRunInMinute", If(Me.txtSyncAutoRunInMinute.EditValue > 0, Me.txtSyncAutoRunInMinute.EditValue, ProcessAutoRunInMinute))
         If chkSyncAutoRunEnabled.Checked = False Then
           .SetParameter("SyncAutoRunEnabled", "Y")
         Else
@@ -403,7 +407,7 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
       Me.ProcessLog = FLog
     End Try
     Me.ProcessAutoRunEnabled = Not chkSyncAutoRunEnabled.Checked
-    Me.ProcessAutoRunInMinute = txtSyncAutoRunInMinute.EditValue
+    If txtSyncAutoRunInMinute.EditValue > 0 Then Me.ProcessAutoRunInMinute = txtSyncAutoRunInMinute.EditValue
   End Sub
 
   Private Sub btnProcessState_Click(sender As Object, e As EventArgs) Handles btnProcessState.Click
@@ -422,7 +426,7 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
   ''' through here.
   ''' </summary>
   Private Sub txtSyncAutoRunInMinute_ValueChanged(sender As Object, e As EventArgs) Handles txtSyncAutoRunInMinute.ValueChanged
-    If txtSyncAutoRunInMinute.EditValue > 0 Then
+    If Not FLoadingSetting AndAlso txtSyncAutoRunInMinute.EditValue > 0 Then
       UpdateSynchronizeSettings()
     End If
   End Sub
