@@ -18,6 +18,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
     ''' falls back to the built-in defaults.
     ''' </summary>
     Public Shared dtSetting As DataTable
+    Private FLoadingSetting As Boolean = False
 
     Private tmrMaster As System.Timers.Timer
 
@@ -81,6 +82,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
                     .EnableRaisingEvents = True
                 End With
             Catch ex As Exception
+                SmartFileLogger.Instance.WriteToLog($"Failed to start batch command watcher. Task: {Me.AcClientSocketSyncID}{vbCrLf}{ex.Message}", "Load", "", "")
             End Try
 
             ' System.Timers.Timer raises Elapsed on a thread-pool thread every second (AutoReset
@@ -191,6 +193,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
 
                     Catch ex As Exception
                         Me.InvokeIfRequired_Label(Me.lblNextProcessTime, $"Process failed.")
+                        Me.ProcessLog.Add(ex.ToString)
                         Me.ProcessLogDetail = $"Failed. {vbCrLf}{ex}"
                         Me.ProcessStatus = ProcessStatusEnum.Failed
                         Me.InvokeIfRequired_btnProcessState_SetImageIndex(Me.btnProcessState, 1)
@@ -223,10 +226,8 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
                             SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {Me.AcClientSocketSyncID} - {MyErrMsg.Text}", $"Task: {Me.AcClientSocketSyncID}", Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
                         End If
                     Catch ex As Exception
-                        If MyErrMsg.Count > 0 Then
-                            SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {Me.AcClientSocketSyncID}: {MyErrMsg.Text}", $"Task: {Me.AcClientSocketSyncID} ({FSyncProcessBatchID})", "", "")
-                            SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {Me.AcClientSocketSyncID} - {ex.Message}", $"Task: {Me.AcClientSocketSyncID}", Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
-                        End If
+                        SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {Me.AcClientSocketSyncID}: {MyErrMsg.Text}{ex.Message}", $"Task: {Me.AcClientSocketSyncID} ({FSyncProcessBatchID})", "", "")
+                        SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {Me.AcClientSocketSyncID} - {ex.Message}", $"Task: {Me.AcClientSocketSyncID}", Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
 
                         ' The exception replaces ProcessLog, so the btnProcessState dialog shows
                         ' it.
@@ -265,6 +266,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
     Public Sub LoadSetting()
         Dim MyErrMsg As New SmartAccErrMsgList
         Try
+            FLoadingSetting = True
             Me.ProcessAutoRunEnabled = False
             ' Built-in defaults apply when no setting row exists: 5 minutes for Member and Stock,
             ' 30 for everything else. Auto-run is off.
@@ -309,6 +311,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
             MyErrMsg.Add(ex.ToString)
             Me.ProcessLog = MyErrMsg
         Finally
+            FLoadingSetting = False
             ' First runs after loading are offset regardless of the auto-run flag: CashSales after
             ' 1 minute, Member and Stock after 3, others after 5.
             If Me.AcClientSocketSyncID = "CashSales" Then
@@ -362,7 +365,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
             Dim MyCommand As New SmartCommand("Exec pfSetAcClientSocketSyncAsSetting @AcClientSocketID#s, @AcClientSocketSyncID#s, @SyncAutoRunInMinute#n, @SyncAutoRunEnabled#s")
             MyCommand.SetParameter("AcClientSocketID", SmartClientEmbeddedDB.Instance.AcClientSocketID)
             MyCommand.SetParameter("AcClientSocketSyncID", Me.AcClientSocketSyncID)
-            MyCommand.SetParameter("SyncAutoRunInMinute", Me.txtSyncAutoRunInMinute.EditValue)
+            MyCommand.SetParameter("SyncAutoRunInMinute", If(Me.txtSyncAutoRunInMinute.EditValue > 0, Me.txtSyncAutoRunInMinute.EditValue, ProcessAutoRunInMinute))
             If Not chkSyncAutoRunEnabled.Checked Then
                 MyCommand.SetParameter("SyncAutoRunEnabled", "Y")
             Else
@@ -381,7 +384,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
         End Try
 
         Me.ProcessAutoRunEnabled = Not chkSyncAutoRunEnabled.Checked
-        Me.ProcessAutoRunInMinute = Me.txtSyncAutoRunInMinute.EditValue
+        If Me.txtSyncAutoRunInMinute.EditValue > 0 Then Me.ProcessAutoRunInMinute = Me.txtSyncAutoRunInMinute.EditValue
     End Sub
 
     Private Sub btnProcessState_Click(sender As Object, e As EventArgs) Handles btnProcessState.Click
@@ -398,7 +401,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
     Private Sub txtSyncAutoRunInMinute_ValueChanged(sender As Object, e As EventArgs) Handles txtSyncAutoRunInMinute.ValueChanged
         ' Zero or negative values are never saved. This also keeps the designer's initial 0 from
         ' writing to the server.
-        If Me.txtSyncAutoRunInMinute.EditValue > 0 Then
+        If Not FLoadingSetting AndAlso Me.txtSyncAutoRunInMinute.EditValue > 0 Then
             UpdateSynchronizeSettings()
         End If
     End Sub
