@@ -34,6 +34,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
     ''' AcClientSocketSyncID.
     ''' </summary>
     Public Shared dtSetting As DataTable
+    Private FLoadingSetting As Boolean = False
     Private tmrMaster As Timers.Timer
     Private FMySmartSyncFileManager As SmartSyncFileManager
     Private FEnabledSyncThreadToken As Boolean = True
@@ -67,7 +68,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
             ' Load sets the token back to True, overriding any value set before the control
             ' loaded.
             FEnabledSyncThreadToken = True
-            ' Errors setting up the file manager or watcher are dropped so the timer below still
+            ' Errors setting up the file manager or watcher are logged so the timer below still
             ' starts.
             Try
                 FMySmartSyncFileManager = New SmartSyncFileManager("POSTerminalShift")
@@ -77,7 +78,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
                 End With
 
             Catch ex As Exception
-
+                SmartFileLogger.Instance.WriteToLog($"Failed to start batch command watcher. Task: {AcClientSocketSyncID}{ControlChars.NewLine}{ex.Message}", "Load")
             End Try
 
             tmrMaster = New System.Timers.Timer(1000) ' Set up the timer for 1 second
@@ -175,11 +176,12 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
 
                             Catch ex As Exception
                                 InvokeIfRequired_Label(lblNextProcessTime, "Process failed.")
+                                Me.ProcessLog.Add(ex.ToString)
                                 ProcessLogDetail = $"Failed. {ControlChars.NewLine}{ex.ToString()}"
                                 Me.ProcessStatus = ProcessStatusEnum.Failed
                                 InvokeIfRequired_btnProcessState_SetImageIndex(btnProcessState, 1)
 
-                                SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})") '20022917
+                                SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})") '20022917
                                 SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, True) '20022912
 
                             Finally
@@ -206,15 +208,15 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
                                         .ExecuteNonQueryCommand(xLogMain)
                                     End With
                                     If xLogMain.Count > 0 Then
-                                        SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})") '20022917
+                                        SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {xLogMain.Text}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})") '20022917
                                         SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {xLogMain.Text}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, True) '20022912
                                     End If
                                 Catch ex As Exception
+                                    xLogMain.Add(ex.ToString())
                                     If xLogMain.Count > 0 Then
-                                        SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})") '20022917
+                                        SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {xLogMain.Text}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})") '20022917
                                         SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, True) '20022912
                                     End If
-                                    xLogMain.Add(ex.ToString())
                                     ProcessLog = xLogMain
                                 End Try
                                 ' The trigger goes back to Auto after every run, so a manual
@@ -223,7 +225,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
                             End Try
 
                         Catch ex As Exception
-                            SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})") '20022917
+                            SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})") '20022917
                             SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, True) '20022912
                             InvokeIfRequired_Label(lblNextProcessTime, $"Next run: {ProcessNextRunTime.ToString()}")
                             '20020309
@@ -291,6 +293,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
         Dim xLog As SmartAccErrMsgList = New SmartAccErrMsgList
 
         Try
+            FLoadingSetting = True
             ProcessAutoRunEnabled = False
             If Me.AcClientSocketSyncID = "Member" Or Me.AcClientSocketSyncID = "Stock" Then
                 ProcessAutoRunInMinute = 5
@@ -329,6 +332,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
             xLog.Add(ex.ToString())
             ProcessLog = xLog
         Finally
+            FLoadingSetting = False
             ' The first run is staggered by task: CashSales after 1 minute, Member and Stock after
             ' 3, and the rest after 5. This applies even when loading failed.
             If Me.AcClientSocketSyncID = "CashSales" Then
@@ -388,7 +392,11 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
             With tmpCommand
                 .SetParameter("AcClientSocketID", SmartClientEmbeddedDB.Instance.AcClientSocketID) '20022910
                 .SetParameter("AcClientSocketSyncID", Me.AcClientSocketSyncID)
-                .SetParameter("SyncAutoRunInMinute", Me.txtSyncAutoRunInMinute.EditValue)
+                If Me.txtSyncAutoRunInMinute.EditValue > 0 Then
+                    .SetParameter("SyncAutoRunInMinute", Me.txtSyncAutoRunInMinute.EditValue)
+                Else
+                    .SetParameter("SyncAutoRunInMinute", ProcessAutoRunInMinute)
+                End If
                 If Not Me.chkSyncAutoRunEnabled.Checked Then
                     .SetParameter("SyncAutoRunEnabled", "Y")
                 Else
@@ -406,7 +414,9 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
             ProcessLog = xLog
         End Try
         ProcessAutoRunEnabled = Not Me.chkSyncAutoRunEnabled.Checked
-        ProcessAutoRunInMinute = Me.txtSyncAutoRunInMinute.EditValue
+        If Me.txtSyncAutoRunInMinute.EditValue > 0 Then
+            ProcessAutoRunInMinute = Me.txtSyncAutoRunInMinute.EditValue
+        End If
 
     End Sub
 
@@ -430,7 +440,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
     ''' Zero or negative intervals are never saved or applied.
     ''' </summary>
     Private Sub txtSyncAutoRunInMinute_ValueChanged(sender As Object, e As EventArgs) Handles txtSyncAutoRunInMinute.ValueChanged
-        If Me.txtSyncAutoRunInMinute.EditValue > 0 Then
+        If Not FLoadingSetting AndAlso Me.txtSyncAutoRunInMinute.EditValue > 0 Then
             UpdateSynchronizeSettings()
         End If
     End Sub
