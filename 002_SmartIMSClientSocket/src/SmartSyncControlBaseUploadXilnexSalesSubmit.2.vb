@@ -76,7 +76,7 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
             FEnabledSyncThreadToken = True
 
             Try
-                ' If this fails, the error is swallowed. The timer still starts, but
+                ' If this fails, the error is logged. The timer still starts, but
                 ' FMySmartSyncFileManager stays Nothing.
                 FMySmartSyncFileManager = New SmartSyncFileManager("XilnexSalesSubmit")
 
@@ -85,6 +85,7 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
                     .EnableRaisingEvents = True
                 End With
             Catch ex As Exception
+                SmartFileLogger.Instance.WriteToLog($"Failed to watch command directory for Task: {AcClientSocketSyncID}{vbCrLf}{ex.Message}", "Load", "", "")
             End Try
 
             ' Ticks every 1000 ms. Without a SynchronizingObject, Elapsed is raised on thread-pool
@@ -209,6 +210,7 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
                             Catch ex As Exception
 
                                 InvokeIfRequired_Label(lblNextProcessTime, "Process failed.")
+                                ProcessLog.Add(ex.ToString)
                                 ProcessLogDetail = $"Failed. {vbCrLf}{ex}"
                                 ProcessStatus = ProcessStatusEnum.Failed
                                 InvokeIfRequired_btnProcessState_SetImageIndex(btnProcessState, 1)
@@ -249,12 +251,12 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
                                     End If
 
                                 Catch ex As Exception
+                                    FErrorMessage.Add(ex.ToString)
                                     If FErrorMessage.Count > 0 Then
                                         SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID}, {FErrorMessage.Text}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})", "", "")
                                         SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, True)
                                     End If
 
-                                    FErrorMessage.Add(ex.ToString)
                                     ProcessLog = FErrorMessage
                                 End Try
 
@@ -328,10 +330,12 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
     End Sub
 
     Public Shared dtSetting As DataTable
+    Private FLoadingSetting As Boolean = False
     Sub LoadSetting()
         Dim FErrorMessage As New SmartAccErrMsgList
 
         Try
+            FLoadingSetting = True
 
             ' Defaults are set first so a missing table, a missing row or a read error still
             ' leaves a usable interval.
@@ -383,6 +387,7 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
             ProcessLog = FErrorMessage
 
         Finally
+            FLoadingSetting = False
             ' Staggers the first run after loading: CashSales after 1 minute, Member and Stock
             ' after 3, all others after 5. This keeps the tiles from all starting at once.
             If AcClientSocketSyncID = "CashSales" Then
@@ -445,7 +450,7 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
             Dim cmd As New SmartCommand("Exec pfSetAcClientSocketSyncAsSetting @AcClientSocketID#s, @AcClientSocketSyncID#s, @SyncAutoRunInMinute#n, @SyncAutoRunEnabled#s")
             cmd.SetParameter("AcClientSocketID", SmartClientEmbeddedDB.Instance.AcClientSocketID)
             cmd.SetParameter("AcClientSocketSyncID", AcClientSocketSyncID)
-            cmd.SetParameter("SyncAutoRunInMinute", txtSyncAutoRunInMinute.EditValue)
+            cmd.SetParameter("SyncAutoRunInMinute", If(txtSyncAutoRunInMinute.EditValue > 0, txtSyncAutoRunInMinute.EditValue, ProcessAutoRunInMinute))
 
             ' Inverted compared with UpdateSynchronizeSettings: an unchecked box stores "Y". This
             ' stores the new state only if Checked still holds the pre-click state when Click is
@@ -472,7 +477,7 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
         ' Same inversion as the parameter above, so the running switch matches the value that was
         ' stored.
         ProcessAutoRunEnabled = Not chkSyncAutoRunEnabled.Checked
-        ProcessAutoRunInMinute = txtSyncAutoRunInMinute.EditValue
+        If txtSyncAutoRunInMinute.EditValue > 0 Then ProcessAutoRunInMinute = txtSyncAutoRunInMinute.EditValue
 
     End Sub
     Private Sub btnProcessState_Click(sender As Object, e As EventArgs) Handles btnProcessState.Click
@@ -494,7 +499,7 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
     Private Sub txtSyncAutoRunInMinute_ValueChanged(sender As Object, e As EventArgs) Handles txtSyncAutoRunInMinute.ValueChanged
         'trigger ony if value is more than Zero
         '----------------------------------------
-        If txtSyncAutoRunInMinute.EditValue > 0 Then
+        If Not FLoadingSetting AndAlso txtSyncAutoRunInMinute.EditValue > 0 Then
 
             UpdateSynchronizeSettings()
 
