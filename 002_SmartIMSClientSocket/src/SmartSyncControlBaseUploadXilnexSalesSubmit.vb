@@ -13,6 +13,7 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
     ''' Shared by all instances. LoadSetting looks up each task's row in it by AcClientSocketSyncID.
     ''' </summary>
     Public Shared dtSetting As DataTable
+    Private FLoadingSetting As Boolean = False
     Private tmrMaster As System.Timers.Timer
     Private FMySmartSyncFileManager As SmartSyncFileManager
     Private FEnabledSyncThreadToken As Boolean = True
@@ -64,7 +65,7 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
                     .EnableRaisingEvents = True
                 End With
             Catch ex As Exception
-
+                SmartFileLogger.Instance.WriteToLog(String.Format("Failed to initialise batch command watcher for Task: {0}{1}{2}", AcClientSocketSyncID, vbCrLf, ex.ToString), "Load", "", "")
             End Try
 
             ' Created only at run time so the designer never starts sync runs. It ticks every 1000
@@ -154,6 +155,7 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
                                 SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed {0}", AcClientSocketSyncID), String.Format("Task: {0}", AcClientSocketSyncID), AcClientSocketSyncID, SyncProcessBatchID, True)
                             Catch ex As Exception
                                 InvokeIfRequired_Label(lblNextProcessTime, "Process failed.")
+                                ProcessLog.Add(ex.ToString)
                                 ProcessLogDetail = String.Format("Failed. {0}{1}", vbCrLf, ex)
                                 ProcessStatus = SmartSyncControl.ProcessStatusEnum.Failed
                                 InvokeIfRequired_btnProcessState_SetImageIndex(btnProcessState, 1)
@@ -188,11 +190,11 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
                                         SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, ErrMsg.Text), String.Format("Task: {0}", AcClientSocketSyncID), AcClientSocketSyncID, SyncProcessBatchID, True)
                                     End If
                                 Catch ex As Exception
+                                    ErrMsg.Add(ex.ToString)
                                     If ErrMsg.Count > 0 Then
                                         SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, ErrMsg.Text), String.Format("Task: {0} ({1})", AcClientSocketSyncID, SyncProcessBatchID), "", "")
                                         SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", AcClientSocketSyncID), AcClientSocketSyncID, SyncProcessBatchID, True)
                                     End If
-                                    ErrMsg.Add(ex.ToString)
                                     ' If the logging command throws, ProcessLog is replaced by the
                                     ' logging error. The state button then shows that error
                                     ' instead of the run's own log.
@@ -259,6 +261,7 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
     Public Sub LoadSetting()
         Dim ErrMsg As New SmartAccErrMsgList
         Try
+            FLoadingSetting = True
             ' Defaults apply when no setting row exists: auto-run off, and an interval of 5
             ' minutes for Member and Stock or 30 for the rest.
             ProcessAutoRunEnabled = False
@@ -302,6 +305,7 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
             ErrMsg.Add(ex.ToString)
             Me.ProcessLog = ErrMsg
         Finally
+            FLoadingSetting = False
             ' Runs even after an error, so the first run is always staggered by task. CashSales
             ' waits 1 minute, Member and Stock 3, and everything else 5.
             If AcClientSocketSyncID = "CashSales" Then
@@ -353,7 +357,7 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
             With New SmartCommand("Exec pfSetAcClientSocketSyncAsSetting @AcClientSocketID#s, @AcClientSocketSyncID#s, @SyncAutoRunInMinute#n, @SyncAutoRunEnabled#s")
                 .SetParameter("AcClientSocketID", SmartClientEmbeddedDB.Instance.AcClientSocketID)
                 .SetParameter("AcClientSocketSyncID", AcClientSocketSyncID)
-                .SetParameter("SyncAutoRunInMinute", txtSyncAutoRunInMinute.EditValue)
+                .SetParameter("SyncAutoRunInMinute", If(txtSyncAutoRunInMinute.EditValue > 0, txtSyncAutoRunInMinute.EditValue, ProcessAutoRunInMinute))
                 If Not Me.chkSyncAutoRunEnabled.Checked Then
                     .SetParameter("SyncAutoRunEnabled", "Y")
                 Else
@@ -370,7 +374,7 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
             Me.ProcessLog = ErrMsg
         End Try
         ProcessAutoRunEnabled = Not chkSyncAutoRunEnabled.Checked
-        ProcessAutoRunInMinute = CInt(txtSyncAutoRunInMinute.EditValue)
+        If txtSyncAutoRunInMinute.EditValue > 0 Then ProcessAutoRunInMinute = CInt(txtSyncAutoRunInMinute.EditValue)
     End Sub
     Private Sub btnProcessState_Click(sender As Object, e As EventArgs) Handles btnProcessState.Click
         Using frmLog As New cli20020ProcessLog
@@ -390,7 +394,7 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
     ''' tick.
     ''' </summary>
     Private Sub txtSyncAutoRunInMinute_ValueChanged(sender As Object, e As EventArgs) Handles txtSyncAutoRunInMinute.ValueChanged
-        If txtSyncAutoRunInMinute.EditValue > 0 Then
+        If Not FLoadingSetting AndAlso txtSyncAutoRunInMinute.EditValue > 0 Then
             UpdateSynchronizeSettings()
         End If
     End Sub
