@@ -63,6 +63,7 @@ Public Class SmartSyncFileManager
             IO.File.Copy(paramFullFileName, vNewFullFileName, True)
         Catch ex As Exception
             SmartFileLogger.Instance.WriteToLog(String.Format("Failed to copy: {0} to {1}{2}{2}{3}", paramFullFileName, vNewFullFileName, vbCrLf, ex.Message), "DoProcessBatchFile", "", "")
+            Return False
         End Try
         Try
             IO.File.Delete(paramFullFileName)
