@@ -65,6 +65,7 @@ Public Class SmartSyncFileManager
         Dim mErrorMessage As String
         Dim mSyncCommandFullFileName As String
         Dim mResult As Boolean = False
+        Dim mCopied As Boolean = False
 
         mSyncCommandFullFileName = String.Format("{0}{1}", _
             FTargetSyncCommandDirectory_Processed, paramFileName)
@@ -74,6 +75,7 @@ Public Class SmartSyncFileManager
             File.Copy(paramFullFileName, _
                       mSyncCommandFullFileName, _
                       True)
+            mCopied = True
         Catch ex As Exception
             mErrorMessage = String.Format("Failed to copy: {0} to {1}{2}{2}{3}", _
                 paramFullFileName, mSyncCommandFullFileName, vbCrLf, ex.Message)
@@ -81,8 +83,8 @@ Public Class SmartSyncFileManager
         End Try
 
         Try
-            ' This runs whether or not the copy succeeded.
-            File.Delete(paramFullFileName)
+            ' The source is removed only when the copy succeeded.
+            If mCopied Then File.Delete(paramFullFileName)
         Catch ex As Exception
             mErrorMessage = String.Format("Failed to remove: {0}{1}{1}{2}", _
                 paramFullFileName, vbCrLf, ex.Message)
