@@ -79,6 +79,7 @@ Public Class SmartThreadWorkerDocumentPosting
             AddHandler MyWorker.ProgressChanged, AddressOf WorkerProgressChanged
             AddHandler MyWorker.RunWorkerCompleted, AddressOf WorkerCompleted
 
+            FIsMyWorkerWorkDone = False
             MyWorker.RunWorkerAsync()
         End If
     End Sub
@@ -111,7 +112,7 @@ Public Class SmartThreadWorkerDocumentPosting
                         Application.DoEvents()
 
                         ' And evaluates both sides, so both columns must exist in every row. Any
-                        ' exception ends the whole run, is swallowed, and the busy flag is still
+                        ' exception ends the whole run, is logged, and the busy flag is still
                         ' cleared.
                         If vDataRow.Item("DocumentType").ToString = "Cash Sales" And vDataRow.Item("IsPostStock").ToString = "N" Then
                             vExecSQL = New SmartCommand("Exec dbo.pfDocumentThreadPostingCusCashSalesStock @DocumentNo#s, @SyncUserID#s")
@@ -149,7 +150,7 @@ Public Class SmartThreadWorkerDocumentPosting
             End If
 
         Catch ex As Exception
-
+            SmartFileLogger.Instance.WriteToLog(String.Format("Document posting failed.{0}{1}", vbCrLf, ex.ToString), "DoDocumentPosting", "", "")
         Finally
             FIsMyWorkerWorkDone = True
         End Try
