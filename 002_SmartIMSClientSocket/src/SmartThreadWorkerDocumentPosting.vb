@@ -60,6 +60,7 @@ Public Class SmartThreadWorkerDocumentPosting
             AddHandler MyWorker.DoWork, AddressOf WorkerDoWork
             AddHandler MyWorker.ProgressChanged, AddressOf WorkerProgressChanged
             AddHandler MyWorker.RunWorkerCompleted, AddressOf WorkerCompleted
+            FIsMyWorkerWorkDone = False
             MyWorker.RunWorkerAsync()
 
         End If
@@ -141,6 +142,7 @@ Public Class SmartThreadWorkerDocumentPosting
             End If
 
         Catch ex As Exception
+            SmartFileLogger.Instance.WriteToLog(String.Format("Document posting failed.{0}{1}", vbCrLf, ex.ToString), "DoDocumentPosting", "", "")
 
         Finally
             FIsMyWorkerWorkDone = True
