@@ -300,7 +300,7 @@ Public Class SmartUpdaterInfo
                 Dim fileWithPath = System.IO.Path.GetDirectoryName(SmartUpdaterInfo.Instance.ProgramPath) & "\" & dr("ScriptFileName").ToString
                 If System.IO.File.Exists(fileWithPath) Then
                     ' to split sql script since GO must need to be single command
-                    Dim Reg = New System.Text.RegularExpressions.Regex("^GO", System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.Multiline)
+                    Dim Reg = New System.Text.RegularExpressions.Regex("^GO[ \t]*\r?$", System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.Multiline)
                     Dim sqlList() As String = Reg.Split(System.IO.File.ReadAllText(fileWithPath))
 
                     Dim CmdErrorListScript As New SmartAccErrMsgList
@@ -314,6 +314,7 @@ Public Class SmartUpdaterInfo
                             ' the next batch. A thrown exception stops the remaining batches.
                             cmd.ExecuteNonQueryCommand(CmdErrorListScript)
                         Catch ex As Exception
+                            CmdErrorListScript.Add(ex.ToString)
                             needBreak = True
                             Exit For
                         End Try
@@ -321,10 +322,11 @@ Public Class SmartUpdaterInfo
                     ' The script is marked as run only when no batch reported an error.
                     If CmdErrorListScript.Count = 0 Then
                         ' update fully sucess to database
-                        cmd.SQL = "UPDATE AcSmartUpdater SET IsScriptRun = @IsScriptRun#s, ScriptRunCount = ScriptRunCount + 1, IsScriptRunHasError = @IsScriptRunHasError#s, ScriptRunDate=GetDate() WHERE ProductName = @ProductName#s AND ProductBuild = @ProductBuild#s AND ScriptSeq = @ScriptSeq#s "
+                        cmd.SQL = "UPDATE AcSmartUpdater SET IsScriptRun = @IsScriptRun#s, ScriptRunCount = ScriptRunCount + 1, IsScriptRunHasError = @IsScriptRunHasError#s, ScriptRunDate=GetDate() WHERE ProductName = @ProductName#s AND ProductVersion = @ProductVersion#s AND ProductBuild = @ProductBuild#s AND ScriptSeq = @ScriptSeq#s "
                         cmd.SetParameter("IsScriptRun", "Y")
                         cmd.SetParameter("IsScriptRunHasError", "N")
                         cmd.SetParameter("ProductName", dr("ProductName").ToString)
+                        cmd.SetParameter("ProductVersion", dr("ProductVersion").ToString)
                         cmd.SetParameter("ProductBuild", dr("ProductBuild").ToString)
                         cmd.SetParameter("ScriptSeq", dr("ScriptSeq").ToString)
                         ' Errors from this status update go into the same list, which is not
@@ -333,11 +335,12 @@ Public Class SmartUpdaterInfo
                     Else
                         ' IsScriptRun stays 'N', so the row is tried again on the next run while
                         ' its count allows. ErrorLog holds at most 4000 characters.
-                        cmd.SQL = "UPDATE AcSmartUpdater SET ScriptRunCount = ScriptRunCount + 1, IsScriptRunHasError = @IsScriptRunHasError#s, ErrorLog = @ErrorLog#s, ScriptRunDate=GetDate() WHERE ProductName = @ProductName#s AND ProductBuild = @ProductBuild#s AND ScriptSeq = @ScriptSeq#s "
+                        cmd.SQL = "UPDATE AcSmartUpdater SET ScriptRunCount = ScriptRunCount + 1, IsScriptRunHasError = @IsScriptRunHasError#s, ErrorLog = @ErrorLog#s, ScriptRunDate=GetDate() WHERE ProductName = @ProductName#s AND ProductVersion = @ProductVersion#s AND ProductBuild = @ProductBuild#s AND ScriptSeq = @ScriptSeq#s "
                         cmd.SetParameter("IsScriptRunHasError", "Y")
                         cmd.SetParameter("ErrorLog", CmdErrorListScript.Text)
 
                         cmd.SetParameter("ProductName", dr("ProductName").ToString)
+                        cmd.SetParameter("ProductVersion", dr("ProductVersion").ToString)
                         cmd.SetParameter("ProductBuild", dr("ProductBuild").ToString)
                         cmd.SetParameter("ScriptSeq", dr("ScriptSeq").ToString)
                         cmd.ExecuteNonQueryCommand(CmdErrorListScript)
@@ -365,7 +368,7 @@ Public Class SmartUpdaterInfo
     ''' in a SmartSwitcherX subfolder.
     ''' </summary>
     Public Shared Sub DoSwitch_x86_x64()
-        Dim SmartSwitcherXProcess() As Process = System.Diagnostics.Process.GetProcessesByName("SmartSwitchX")
+        Dim SmartSwitcherXProcess() As Process = System.Diagnostics.Process.GetProcessesByName("SmartSwitcherX")
         Dim P As New Process
         For Each P In SmartSwitcherXProcess
             P.Kill()
