@@ -353,9 +353,9 @@ Public Class SmartUpdaterInfo
                 If IO.File.Exists(ScriptFile) Then
 
                     ' GO is a batch separator understood by client tools, not T-SQL the server
-                    ' accepts. Each line starting with GO therefore splits the file, and every
+                    ' accepts. Each line holding only GO therefore splits the file, and every
                     ' piece is sent as its own command.
-                    Dim rxt As New System.Text.RegularExpressions.Regex("^GO", System.Text.RegularExpressions.RegexOptions.Multiline Or System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                    Dim rxt As New System.Text.RegularExpressions.Regex("^GO[ \t]*\r?$", System.Text.RegularExpressions.RegexOptions.Multiline Or System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                     Dim str As String = IO.File.ReadAllText(ScriptFile)
                     Dim rt As String() = rxt.Split(str)
                     Dim el As New SmartAccErrMsgList
@@ -367,6 +367,7 @@ Public Class SmartUpdaterInfo
                         Catch ex As Exception
                             ' An exception abandons the remaining batches of this script. The
                             ' error list then decides which status update below is written.
+                            el.Add(ex.ToString)
                             Exit For
                         End Try
                     Next
@@ -376,18 +377,20 @@ Public Class SmartUpdaterInfo
                         ' Failure only increases the count and stores the log, so the script is
                         ' retried until the count passes 3.
                         If el.Count = 0 Then
-                            .SQL = "UPDATE AcSmartUpdater SET IsScriptRun = @IsScriptRun#s, ScriptRunCount = ScriptRunCount + 1, IsScriptRunHasError = @IsScriptRunHasError#s, ScriptRunDate=GetDate() WHERE ProductName = @ProductName#s AND ProductBuild = @ProductBuild#s AND ScriptSeq = @ScriptSeq#s "
+                            .SQL = "UPDATE AcSmartUpdater SET IsScriptRun = @IsScriptRun#s, ScriptRunCount = ScriptRunCount + 1, IsScriptRunHasError = @IsScriptRunHasError#s, ScriptRunDate=GetDate() WHERE ProductName = @ProductName#s AND ProductVersion = @ProductVersion#s AND ProductBuild = @ProductBuild#s AND ScriptSeq = @ScriptSeq#s "
                             .SetParameter("IsScriptRun", "Y")
                             .SetParameter("IsScriptRunHasError", "N")
                             .SetParameter("ProductName", row("ProductName").ToString)
+                            .SetParameter("ProductVersion", row("ProductVersion").ToString)
                             .SetParameter("ProductBuild", row("ProductBuild").ToString)
                             .SetParameter("ScriptSeq", row("ScriptSeq").ToString)
                             .ExecuteNonQueryCommand(el)
                         Else
-                            .SQL = "UPDATE AcSmartUpdater SET ScriptRunCount = ScriptRunCount + 1, IsScriptRunHasError = @IsScriptRunHasError#s, ErrorLog = @ErrorLog#s, ScriptRunDate=GetDate() WHERE ProductName = @ProductName#s AND ProductBuild = @ProductBuild#s AND ScriptSeq = @ScriptSeq#s "
+                            .SQL = "UPDATE AcSmartUpdater SET ScriptRunCount = ScriptRunCount + 1, IsScriptRunHasError = @IsScriptRunHasError#s, ErrorLog = @ErrorLog#s, ScriptRunDate=GetDate() WHERE ProductName = @ProductName#s AND ProductVersion = @ProductVersion#s AND ProductBuild = @ProductBuild#s AND ScriptSeq = @ScriptSeq#s "
                             .SetParameter("IsScriptRunHasError", "Y")
                             .SetParameter("ErrorLog", el.Text)
                             .SetParameter("ProductName", row("ProductName").ToString)
+                            .SetParameter("ProductVersion", row("ProductVersion").ToString)
                             .SetParameter("ProductBuild", row("ProductBuild").ToString)
                             .SetParameter("ScriptSeq", row("ScriptSeq").ToString)
                             .ExecuteNonQueryCommand(el)
@@ -408,8 +411,8 @@ Public Class SmartUpdaterInfo
     End Function
 
     Public Shared Sub DoSwitch_x86_x64()
-        ' Close SmartSwitchX.exe If it Running
-        Dim Processes As Process() = Process.GetProcessesByName("SmartSwitchX")
+        ' Close SmartSwitcherX.exe If it Running
+        Dim Processes As Process() = Process.GetProcessesByName("SmartSwitcherX")
         Dim SmartSwitchX As New Process
         For Each SmartSwitchX In Processes
             SmartSwitchX.Kill()
@@ -600,7 +603,7 @@ Public Class SmartUpdaterInfo
         Dim ScriptFile As String = Application.StartupPath & "\DynaMod_ClientSocket_2023_1_Build0003_MultiThreadEnabled.sql"
 
         If File.Exists(ScriptFile) Then
-            Dim rxt As New Regex("^GO", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
+            Dim rxt As New Regex("^GO[ \t]*\r?$", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
             Dim str As String = File.ReadAllText(ScriptFile)
             Dim rt As String() = rxt.Split(str)
             Dim minValue As String = String.Empty
@@ -617,7 +620,8 @@ Public Class SmartUpdaterInfo
                         Dim cmd As New SmartCommand(tf)
                         cmd.ExecuteNonQueryCommandRawSQL(err)
                         If err.Count <> 0 Then
-                            Exit For
+                            SmartClientEmbeddedDB.Instance.WritePropertyDynaModRunScript("IsRunScript_DynaMod_MultiThreadEnabled", "N")
+                            Return False
                         End If
                     Catch ex As Exception
                         ' An exception marks the script as not run and stops at once, so the next
@@ -631,6 +635,7 @@ Public Class SmartUpdaterInfo
             Next
 
             SmartClientEmbeddedDB.Instance.WritePropertyDynaModRunScript("IsRunScript_DynaMod_MultiThreadEnabled", "Y")
+            Return True
 
         Else
             ' A missing script file is also recorded as "N", so the script is attempted again on
