@@ -750,9 +750,9 @@ Public Class SmartUpdaterInfo
                 FilePath = Path.GetDirectoryName(Instance.ProgramPath) & "\" & DR("ScriptFileName").ToString
                 If File.Exists(FilePath) = True Then
                     ' GO is a batch separator for client tools and is not T-SQL. The file is
-                    ' therefore split at every line that starts with 'GO' in any case, and the
+                    ' therefore split at every line that holds only 'GO' in any case, and the
                     ' separator text itself is dropped.
-                    Reg = New Regex("^GO", RegexOptions.IgnoreCase Or RegexOptions.Multiline)
+                    Reg = New Regex("^GO[ \t]*\r?$", RegexOptions.IgnoreCase Or RegexOptions.Multiline)
                     AllScripts = Reg.Split(File.ReadAllText(FilePath))
                     AllErrorMsgList = New SmartAccErrMsgList
                     ' Every batch reuses the same command object with only SQL replaced, and empty
@@ -764,25 +764,28 @@ Public Class SmartUpdaterInfo
                         Catch ex As Exception
                             ' A thrown exception skips the remaining batches of this file. Only
                             ' AllErrorMsgList decides which UPDATE below is run.
+                            AllErrorMsgList.Add(ex.ToString)
                             Exit For
                         End Try
                     Next
 
                     If AllErrorMsgList.Count = 0 Then
                         'Successfully run the script, update the script is run & run history
-                        SMC.SQL = "UPDATE AcSmartUpdater SET IsScriptRun = @IsScriptRun#s, ScriptRunCount = ScriptRunCount + 1, IsScriptRunHasError = @IsScriptRunHasError#s, ScriptRunDate=GetDate() WHERE ProductName = @ProductName#s AND ProductBuild = @ProductBuild#s AND ScriptSeq = @ScriptSeq#s "
+                        SMC.SQL = "UPDATE AcSmartUpdater SET IsScriptRun = @IsScriptRun#s, ScriptRunCount = ScriptRunCount + 1, IsScriptRunHasError = @IsScriptRunHasError#s, ScriptRunDate=GetDate() WHERE ProductName = @ProductName#s AND ProductVersion = @ProductVersion#s AND ProductBuild = @ProductBuild#s AND ScriptSeq = @ScriptSeq#s "
                         SMC.SetParameter("IsScriptRun", "Y")
                         SMC.SetParameter("IsScriptRunHasError", "N")
                         SMC.SetParameter("ProductName", DR("ProductName").ToString)
+                        SMC.SetParameter("ProductVersion", DR("ProductVersion").ToString)
                         SMC.SetParameter("ProductBuild", DR("ProductBuild").ToString)
                         SMC.SetParameter("ScriptSeq", DR("ScriptSeq").ToString)
                         SMC.ExecuteNonQueryCommand(AllErrorMsgList)
                     Else
                         'update only the script run history to database
-                        SMC.SQL = "UPDATE AcSmartUpdater SET ScriptRunCount = ScriptRunCount + 1, IsScriptRunHasError = @IsScriptRunHasError#s, ErrorLog = @ErrorLog#s, ScriptRunDate=GetDate() WHERE ProductName = @ProductName#s AND ProductBuild = @ProductBuild#s AND ScriptSeq = @ScriptSeq#s "
+                        SMC.SQL = "UPDATE AcSmartUpdater SET ScriptRunCount = ScriptRunCount + 1, IsScriptRunHasError = @IsScriptRunHasError#s, ErrorLog = @ErrorLog#s, ScriptRunDate=GetDate() WHERE ProductName = @ProductName#s AND ProductVersion = @ProductVersion#s AND ProductBuild = @ProductBuild#s AND ScriptSeq = @ScriptSeq#s "
                         SMC.SetParameter("IsScriptRunHasError", "Y")
                         SMC.SetParameter("ErrorLog", AllErrorMsgList.Text)
                         SMC.SetParameter("ProductName", DR("ProductName").ToString)
+                        SMC.SetParameter("ProductVersion", DR("ProductVersion").ToString)
                         SMC.SetParameter("ProductBuild", DR("ProductBuild").ToString)
                         SMC.SetParameter("ScriptSeq", DR("ScriptSeq").ToString)
                         SMC.ExecuteNonQueryCommand(AllErrorMsgList)
@@ -818,7 +821,7 @@ Public Class SmartUpdaterInfo
         Dim existingBuildString As String = String.Empty
         Dim changeBuildString As String = String.Empty
 
-        ByProcessName = Process.GetProcessesByName("SmartSwitchX")
+        ByProcessName = Process.GetProcessesByName("SmartSwitcherX")
         ProcessInstance = New Process
 
         For Each P As Process In ByProcessName
@@ -1021,7 +1024,7 @@ Public Class SmartUpdaterInfo
             ' The script file name is fixed and read from the startup folder.
             AllScriptPath = Application.StartupPath & "\" & "DynaMod_ClientSocket_2023_1_Build0003_MultiThreadEnabled.sql"
             If File.Exists(AllScriptPath) = True Then
-                Reg = New Regex("^GO", RegexOptions.IgnoreCase Or RegexOptions.Multiline)
+                Reg = New Regex("^GO[ \t]*\r?$", RegexOptions.IgnoreCase Or RegexOptions.Multiline)
                 AllScripts = Reg.Split(File.ReadAllText(AllScriptPath))
 
                 strsqlResult = String.Empty
@@ -1046,7 +1049,12 @@ Public Class SmartUpdaterInfo
                         index = index + 1
                     End If
                 Next
-                SmartClientEmbeddedDB.Instance.WritePropertyDynaModRunScript("IsRunScript_DynaMod_MultiThreadEnabled", "Y")
+                If Errmsg.Count = 0 Then
+                    SmartClientEmbeddedDB.Instance.WritePropertyDynaModRunScript("IsRunScript_DynaMod_MultiThreadEnabled", "Y")
+                    Return True
+                End If
+                SmartClientEmbeddedDB.Instance.WritePropertyDynaModRunScript("IsRunScript_DynaMod_MultiThreadEnabled", "N")
+                Return False
             Else
                 SmartClientEmbeddedDB.Instance.WritePropertyDynaModRunScript("IsRunScript_DynaMod_MultiThreadEnabled", "N")
                 Return False
