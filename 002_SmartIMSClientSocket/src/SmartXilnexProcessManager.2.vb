@@ -54,7 +54,7 @@ Public Class SmartXilnexProcessManager
         objParams = New SmartSQLClientCommand("Select * from AcXilnexStore where IsActive = 'Y'")
         objDT = objParams.ExecuteDataTable(objMsgList)
         If objDT.Rows.Count > 0 Then
-            objParams = New SmartSQLClientCommand("Select 1 from AcXilnexSalesSubmit where DocumentNo = @DocumentNo#s ")
+            objParams = New SmartSQLClientCommand("Select 1 from AcXilnexDepositSalesSubmit where DocumentNo = @DocumentNo#s ")
             objParams.SetParameter("DocumentNo", Documentno)
             objDT = objParams.ExecuteDataTable(objMsgList)
             If objDT.Rows.Count = 0 Then
@@ -532,6 +532,9 @@ Public Class SmartXilnexProcessManager
                     objDT = objParams.ExecuteDataTable(objMsgList)
                     If objDT.Rows.Count > 0 Then
                         If XilnexUpdateDepositStockList(objDT.Rows(0).Item("ReceiptNo").ToString) Then
+                            objParams = New SmartSQLClientCommand("Select d.* , d.StockID  as AcXilnexItemID, axsssl1.XilnexOrderItemID  as CurrentXilnexOrderItemID ,axsssl.* from accsd d  join accsm m on d.DocumentNo = m.DocumentNo left join AcXilnexSalesSubmitStockList axsssl1 on m.documentno = axsssl1.documentno and d.StockID = CAST(axsssl1.AcXilnexItemID AS NVARCHAR)  and d.ItemNo = axsssl1.ItemNo left join AcXilnexSalesSubmitStockList axsssl on d.StockID = CAST(axsssl.AcXilnexItemID AS NVARCHAR)  and d.ItemNo = axsssl.ItemNo and  m.RefundReceiptNo  = axsssl.DocumentNo  where d.DocumentNo = @DocumentNo#s ")
+                            objParams.SetParameter("DocumentNo", Documentno.ToString)
+                            objDTDT = objParams.ExecuteDataTable(objMsgList)
                         Else
                             Exit Sub
                         End If
@@ -1533,8 +1536,8 @@ Public Class SmartXilnexProcessManager
                 Else
 
                     objCmd = New SmartSQLClientCommand("Update AcXilnexDepositSalesSubmit Set IsCompletedSales = @IsCompletedSales#s,IsPostToSalesInvoice = @IsPostToSalesInvoice#s, LastSubmittedDate = @LastSubmittedDate#t where DocumentNo = @DocumentNo#s")
-                    objCmd.SetParameter("IsCompletedSales", "Y")
-                    objCmd.SetParameter("IsPostToSalesInvoice", "Y")
+                    objCmd.SetParameter("IsCompletedSales", "N")
+                    objCmd.SetParameter("IsPostToSalesInvoice", "N")
                     objCmd.SetParameter("LastSubmittedDate", Date.Now)
                     objCmd.SetParameter("DocumentNo", HoldSalesDocumentno)
                     objCmd.ExecuteNonQueryCommand()
