@@ -76,7 +76,7 @@ Public Class SmartXilnexProcessManager
             Case > 0
 
 
-                Dim sqlcmdSalesSubmit = New SmartSQLClientCommand("Select 1 from AcXilnexSalesSubmit where DocumentNo = @DocumentNo#s ")
+                Dim sqlcmdSalesSubmit = New SmartSQLClientCommand("Select 1 from AcXilnexDepositSalesSubmit where DocumentNo = @DocumentNo#s ")
                 sqlcmdSalesSubmit.SetParameter("DocumentNo", Documentno)
                 Dim dtSalesSubmit As DataTable = sqlcmdSalesSubmit.ExecuteDataTable(ErrMsgList)
 
@@ -641,6 +641,7 @@ Public Class SmartXilnexProcessManager
                                 If XilnexUpdateDepositStockList(dtAcCSMOri.Rows(0).Item("ReceiptNo").ToString) = False Then
                                     Exit Sub
                                 End If
+                                dtAcCSD = sqlcmdAcCSD.ExecuteDataTable(ErrMsgList)
                             Else
                                 Exit Sub
                             End If
@@ -1734,8 +1735,8 @@ Public Class SmartXilnexProcessManager
                         Else
                             Dim sqlcmdUpdateCompleted As New SmartSQLClientCommand("Update AcXilnexDepositSalesSubmit Set IsCompletedSales = @IsCompletedSales#s,IsPostToSalesInvoice = @IsPostToSalesInvoice#s, LastSubmittedDate = @LastSubmittedDate#t where DocumentNo = @DocumentNo#s")
                             With sqlcmdUpdateCompleted
-                                .SetParameter("IsCompletedSales", "Y")
-                                .SetParameter("IsPostToSalesInvoice", "Y")
+                                .SetParameter("IsCompletedSales", "N")
+                                .SetParameter("IsPostToSalesInvoice", "N")
                                 .SetParameter("LastSubmittedDate", DateTime.Now)
                                 .SetParameter("DocumentNo", HoldSalesDocumentno)
                             End With
