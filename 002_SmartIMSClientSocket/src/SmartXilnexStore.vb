@@ -59,9 +59,10 @@ Public Class SmartXilnexStore_SalesAPI_AddPayment_Response
     Public Property status As String
     Public Property warning As String
     ''' <summary>
-    ''' Without a JsonProperty attribute, Newtonsoft matches this property only to a key named
-    ''' "_error", not "error".
+    ''' The JsonProperty attribute makes Newtonsoft match this property to the key named
+    ''' "error".
     ''' </summary>
+    <Newtonsoft.Json.JsonProperty("error")>
     Public Property _error As String
     Public Property data As New SmartXilnexStore_SalesAPI_AddPayment_Response_Data
 
