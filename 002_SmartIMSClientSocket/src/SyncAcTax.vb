@@ -54,7 +54,10 @@ Public Class SyncAcTax
                     .Parameters.Add("@TaxOption", SqlDbType.NVarChar).Value = rowSource("TaxOption")
                     .Parameters.Add("@GstTax", SqlDbType.Decimal).Value = rowSource("TaxPercent")
                     .Parameters.Add("@TaxType", SqlDbType.NVarChar).Value = rowSource("TaxType")
-                    eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync(com).Result
+                    Dim eRscRow As SmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(com).Result
+                    If eRscRow.Count > 0 Then
+                        eRscMaster.Add(eRscRow.Text)
+                    End If
                 End With
             End Using
 
@@ -66,8 +69,8 @@ Public Class SyncAcTax
 
         ' Deletion is skipped once any error is recorded. If the server select had failed,
         ' dtServerData would hold no rows, and every local code would otherwise look stale and be
-        ' deleted.
-        If eRscMaster.Count = 0 Then
+        ' deleted. It also runs only on a fresh download, when the server returns every code.
+        If eRscMaster.Count = 0 AndAlso IsFreshDownloadAll = True Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
             InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtAcGstTax.Rows.Count)
 
