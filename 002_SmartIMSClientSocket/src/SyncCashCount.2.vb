@@ -145,10 +145,12 @@ Public Class SyncCashCount
                 Try
                     Dim sqlCmdScript As New SmartCommand(strB.ToString)
                     ' The header and all its details run as one script in a single call.
-                    sqlCmdScript.ExecuteNonQueryCommand(eRscMaster)
-                    ' eRscMaster holds the errors of the whole run. After any earlier failure, no
-                    ' later document is marked as sent, even when its own script succeeded.
-                    If eRscMaster.Count = 0 Then
+                    sqlCmdScript.ExecuteNonQueryCommand(eRscDetail)
+                    ' eRscDetail holds the errors of this document's script only. They are added to
+                    ' eRscMaster, and the document is marked as sent only when it has none.
+                    If eRscDetail.Count > 0 Then
+                        eRscMaster.Add(eRscDetail.Text)
+                    Else
 
                         Dim sqlCmdU As New SqlCommand
                         sqlCmdU.CommandType = Data.CommandType.StoredProcedure
@@ -180,5 +182,6 @@ Public Class SyncCashCount
             SmartDBLogger.Instance.WriteToLog(String.Format("End Cash Count {0}{1}", vbCrLf, eRscMaster.Text), String.Format("{0} ({1})", "Cash Count Upload", SyncProcessBatchID), AcClientSocketSyncID, SyncProcessBatchID, False)
         End If
     End Sub
+
 
 End Class
