@@ -105,12 +105,12 @@ Public Class SyncCashCount
                 Dim cmd2 As New SmartCommand(sb.ToString())
                 ' Header and details go out in a single command, so they are sent together rather
                 ' than row by row.
+                Dim errCountBefore As Integer = eRscMaster.Count
                 cmd2.ExecuteNonQueryCommand(eRscMaster)
 
-                ' The sync flag is set only when eRscMaster is empty. eRscMaster also holds errors
-                ' from earlier documents in this run. After the first error, no later document in
-                ' the run gets flagged.
-                If eRscMaster.Count = 0 Then
+                ' The sync flag is set only when this document's upload added no error to
+                ' eRscMaster. Errors from earlier documents in this run do not block it.
+                If eRscMaster.Count = errCountBefore Then
                     Dim psCom As New SqlClient.SqlCommand
                     psCom.CommandType = CommandType.StoredProcedure
                     psCom.CommandText = "pfSyncAcCashCountUpdateSync"
