@@ -45,9 +45,12 @@ Public Class SyncCashCountType
                 cmd.Parameters.Add("@EditBy", SqlDbType.NVarChar).Value = row("EditBy")
                 cmd.Parameters.Add("@EditDate", SqlDbType.DateTime).Value = row("EditDate")
                 cmd.Parameters.Add("@Stamp", SqlDbType.Int).Value = row("Stamp")
-                ' Each upsert's result replaces eRscMaster. After the loop it holds the outcome of
-                ' the last call, or of the server fetch when no rows came back.
-                eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync(cmd).Result()
+                ' Each upsert's errors are appended to eRscMaster, so every failed row stays in the
+                ' list the caller reads.
+                Dim eUpsertMsg As SmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(cmd).Result()
+                If eUpsertMsg.Count > 0 Then
+                    eRscMaster.Add(eUpsertMsg.Text)
+                End If
             End Using
         Next
 
