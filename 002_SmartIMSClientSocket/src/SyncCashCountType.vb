@@ -45,7 +45,10 @@ Public Class SyncCashCountType
                     .Parameters.Add("@EditBy", SqlDbType.NVarChar).Value = rowSource("EditBy")
                     .Parameters.Add("@EditDate", SqlDbType.DateTime).Value = rowSource("EditDate")
                     .Parameters.Add("@Stamp", SqlDbType.Int).Value = rowSource("Stamp")
-                    eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync(com).Result
+                    Dim eRscUpsert As SmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(com).Result
+                    If eRscUpsert.Count > 0 Then
+                        eRscMaster.Add(eRscUpsert.Text)
+                    End If
                 End With
             End Using
 
