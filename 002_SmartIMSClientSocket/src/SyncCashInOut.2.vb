@@ -102,9 +102,11 @@ Public Class SyncCashInOut
                         vSearchCmd.SetParameter("DocumentNo", row("DocumentNo").ToString)
                         Dim eSearchMsg As New SmartAccErrMsgList
                         Dim vSearchTable As DataTable = vSearchCmd.ExecuteDataTable(eSearchMsg)
-                        ' When the lookup returns no row, nothing is added to eRscMaster and the
-                        ' record is not marked synced.
-                        If vSearchTable.Rows.Count > 0 Then
+                        ' When the lookup fails or returns no row, the error is added to eRscMaster
+                        ' and the record is not marked synced.
+                        If vSearchTable Is Nothing OrElse vSearchTable.Rows.Count = 0 Then
+                            eRscMaster.Add(row("DocumentNo").ToString & " - " & vExecMsg.Text & eSearchMsg.Text & vbCr)
+                        Else
                             If vSearchTable.Rows(0)(0).ToString = row("DocumentTime").ToString Then
                                 Dim vUpdateSyncCmd As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand
                                 vUpdateSyncCmd.CommandType = CommandType.StoredProcedure
@@ -139,5 +141,6 @@ Public Class SyncCashInOut
             SmartFileLogger.Instance.WriteToLog("End", String.Format("{0} ({1})", "Cash In/Out Upload", SyncProcessBatchID))
         End If
     End Sub
+
 
 End Class
