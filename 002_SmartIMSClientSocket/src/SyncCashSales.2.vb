@@ -184,13 +184,13 @@ Partial Public Class SyncCashSales
 
             Try
                 Dim _cmdToServer As New SmartCommand(sbProductScript.ToString)
+                Dim vErrCountBefore As Integer = erscMaster.Count
                 _cmdToServer.ExecuteNonQueryCommand(erscMaster)
 
-                ' A member is marked synced only while erscMaster holds no errors at all. That
-                ' includes errors added before this method was called and errors from earlier
-                ' rows, so after the first failure the remaining rows are still uploaded but left
-                ' unmarked.
-                If erscMaster.Count = 0 Then
+                ' A member is marked synced only when its own upload added no errors to
+                ' erscMaster. Errors recorded before this method was called or on earlier rows
+                ' do not stop later rows from being marked.
+                If erscMaster.Count = vErrCountBefore Then
                     Dim lcmd As New SmartCommand("Exec pfSyncAcCardUpdateSync @Code#s")
                     With lcmd
                         .SetParameter("Code", dataRB("Code").ToString)
@@ -283,12 +283,13 @@ Partial Public Class SyncCashSales
                 Dim erscTemp As New SmartAccErrMsgList
                 Try
                     Dim _cmdToServer As New SmartCommand(strBldScript.ToString)
+                    Dim vErrCountBefore As Integer = erscMaster.Count
                     _cmdToServer.ExecuteNonQueryCommand(erscMaster)
 
 
-                    ' An order's IsSync is set to Y only while erscMaster is still empty, which
-                    ' follows the same rule as new members.
-                    If erscMaster.Count = 0 Then
+                    ' An order's IsSync is set to Y only when its own upload added no errors to
+                    ' erscMaster, which follows the same rule as new members.
+                    If erscMaster.Count = vErrCountBefore Then
 
                         Dim scmd As New SmartCommand("UPDATE AcShoppe2GoOnlineOrder SET IsSync = 'Y' WHERE AcShoppe2GoOnlineOrderID = @AcShoppe2GoOnlineOrderID#s")
 
@@ -387,11 +388,12 @@ Partial Public Class SyncCashSales
 
             Try
                 Dim _cmdToServer As New SmartCommand(sbProductScript.ToString)
+                Dim vErrCountBefore As Integer = erscMaster.Count
                 _cmdToServer.ExecuteNonQueryCommand(erscMaster)
 
-                ' The local flag is set only while erscMaster is empty, so one earlier error
-                ' leaves every later document unmarked.
-                If erscMaster.Count = 0 Then
+                ' The local flag is set only when this document's upload added no errors to
+                ' erscMaster, so earlier errors do not leave later documents unmarked.
+                If erscMaster.Count = vErrCountBefore Then
                     Dim lcmd As New SmartCommand("Exec pfSyncAcCSMPaymentSettleUpdateSync @DocumentNo#s")
                     With lcmd
                         .SetParameter("DocumentNo", dataRB("DocumentNo").ToString)
