@@ -70,6 +70,9 @@ Partial Public Class SyncCashSales
             lcCommand.SetParameter("AcStockUOMID", paramAcStockUOMID)
 
             Dim lcTable As DataTable = lcCommand.ExecuteDataTable(ErrorList)
+            If lcTable Is Nothing OrElse ErrorList.Count > 0 Then
+                Throw New ApplicationException("Unable to get the sales account for stock " & paramAcStockID & ".")
+            End If
             ' With no row from the procedure, nothing is cached and an empty string is returned,
             ' so each later call queries again.
             If lcTable.Rows.Count > 0 Then
@@ -106,6 +109,9 @@ Partial Public Class SyncCashSales
             lcCommand.SetParameter("AcStockUOMID", paramAcStockUOMID)
 
             Dim lcTable As DataTable = lcCommand.ExecuteDataTable(ErrorList)
+            If lcTable Is Nothing OrElse ErrorList.Count > 0 Then
+                Throw New ApplicationException("Unable to get the sales return account for stock " & paramAcStockID & ".")
+            End If
             If lcTable.Rows.Count > 0 Then
                 Dim lcRow As DataRow = lcTable.Rows(0)
 
