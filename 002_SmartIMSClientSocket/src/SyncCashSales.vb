@@ -73,7 +73,7 @@ Public Class SyncCashSales
     ''' pfGetStockGLPostingAccount is called and its first row is cached with both accounts. The key
     ''' is stock and UOM only, so the cache holds for one company per run. When the procedure
     ''' returns no row the result is empty, and the miss is not cached, so the procedure is called
-    ''' again on the next lookup. Call errors go into a local list and are not reported.
+    ''' again on the next lookup. A failed call throws, which ends the run in its outer Catch.
     ''' </summary>
     Private Function DoFindStockAccountNoSales(paramAcStockID As String, paramAcStockUOMID As String, paramAcCompanyID As String) As String
         Dim result As String = String.Empty
@@ -95,6 +95,9 @@ Public Class SyncCashSales
             SmartCommand.SetParameter("AcStockID", paramAcStockID)
             SmartCommand.SetParameter("AcStockUOMID", paramAcStockUOMID)
             dataTable = SmartCommand.ExecuteDataTable(resultError)
+            If dataTable Is Nothing OrElse resultError.Count > 0 Then
+                Throw New ApplicationException("Unable to get the sales account for stock " & paramAcStockID & ".")
+            End If
             If dataTable.Rows.Count > 0 Then
                 dataRow = dataTable.Rows(0)
                 ' Both accounts are cached, so a later lookup of either account for the same item
@@ -130,6 +133,9 @@ Public Class SyncCashSales
             SmartCommand.SetParameter("AcStockID", paramAcStockID)
             SmartCommand.SetParameter("AcStockUOMID", paramAcStockUOMID)
             dataTable = SmartCommand.ExecuteDataTable(resultError)
+            If dataTable Is Nothing OrElse resultError.Count > 0 Then
+                Throw New ApplicationException("Unable to get the sales return account for stock " & paramAcStockID & ".")
+            End If
             If dataTable.Rows.Count > 0 Then
                 dataRow = dataTable.Rows(0)
                 DoAddAccountStock(dataRow("AcStockID").ToString, dataRow("AcStockUOMID").ToString, dataRow("AccountNoSales").ToString, dataRow("AccountNoSalesReturn").ToString)
@@ -311,6 +317,8 @@ Public Class SyncCashSales
                             .SetParameter("IsDepositVoid", IsVoidDeposit)
                         End With
                         MySqlScript.AppendLine(smScriptDeposit.GenerateScript(True))
+                        ' One deposit record per deposit number; later payment rows add nothing.
+                        Exit For
                     Next
                 End If
 
@@ -324,7 +332,8 @@ Public Class SyncCashSales
                 ' The call is skipped when nothing was appended, as for an open sale without
                 ' deposit rows. Each sale's records go in a separate call.
                 If myCommand0.GenerateScript(False).Length > 0 Then
-                    myCommand0.ExecuteNonQueryCommand(eRscMaster)
+                    Dim myCommandTran0 As SmartCommand = New SmartCommand(MySqlScript0.ToString)
+                    myCommandTran0.ExecuteNonQueryCommand(eRscMaster)
                 End If
             Next
 
@@ -1541,10 +1550,11 @@ Public Class SyncCashSales
             Dim eRsc As SmartAccErrMsgList = New SmartAccErrMsgList
             Try
                 Dim scmd = New SmartCommand(MySqlScript.ToString)
-                ' Errors go straight into the caller's list, and the update-sync call is made only
-                ' while that list is still empty.
-                scmd.ExecuteNonQueryCommand(erscMaster)
-                If erscMaster.Count = 0 Then
+                ' Errors go into a list for this member and are then added to the caller's list.
+                ' The update-sync call is made only when this member's upload reported no error.
+                Dim memberError As SmartAccErrMsgList = New SmartAccErrMsgList
+                scmd.ExecuteNonQueryCommand(memberError)
+                If memberError.Count = 0 Then
                     Dim sql0 As SmartCommand = New SmartCommand("Exec pfSyncAcCardUpdateSync @Code#s")
                     sql0.SetParameter("Code", headerrow("Code").ToString)
                     ' Result blocks until the asynchronous call completes.
@@ -1552,6 +1562,8 @@ Public Class SyncCashSales
                     If eRsc.Count > 0 Then
                         erscMaster.Add(eRsc.Text)
                     End If
+                Else
+                    erscMaster.Add(memberError.Text)
                 End If
             Catch ex As Exception
                 eRsc.Add(ex.ToString)
@@ -1640,15 +1652,18 @@ Public Class SyncCashSales
             Dim errList As SmartAccErrMsgList = New SmartAccErrMsgList
             Try
                 Dim smTriggerCheckActive As SmartCommand = New SmartCommand(scriptBuilder.ToString)
-                ' Errors go into the caller's list, and the local flag is set only while that list
-                ' is still empty.
-                smTriggerCheckActive.ExecuteNonQueryCommand(erscMaster)
-                If erscMaster.Count = 0 Then
+                ' Errors go into a list for this row and are then added to the caller's list. The
+                ' local flag is set only when this row's upload reported no error.
+                Dim linkError As SmartAccErrMsgList = New SmartAccErrMsgList
+                smTriggerCheckActive.ExecuteNonQueryCommand(linkError)
+                If linkError.Count = 0 Then
                     ' This flags every link row of the document, not only this invoiceId. Rows of
                     ' the same document were already selected, and this loop still sends them.
                     Dim sqlcmdUpdate As SmartSQLClientCommand = New SmartSQLClientCommand("Update AcCSMRazerDirectPaymentLink Set IsSync='Y' Where DocumentNo=@DocumentNo#s")
                     sqlcmdUpdate.SetParameter("DocumentNo", headerrow("DocumentNo").ToString)
                     sqlcmdUpdate.ExecuteNonQueryCommandAsync(erscMaster)
+                Else
+                    erscMaster.Add(linkError.Text)
                 End If
             Catch ex As Exception
                 errList.Add("Razer Direct Payment Link AcCSMRazerDirectPaymentLink Sync Error - " & headerrow("DocumentNo").ToString & vbCr)
