@@ -32,9 +32,9 @@ Public Class SyncClientSocketScript
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             System.Windows.Forms.Application.DoEvents()
 
-            ' A GO at the start of any line ends a batch. SqlCommand cannot run GO, so the text is
-            ' cut there and each batch is sent on its own.
-            Dim oRegExSQLBreaker As New Regex("^GO", RegexOptions.IgnoreCase Or RegexOptions.Multiline)
+            ' A line holding only GO (with an optional count) ends a batch. SqlCommand cannot run
+            ' GO, so the text is cut there and each batch is sent on its own.
+            Dim oRegExSQLBreaker As New Regex("^[ \t]*GO(?:[ \t]+[0-9]+)?[ \t]*\r?$", RegexOptions.IgnoreCase Or RegexOptions.Multiline)
             Dim arrSqlScript As String() = oRegExSQLBreaker.Split(drMaster("SQLScript").ToString())
 
             ' Batch errors are collected here rather than in eRscMaster. A failing batch does not
