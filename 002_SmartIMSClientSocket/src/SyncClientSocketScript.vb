@@ -34,9 +34,9 @@ Public Class SyncClientSocketScript : Inherits SmartSync
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             Application.DoEvents()
 
-            ' Splits the script wherever a line starts with "GO", in any case. SqlCommand cannot
-            ' run the GO batch separator, so each batch is sent as its own command.
-            Dim re As New System.Text.RegularExpressions.Regex("^GO", _
+            ' Splits the script wherever a line holds only "GO" (with an optional count), in any
+            ' case. SqlCommand cannot run the GO batch separator, so each batch is sent as its own command.
+            Dim re As New System.Text.RegularExpressions.Regex("^[ \t]*GO(?:[ \t]+[0-9]+)?[ \t]*\r?$", _
                         System.Text.RegularExpressions.RegexOptions.Multiline Or _
                         System.Text.RegularExpressions.RegexOptions.IgnoreCase)
 
