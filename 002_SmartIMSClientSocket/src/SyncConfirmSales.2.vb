@@ -150,7 +150,7 @@ Public Class SyncConfirmSales
                     End If
 
                     ' Deposit records are posted only for deposit transactions on GST-enabled
-                    ' documents. One record is posted per matching payment row, so no payment rows
+                    ' documents. One record is posted when a payment row matches, so no payment rows
                     ' means no deposit record.
                     If drCSMReq("IsEnableGST").ToString = "Y" And sValidStatus = "Y" Then
                         'Get Deposit  
@@ -187,6 +187,8 @@ Public Class SyncConfirmSales
                             End With
 
                             sCSM.AppendLine(oCmdReq.GenerateScript(False))
+                            ' One deposit record per deposit number; later payment rows add nothing.
+                            Exit For
                         Next
                     End If
 
@@ -202,7 +204,7 @@ Public Class SyncConfirmSales
                     sCSHAccountUpdate.AppendLine(oCmdSales.GenerateScript(oCmdSales.SQL, False))
                     sCSHAccountUpdate.AppendLine("COMMIT")
 
-                    oCmdSales.ExecuteNonQueryCommand(eRscMaster)
+                    Call New SmartCommand(sCSHAccountUpdate.ToString).ExecuteNonQueryCommand(eRscMaster)
 
                 Next
 
