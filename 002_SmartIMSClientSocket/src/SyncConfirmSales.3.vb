@@ -120,7 +120,7 @@ Public Class SyncConfirmSales
 
                     ''Write deposit record into AcPOSSalesDocument Table
                     If drCSM("IsEnableGST").ToString = "Y" And IsDepositTransaction = "Y" Then
-                        ' One deposit record (ItemNo 2) is written for each payment row with this
+                        ' One deposit record (ItemNo 2) is written when a payment row has this
                         ' DepositNo. If there are none, no deposit record is written.
                         Dim oAcCSMPayment As New SmartSQLClientCommand("SELECT DepositNo, Amount, DepositDate FROM AcCSMPayment WHERE DepositNo=@DepositNo#s AND DepositNo IS NOT NULL")
                         oAcCSMPayment.SetParameter("DepositNo", drCSM("DepositNo").ToString)
@@ -153,6 +153,8 @@ Public Class SyncConfirmSales
                                 .SetParameter("IsDepositVoid", IsDepositVoid)
                             End With
                             SB.AppendLine(oCommand_AcPOSSalesDocumentInsert_Deposit.GenerateScript(False))
+                            ' One deposit record per deposit number; later payment rows add nothing.
+                            Exit For
                         Next drAcCSMPayment
                     End If
 
@@ -164,7 +166,8 @@ Public Class SyncConfirmSales
                     sbPS.AppendLine(cmd2.GenerateScript(cmd2.SQL, False))
                     sbPS.AppendLine("COMMIT")
                     ' All records for one sale are sent together as a single command.
-                    cmd2.ExecuteNonQueryCommand(eRscMaster)
+                    Dim cmdPS As SmartCommand = New SmartCommand(sbPS.ToString)
+                    cmdPS.ExecuteNonQueryCommand(eRscMaster)
 
                 Next drCSM
 
