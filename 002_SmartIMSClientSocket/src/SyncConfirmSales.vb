@@ -145,8 +145,8 @@ Public Class SyncConfirmSales : Inherits SmartSync
                         End With
                     End If
 
-                    ' A GST deposit document adds one ItemNo 2 record for each local payment row
-                    ' under its deposit number. It adds none if there is no such row.
+                    ' A GST deposit document adds one ItemNo 2 record when a local payment row holds
+                    ' its deposit number. It adds none if there is no such row.
                     If row("IsEnableGST").ToString = "Y" And sTypeDeposit = "Y" Then
 
 
@@ -180,6 +180,8 @@ Public Class SyncConfirmSales : Inherits SmartSync
                                 .SetParameter("IsDepositVoid", sIsDepositVoid)
                                 oTarget.AppendLine(.GenerateScript)
                             End With
+                            ' One deposit record per deposit number; later payment rows add nothing.
+                            Exit For
                         Next
                     End If
 
@@ -194,7 +196,7 @@ Public Class SyncConfirmSales : Inherits SmartSync
                     oTargetinner.AppendLine(oCommand.GenerateScript(oCommand.SQL))
                     oTargetinner.AppendLine("COMMIT")
                     '| Execute Command
-                    oCommand.ExecuteNonQueryCommand(eRscMaster)
+                    Call New SmartCommand(oTargetinner.ToString).ExecuteNonQueryCommand(eRscMaster)
 
                 Next
 
