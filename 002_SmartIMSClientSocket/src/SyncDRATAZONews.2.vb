@@ -70,6 +70,10 @@ Public Class SyncDRATAZONews
             ' count was 0 here, so no earlier messages are lost.
             eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcDRATAZONews").Result
         End If
+        If eRscMaster.Count > 0 Then
+            SmartFileLogger.Instance.WriteToLog($"End{vbCrLf}{eRscMaster.Text}", $"POS News Download ({SyncProcessBatchID})", "", "")
+            Exit Sub
+        End If
         InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
         InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtServerData.Rows.Count)
         ' Every fetched item is inserted as a new row, since the table was just emptied.
