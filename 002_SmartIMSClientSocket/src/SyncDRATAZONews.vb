@@ -69,15 +69,18 @@ Public Class SyncDRATAZONews : Inherits SmartSync
 		CmdFromServer.SetParameter("AcLocationID", SmartSQLClient.Instance.GetPOSCounterDownload)
 		dtServerData = CmdFromServer.ExecuteDataTable(eRscMaster)
 		' Local news is cleared only when nothing has failed so far, including the settings step.
-		' Otherwise the existing rows are kept and the inserts below still run.
+		' Otherwise the existing rows are kept and the inserts below are skipped.
+		Dim NewsCleared As Boolean = False
 		If eRscMaster.Count = 0 Then
 			' This assignment replaces the caller's list through ByRef. The list was empty here,
 			' so no earlier error is lost.
 			eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcDRATAZONews").Result
+			NewsCleared = (eRscMaster.Count = 0)
 		End If
 		' The bar restarts at zero for the news rows.
 		InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
 		InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtServerData.Rows.Count)
+		If NewsCleared Then
 		For Each dr1 As DataRow In dtServerData.Rows
 			InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
 			Application.DoEvents()
@@ -104,6 +107,7 @@ Public Class SyncDRATAZONews : Inherits SmartSync
 				End If
 			End Using
 		Next
+		End If
 		If eRscMaster.Count > 0 Then
 			SmartFileLogger.Instance.WriteToLog(String.Format("End{0}{1}", vbCrLf, eRscMaster.Text), String.Format("{0} ({1})", "POS News Download", SyncProcessBatchID), "", "")
 		Else
