@@ -312,12 +312,13 @@ Public Class SyncPromotionDeltaEngine
 
         ' zero or more rows both work with the bulk copy
         Try
-            Dim bulkcopy As New SqlClient.SqlBulkCopy(SmartSQLClient.Instance.SmartSQLClientConnectionString)
+            Using bulkcopy As New SqlClient.SqlBulkCopy(SmartSQLClient.Instance.SmartSQLClientConnectionString)
             ' 18000 seconds is five hours.
             bulkcopy.BulkCopyTimeout = 18000
             bulkcopy.DestinationTableName = paramStagingName
             SmartSQLClient.Instance.BulkCopyWriteToServer(bulkcopy, paramData)
             bulkcopy.Close()
+            End Using
         Catch ex As System.Exception
             eRscMaster.Add(String.Format("Staging {0} bulk copy: {1}", paramStagingName, ex.Message))
             Exit Sub
@@ -458,9 +459,11 @@ Public Class SyncPromotionPriority
             ' the mode.
             Me.ApplyModeFlag(modeRows, eRscMaster)
 
-            ' Runs even when the download returned nothing, which leaves the company's interval
-            ' cache empty.
-            Me.TruncatePosCache(companyID, eRscMaster)
+            ' Skipped when the download returned no interval result set, so the company's
+            ' existing interval cache is kept.
+            If resolvedRows IsNot Nothing Then
+                Me.TruncatePosCache(companyID, eRscMaster)
+            End If
 
             If progressBar IsNot Nothing Then
                 Me.InvokeIfRequired_pbarMaster_SetMaximum(progressBar, totalRows)
