@@ -57,9 +57,12 @@ Public Class SyncDiscountReason
                         .Parameters.Add("@IsAllowCustomRemark", SqlDbType.NVarChar).Value = drMaster("IsAllowCustomRemark")
                     End If
 
-                    ' Each upsert again replaces eRscMaster. After the loop it holds the last
-                    ' row's result, and that result decides whether the deletion pass below runs.
-                    eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync(cmdUpdate).Result
+                    ' Each upsert's errors are added to eRscMaster. Any recorded error decides
+                    ' whether the deletion pass below runs.
+                    Dim eRscUpsert As SmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(cmdUpdate).Result
+                    If eRscUpsert.Count > 0 Then
+                        eRscMaster.Add(eRscUpsert.Text)
+                    End If
                 End With
             End Using
         Next
@@ -155,7 +158,10 @@ Public Class SyncDiscountReason
                     ' Always sent, since this method runs only when the version gate has passed.
                     .Parameters.Add("@IsAllowCustomRemark", SqlDbType.NVarChar).Value = drMaster("IsAllowCustomRemark")
 
-                    eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync(cmdUpdate).Result
+                    Dim eRscUpsert As SmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(cmdUpdate).Result
+                    If eRscUpsert.Count > 0 Then
+                        eRscMaster.Add(eRscUpsert.Text)
+                    End If
                 End With
             End Using
         Next
