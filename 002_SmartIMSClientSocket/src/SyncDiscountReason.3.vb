@@ -39,7 +39,10 @@ Public Class SyncDiscountReason
                 cmd.Parameters.Add("@EditBy", SqlDbType.NVarChar).Value = dataMRow("EditBy")
                 cmd.Parameters.Add("@EditDate", SqlDbType.DateTime).Value = dataMRow("EditDate")
                 cmd.Parameters.Add("@Stamp", SqlDbType.Int).Value = dataMRow("Stamp")
-                eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync(cmd).Result
+                Dim oeRscUpsert As SmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(cmd).Result
+                If oeRscUpsert.Count > 0 Then
+                    eRscMaster.Add(oeRscUpsert.Text)
+                End If
             End Using
         Next
         ' A fresh download starts from an empty table, so pruning is needed only on incremental
