@@ -56,7 +56,10 @@ Public Class SyncDiscountType
 
                 ' Result blocks until this row is written, so rows are applied one at a time in
                 ' server order.
-                eRscMaster = SmartSQLClient.Instance().ExecuteNonQueryAsync(sqlServer).Result
+                Dim eRscUpsert As SmartAccErrMsgList = SmartSQLClient.Instance().ExecuteNonQueryAsync(sqlServer).Result
+                If eRscUpsert.Count > 0 Then
+                    eRscMaster.Add(eRscUpsert.Text)
+                End If
             End Using
         Next
 
