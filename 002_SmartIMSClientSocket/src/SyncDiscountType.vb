@@ -50,7 +50,8 @@ Public Class SyncDiscountType
 
                 ' Result blocks until the call finishes, so rows are applied one at a time, in
                 ' server order.
-                eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync(oCmd).Result
+                Dim eRscMasterChild As SmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(oCmd).Result
+                If eRscMasterChild.Count > 0 Then eRscMaster.Add(eRscMasterChild.Text)
             End Using
 
         Next
