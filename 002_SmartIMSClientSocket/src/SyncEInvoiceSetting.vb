@@ -99,10 +99,17 @@ Public Class SyncEInvoiceSetting
                     Convert.ToInt32(drServer.Item("EInvoiceMYSConsolidateByDaysAfterMonth"))
                 If (SmartUpdaterInfo.Instance().POSVersion >= "2025.3 Build 0000") And (SmartUpdaterInfo.Instance().DynaModVersionWithHotfix >= "2025.3 Build 0000 Hotfix 0000") Then
                     sqlServer.Parameters.Add("@IsEnableEInvoiceMYSThresholdMandatory", SqlDbType.NVarChar).Value = drServer.Item("IsEnableEInvoiceMYSThresholdMandatory").ToString
-                    ' Unlike the earlier dates, this date and the amount have no NULL check, so
-                    ' both must be non-NULL or Convert throws.
-                    sqlServer.Parameters.Add("@EInvoiceMYSThresholdMandatoryEffectiveDate", SqlDbType.DateTime).Value = Convert.ToDateTime(drServer.Item("EInvoiceMYSThresholdMandatoryEffectiveDate"))
-                    sqlServer.Parameters.Add("@EInvoiceMYSThresholdMandatory", SqlDbType.Decimal).Value = Convert.ToDecimal(drServer.Item("EInvoiceMYSThresholdMandatory"))
+                    ' Like the earlier dates, a NULL date or amount is passed through as DBNull.
+                    If IsDBNull(drServer.Item("EInvoiceMYSThresholdMandatoryEffectiveDate")) Then
+                        sqlServer.Parameters.Add("@EInvoiceMYSThresholdMandatoryEffectiveDate", SqlDbType.DateTime).Value = DBNull.Value
+                    Else
+                        sqlServer.Parameters.Add("@EInvoiceMYSThresholdMandatoryEffectiveDate", SqlDbType.DateTime).Value = Convert.ToDateTime(drServer.Item("EInvoiceMYSThresholdMandatoryEffectiveDate"))
+                    End If
+                    If IsDBNull(drServer.Item("EInvoiceMYSThresholdMandatory")) Then
+                        sqlServer.Parameters.Add("@EInvoiceMYSThresholdMandatory", SqlDbType.Decimal).Value = DBNull.Value
+                    Else
+                        sqlServer.Parameters.Add("@EInvoiceMYSThresholdMandatory", SqlDbType.Decimal).Value = Convert.ToDecimal(drServer.Item("EInvoiceMYSThresholdMandatory"))
+                    End If
                 End If
 
 
