@@ -39,7 +39,10 @@ Public Class SyncGHLCardType
 
                 ' Result blocks until this row is written, so rows are applied one at a time in
                 ' server order.
-                eRscMaster = SmartSQLClient.Instance().ExecuteNonQueryAsync(sqlServer).Result
+                Dim eRscRow As SmartAccErrMsgList = SmartSQLClient.Instance().ExecuteNonQueryAsync(sqlServer).Result
+                If eRscRow.Count > 0 Then
+                    eRscMaster.Add(eRscRow.Text)
+                End If
             End Using
         Next
 
