@@ -32,7 +32,8 @@ Public Class SyncGHLCardType
                 oCmd.Parameters.Add("@GHLCardTypeDesc", SqlDbType.VarChar).Value = dr("AcGHLCardTypeDesc")
                 oCmd.Parameters.Add("@CardAccount", SqlDbType.VarChar).Value = dr("AcPaymentCode")
 
-                eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync(oCmd).Result
+                Dim eRscMasterChild As SmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(oCmd).Result
+                If eRscMasterChild.Count > 0 Then eRscMaster.Add(eRscMasterChild.Text)
             End Using
 
         Next
