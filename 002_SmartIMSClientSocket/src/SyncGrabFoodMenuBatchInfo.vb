@@ -294,7 +294,7 @@ Public Class SyncGrabFoodMenuBatchInfo
                                 .Add("@CreateDate", SqlDbType.DateTime).Value = Convert.ToDateTime(myDrChild.Item("CreateDate"))
                                 .Add("@EditBy", SqlDbType.NVarChar).Value = myDrChild.Item("EditBy").ToString
                                 .Add("@EditDate", SqlDbType.DateTime).Value = Convert.ToDateTime(myDrChild.Item("EditDate"))
-                                .Add("@Stamp", SqlDbType.Int).Value = Convert.ToInt32(myDR.Item("Stamp"))
+                                .Add("@Stamp", SqlDbType.Int).Value = Convert.ToInt32(myDrChild.Item("Stamp"))
                             End With
 
                             erscChildItem = SmartSQLClient.Instance().ExecuteNonQueryAsync(mycmd2).Result()
@@ -732,14 +732,9 @@ Public Class SyncGrabFoodMenuBatchInfo
                                 .Add("@Stamp", SqlDbType.Int).Value = Convert.ToInt32(myDrChild2.Item("Stamp"))
                             End With
 
-                            erscChildItem = SmartSQLClient.Instance().ExecuteNonQueryAsync(mycmd21).Result()
-                            If erscChildItem.Count > 0 Then
-                                erscMaster.Add(erscChildItem.Text)
-                            End If
-
                             Dim myAcGrabFoodSellingTimePlanSchMID As String = myDrChild2.Item("AcGrabFoodSellingTimePlanSchMID").ToString()
 
-                            ' pfDeleteAcGrabFoodSellingTimePlanSchMAll runs after the schedule
+                            ' pfDeleteAcGrabFoodSellingTimePlanSchMAll runs before the schedule
                             ' header upsert and before the day rows and category links below
                             ' are added again. Anything this procedure removes for the
                             ' schedule is rebuilt from the downloaded rows in this same pass.
@@ -758,6 +753,11 @@ Public Class SyncGrabFoodMenuBatchInfo
                                     erscMaster.Add(erscChildItem.Text)
                                 End If
                             End Using
+
+                            erscChildItem = SmartSQLClient.Instance().ExecuteNonQueryAsync(mycmd21).Result()
+                            If erscChildItem.Count > 0 Then
+                                erscMaster.Add(erscChildItem.Text)
+                            End If
 
                             Dim cmdPlanSchD As New SmartCommand("AcGrabFoodSellingTimePlanSchMID = @AcGrabFoodSellingTimePlanSchMID#s")
                             cmdPlanSchD.SetParameter("AcGrabFoodSellingTimePlanSchMID", myAcGrabFoodSellingTimePlanSchMID)
