@@ -276,7 +276,7 @@ Public Class SyncGrabMartMenuBatchInfo
                                 .Add("@CreateDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dr("CreateDate"))
                                 .Add("@EditBy", SqlDbType.NVarChar).Value = dr("EditBy").ToString
                                 .Add("@EditDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dr("EditDate"))
-                                .Add("@Stamp", SqlDbType.Int).Value = Convert.ToInt32(oRow("Stamp"))
+                                .Add("@Stamp", SqlDbType.Int).Value = Convert.ToInt32(dr("Stamp"))
                             End With
 
                             tmpErr = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmdAs).Result
@@ -349,9 +349,9 @@ Public Class SyncGrabMartMenuBatchInfo
                 mySql.CommandTimeout = 120
 
                 Using sqlCmd As SqlClient.SqlCommand = mySql
-                    erscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd).Result
-                    If (erscMaster.Count > 0) Then
-                        erscMaster.Add(erscMaster.Text)
+                    Dim tmpErr As SmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd).Result
+                    If (tmpErr.Count > 0) Then
+                        erscMaster.Add(tmpErr.Text)
                     End If
                 End Using
             End If
@@ -423,9 +423,9 @@ Public Class SyncGrabMartMenuBatchInfo
                 mySql.CommandTimeout = 120
 
                 Using sqlCmd As SqlClient.SqlCommand = mySql
-                    erscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd).Result
-                    If (erscMaster.Count > 0) Then
-                        erscMaster.Add(erscMaster.Text)
+                    Dim tmpErr As SmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd).Result
+                    If (tmpErr.Count > 0) Then
+                        erscMaster.Add(tmpErr.Text)
                     End If
                 End Using
             End If
@@ -486,9 +486,9 @@ Public Class SyncGrabMartMenuBatchInfo
                 mySql.CommandTimeout = 120
 
                 Using sqlCmd As SqlClient.SqlCommand = mySql
-                    erscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd).Result
-                    If (erscMaster.Count > 0) Then
-                        erscMaster.Add(erscMaster.Text)
+                    Dim tmpErr As SmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd).Result
+                    If (tmpErr.Count > 0) Then
+                        erscMaster.Add(tmpErr.Text)
                     End If
                 End Using
             End If
