@@ -570,18 +570,17 @@ Public Class SyncINCardSetting
                     .Parameters.Add("@AcINCardPointExemptID", SqlDbType.NVarChar).Value = dr("AcINCardPointExemptID").ToString
                     .Parameters.Add("@AcINCardPointExemptDesc", SqlDbType.NVarChar).Value = dr("AcINCardPointExemptDesc").ToString
                     .Parameters.Add("@AcCompanyID", SqlDbType.NVarChar).Value = dr("AcCompanyID").ToString
-                    ' Convert.ToDateTime and Convert.ToInt32 throw on DBNull. A NULL in any date
-                    ' or Stamp column ends the whole method here, unlike the plain object
-                    ' assignments in the earlier sections.
-                    .Parameters.Add("@PlanStartDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dr("PlanStartDate"))
-                    .Parameters.Add("@PlanEndDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dr("PlanEndDate"))
+                    ' Date and Stamp values are passed as the raw DataRow objects, as in the
+                    ' earlier sections, so a DBNull reaches the procedure as SQL NULL.
+                    .Parameters.Add("@PlanStartDate", SqlDbType.DateTime).Value = dr("PlanStartDate")
+                    .Parameters.Add("@PlanEndDate", SqlDbType.DateTime).Value = dr("PlanEndDate")
                     .Parameters.Add("@IsStoreWide", SqlDbType.NVarChar).Value = dr("IsStoreWide").ToString
                     .Parameters.Add("@IsPOSCanDownload", SqlDbType.NVarChar).Value = dr("IsPOSCanDownload").ToString
                     .Parameters.Add("@CreateBy", SqlDbType.NVarChar).Value = dr("CreateBy").ToString
-                    .Parameters.Add("@CreateDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dr("CreateDate"))
+                    .Parameters.Add("@CreateDate", SqlDbType.DateTime).Value = dr("CreateDate")
                     .Parameters.Add("@EditBy", SqlDbType.NVarChar).Value = dr("EditBy").ToString
-                    .Parameters.Add("@EditDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dr("EditDate"))
-                    .Parameters.Add("@Stamp", SqlDbType.Int).Value = Convert.ToInt32(dr("Stamp"))
+                    .Parameters.Add("@EditDate", SqlDbType.DateTime).Value = dr("EditDate")
+                    .Parameters.Add("@Stamp", SqlDbType.Int).Value = dr("Stamp")
                 End With
 
                 rsc = New SmartAccErrMsgList
