@@ -74,11 +74,9 @@ Public Class SyncLalamove
                 cmd.Parameters.Add("@AcLalamoveStoreID", SqlDbType.NVarChar).Value = dr("AcLalamoveStoreID").ToString
                 cmd.Parameters.Add("@AcTerminalID", SqlDbType.NVarChar).Value = dr("AcTerminalID").ToString
                 cmd.Parameters.Add("@POSAddress", SqlDbType.NVarChar).Value = dr("POSAddress").ToString
-                ' Convert.ToDecimal throws on a null coordinate, and nothing here catches it. One
-                ' such row ends the method before the remaining rows, the delete pass and the end
-                ' log.
-                cmd.Parameters.Add("@POSLongitude", SqlDbType.Decimal).Value = Convert.ToDecimal(dr("POSLongitude"))
-                cmd.Parameters.Add("@POSLatitude", SqlDbType.Decimal).Value = Convert.ToDecimal(dr("POSLatitude"))
+                ' A null coordinate is passed through as NULL rather than converted.
+                cmd.Parameters.Add("@POSLongitude", SqlDbType.Decimal).Value = If(IsDBNull(dr("POSLongitude")), CObj(DBNull.Value), Convert.ToDecimal(dr("POSLongitude")))
+                cmd.Parameters.Add("@POSLatitude", SqlDbType.Decimal).Value = If(IsDBNull(dr("POSLatitude")), CObj(DBNull.Value), Convert.ToDecimal(dr("POSLatitude")))
                 cmd.Parameters.Add("@AcStockIDShipping", SqlDbType.NVarChar).Value = dr("AcStockIDShipping").ToString
                 cmd.Parameters.Add("@AcStockUOMIDShipping", SqlDbType.NVarChar).Value = dr("AcStockUOMIDShipping").ToString
                 cmd.Parameters.Add("@LalamoveApiKey", SqlDbType.NVarChar).Value = dr("LalamoveApiKey").ToString
@@ -196,9 +194,9 @@ Public Class SyncLalamove
                 cmd.Parameters.Add("@AcLalamoveStoreID", SqlDbType.NVarChar).Value = dr("AcLalamoveStoreID").ToString
                 cmd.Parameters.Add("@AcTerminalID", SqlDbType.NVarChar).Value = dr("AcTerminalID").ToString
                 cmd.Parameters.Add("@POSAddress", SqlDbType.NVarChar).Value = dr("POSAddress").ToString
-                ' As in V1, a null coordinate throws here and ends the whole method.
-                cmd.Parameters.Add("@POSLongitude", SqlDbType.Decimal).Value = Convert.ToDecimal(dr("POSLongitude"))
-                cmd.Parameters.Add("@POSLatitude", SqlDbType.Decimal).Value = Convert.ToDecimal(dr("POSLatitude"))
+                ' As in V1, a null coordinate is passed through as NULL.
+                cmd.Parameters.Add("@POSLongitude", SqlDbType.Decimal).Value = If(IsDBNull(dr("POSLongitude")), CObj(DBNull.Value), Convert.ToDecimal(dr("POSLongitude")))
+                cmd.Parameters.Add("@POSLatitude", SqlDbType.Decimal).Value = If(IsDBNull(dr("POSLatitude")), CObj(DBNull.Value), Convert.ToDecimal(dr("POSLatitude")))
                 cmd.Parameters.Add("@AcStockIDShipping", SqlDbType.NVarChar).Value = dr("AcStockIDShipping").ToString
                 cmd.Parameters.Add("@AcStockUOMIDShipping", SqlDbType.NVarChar).Value = dr("AcStockUOMIDShipping").ToString
                 cmd.Parameters.Add("@LalamoveApiKey", SqlDbType.NVarChar).Value = dr("LalamoveApiKey").ToString
