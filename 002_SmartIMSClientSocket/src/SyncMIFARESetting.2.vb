@@ -414,8 +414,8 @@ Public Class SyncMIFARESetting
                         .AppendLine("Insert Into AcMIFARECardBlockAs(AcMIFARECardBlockAsID,CardNo,IsBlock,BlockRemark,CreateBy,CreateDate,EditBy,EditDate,Stamp) ")
                         .AppendLine("Select @AcMIFARECardBlockAsID#s,@CardNo#s,@IsBlock#s,@BlockRemark#s,@CreateBy#s,@CreateDate#t,@EditBy#s,@EditDate#t,@Stamp#s ")
                         .AppendLine("End Else Begin ")
-                        .AppendLine("Update AcMIFARECardBlockAs Set IsBlock=@IsBlock#s,BlockRemark=@BlockRemark#s,CreateBy=@CreateBy#s,CreateDate=@CreateDate#t,EditBy=@EditBy#s,EditDate=@EditDate#t,Stamp=@Stamp#s ")
-                        .AppendLine("Where CardNo=@CardNo#s End")
+                        .AppendLine("Update AcMIFARECardBlockAs Set CardNo=@CardNo#s,IsBlock=@IsBlock#s,BlockRemark=@BlockRemark#s,CreateBy=@CreateBy#s,CreateDate=@CreateDate#t,EditBy=@EditBy#s,EditDate=@EditDate#t,Stamp=@Stamp#s ")
+                        .AppendLine("Where AcMIFARECardBlockAsID=@AcMIFARECardBlockAsID#s End")
                     End With
                     Dim sqlComm1 = New SmartSQLClientCommand(sb.ToString)
                     sqlComm1.SetParameter("AcMIFARECardBlockAsID", drMaster.Item("AcMIFARECardBlockAsID").ToString)
