@@ -82,16 +82,16 @@ Public Class SyncMIFARESetting : Inherits SmartSync
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             Application.DoEvents()
 
-            ' Existence is tested by AcMIFARECardBlockAsID, but the update matches rows by CardNo
-            ' and also overwrites CreateBy and CreateDate.
+            ' Existence is tested and the update matches rows by AcMIFARECardBlockAsID; the update
+            ' also overwrites CardNo, CreateBy and CreateDate.
             Dim ocmd4 As New SmartSQLClientCommand("If Not Exists (Select 1 From AcMIFARECardBlockAs Where AcMIFARECardBlockAsID = @AcMIFARECardBlockAsID#s) " &
                                                     "Begin " &
                                                       "Insert Into AcMIFARECardBlockAs(AcMIFARECardBlockAsID,CardNo,IsBlock,BlockRemark,CreateBy,CreateDate,EditBy,EditDate,Stamp)" &
-                                                      "Select @AcMIFARECardBlockAsID#s,@CardNo#s,@IsBlock#s,@BlockRemark#s,@CreateBy#s,@CreateDate#t,@EditBy#s,@EditDate#t,@Stamp#s" &
+                                                      "Select @AcMIFARECardBlockAsID#s,@CardNo#s,@IsBlock#s,@BlockRemark#s,@CreateBy#s,@CreateDate#t,@EditBy#s,@EditDate#t,@Stamp#s " &
                                                     "End " &
                                                     "Else " &
                                                     "Begin " &
-                                                      "Update AcMIFARECardBlockAs Set IsBlock=@IsBlock#s,BlockRemark=@BlockRemark#s,CreateBy=@CreateBy#s,CreateDate=@CreateDate#t,EditBy=@EditBy#s,EditDate=@EditDate#t,Stamp=@Stamp#s Where CardNo=@CardNo#s " &
+                                                      "Update AcMIFARECardBlockAs Set CardNo=@CardNo#s,IsBlock=@IsBlock#s,BlockRemark=@BlockRemark#s,CreateBy=@CreateBy#s,CreateDate=@CreateDate#t,EditBy=@EditBy#s,EditDate=@EditDate#t,Stamp=@Stamp#s Where AcMIFARECardBlockAsID=@AcMIFARECardBlockAsID#s " &
                                                     "End")
 
             ocmd4.SetParameter("AcMIFARECardBlockAsID", dr3("AcMIFARECardBlockAsID").ToString)
