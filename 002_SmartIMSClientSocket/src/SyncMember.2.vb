@@ -200,7 +200,7 @@ Public Class SyncMember
 
         Dim EndTime As DateTime = DateTime.Now
         Dim TimeElapsed As TimeSpan = EndTime - StartTime
-        strTime = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", EndTime.ToString("HH:mm:ss:ffff"), State.ChunkNo, TimeElapsed.Milliseconds.ToString)
+        strTime = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", EndTime.ToString("HH:mm:ss:ffff"), State.ChunkNo, CLng(TimeElapsed.TotalMilliseconds).ToString)
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), strTime, True, False)
 
         ' Interlocked.Decrement returns the new value atomically, so exactly one worker sees zero
@@ -234,10 +234,11 @@ Public Class SyncMember
             ' SetMaxThreads changes the pool limits for the whole process, not just these work
             ' items. With ten workers, at most ten chunks are fetched at once.
             ThreadPool.SetMaxThreads(10, 512)
-            ' The upper bound of a VB For loop is evaluated once. ChunkCount, with its counter
-            ' reset, therefore runs exactly once, before the first work item is queued. With a
-            ' count of 0 the body never runs.
-            For i As Integer = 1 To Me.ChunkCount
+            ' ChunkCount, with its counter reset, runs exactly once, before the first work item
+            ' is queued. With a count of 0 the body never runs, so the stream is closed here.
+            Dim Chunks As Integer = Me.ChunkCount
+            If Chunks = 0 Then FS.Close()
+            For i As Integer = 1 To Chunks
                 ' Each work item gets its own state object. A shared one would let later
                 ' iterations change ChunkNo under workers that are already running.
                 Dim State As New DownloadThreadState("", FileName, TargetDir, FS, Me.ChunkSize, i)
@@ -468,10 +469,10 @@ Public Class SyncMember
             Try
                 ' The member insert and the card-number insert go to the server in one call.
                 Dim rscMaster1 As New SmartCommand(sb.ToString)
+                Dim vErrCountBefore As Integer = eRscMaster.Count
                 rscMaster1.ExecuteNonQueryCommand(eRscMaster)
-                ' This checks the shared list. Any error from an earlier step, or from an earlier
-                ' row in this loop, also skips marking this row as synced.
-                If eRscMaster.Count = 0 Then
+                ' Only errors added by this row's call skip marking it as synced.
+                If eRscMaster.Count = vErrCountBefore Then
                     Dim rscMaster2 As New SmartCommand("Exec pfSyncAcCardUpdateSync @Code#s")
                     rscMaster2.SetParameter("Code", [drServerRow]("Code").ToString)
                     ' .Result blocks until the async call finishes, so rows are handled strictly
@@ -998,6 +999,7 @@ Public Class SyncMember
 
             ' Nothing from this page is saved, and the page stays on the server.
             If eRscMaster.Count > 0 Then
+                IsNoError_Page = False
                 Exit For
             End If
 
@@ -2337,10 +2339,11 @@ Public Class SyncMember
                     Try
                         ' Renders the command to text and runs it as a new command.
                         Dim ScExecuteAcCustomerOpticalLens As New SmartCommand(ScSyncAcCustomerOpticalLens.GenerateScript(ScSyncAcCustomerOpticalLens.SQL, False))
+                        Dim vErrCountBefore As Integer = erscMaster.Count
                         ScExecuteAcCustomerOpticalLens.ExecuteNonQueryCommand(erscMaster)
-                        ' This checks the shared list. Any earlier error in the run leaves the
-                        ' record flagged IsNew='Y', so the next run sends it again.
-                        If erscMaster.Count = 0 Then
+                        ' Only an error from this record's call leaves it flagged IsNew='Y', so the
+                        ' next run sends it again.
+                        If erscMaster.Count = vErrCountBefore Then
                             ' Flags the local record rather than removing it. IsNew='N' keeps it
                             ' out of the next upload.
                             Dim ScDeletePOSAcCustomerOpticalLens As New SmartCommand("UPDATE AcCustomerOpticalLens SET IsNew = 'N', IsSync = 'Y' WHERE AcCustomerID = @AcCustomerID#s AND ItemNo = @ItemNo#s")
@@ -2430,8 +2433,9 @@ Public Class SyncMember
                     Dim erscAllMasterAcCustomerOpticalContactLens As New SmartAccErrMsgList
                     Try
                         Dim ScExecuteAcCustomerOpticalContactLens As New SmartCommand(ScSyncAcCustomerOpticalContactLens.GenerateScript(ScSyncAcCustomerOpticalContactLens.SQL, False))
+                        Dim vErrCountBefore As Integer = erscMaster.Count
                         ScExecuteAcCustomerOpticalContactLens.ExecuteNonQueryCommand(erscMaster)
-                        If erscMaster.Count = 0 Then
+                        If erscMaster.Count = vErrCountBefore Then
                             Dim ScDeletePOSAcCustomerOpticalContactLens As New SmartCommand("UPDATE AcCustomerOpticalContactLens SET IsNew = 'N', IsSync = 'Y' WHERE AcCustomerID = @AcCustomerID#s AND ItemNo = @ItemNo#s")
                             ScDeletePOSAcCustomerOpticalContactLens.SetParameter("AcCustomerID", drLocalRow("AcCustomerID").ToString)
                             ScDeletePOSAcCustomerOpticalContactLens.SetParameter("ItemNo", drLocalRow("ItemNo").ToString)
