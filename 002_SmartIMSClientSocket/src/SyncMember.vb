@@ -196,8 +196,8 @@ Public Class SyncMember : Inherits SmartSync
 
         Dim lvStopDateTime As DateTime = DateTime.Now
         Dim lvDuration As TimeSpan = lvStopDateTime - lvStartDateTime
-        ' TimeSpan.Milliseconds is only the 0–999 component. A chunk taking 1,250 ms logs 250.
-        lvMessage = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", lvStopDateTime.ToString("HH:mm:ss:ffff"), lvDownloadState.ChunkNo, lvDuration.Milliseconds.ToString)
+        ' TimeSpan.TotalMilliseconds is the whole duration, so a chunk taking 1,250 ms logs 1250.
+        lvMessage = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", lvStopDateTime.ToString("HH:mm:ss:ffff"), lvDownloadState.ChunkNo, CLng(lvDuration.TotalMilliseconds).ToString)
         Me.FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), New Object() {lvMessage, True, False})
 
         ' The counter falls to zero only in the worker that finishes last, which is not
@@ -214,8 +214,8 @@ Public Class SyncMember : Inherits SmartSync
     End Sub
 
     ''' <summary>
-    ''' FileMode.Create truncates any existing file of the same name. The stream is left open here;
-    ''' the worker that finishes the last chunk closes it.
+    ''' FileMode.Create truncates any existing file of the same name. The stream is left open here
+    ''' unless there are no chunks; the worker that finishes the last chunk closes it.
     ''' </summary>
     Private Sub StartDownloadFile()
 
@@ -235,6 +235,7 @@ Public Class SyncMember : Inherits SmartSync
         ' equals the number of work items when the first one finishes.
         Dim lvChunkSize As Integer = Me.ChunkSize
         Dim lvChunkCount As Integer = Me.ChunkCount
+        If lvChunkCount = 0 Then lvFileStream.Close()
 
         ' This limit applies to the whole process's thread pool, not only to these downloads.
         ' ThreadPool.SetMaxThreads refuses (returns False) a worker count below the number of
@@ -418,12 +419,11 @@ Public Class SyncMember : Inherits SmartSync
             Dim lvSmartAccErrMsgList = New SmartAccErrMsgList
             Try
                 Dim lvSmartCommand As New SmartCommand(lvSQL.ToString)
+                Dim vErrCountBefore As Integer = eRscMaster.Count
                 lvSmartCommand.ExecuteNonQueryCommand(eRscMaster)
-                ' Marking the card as synced depends on the whole accumulated error list being
-                ' empty, not just this card's push. After any earlier error, no later card is
-                ' marked, and unmarked cards are offered again by pfSyncAcCardSelect on the next
-                ' run.
-                If eRscMaster.Count = 0 Then
+                ' The card is marked as synced only when its own push added no error. Unmarked
+                ' cards are offered again by pfSyncAcCardSelect on the next run.
+                If eRscMaster.Count = vErrCountBefore Then
                     Dim lvSmartCommandUpdateSync = New SmartCommand("Exec pfSyncAcCardUpdateSync @Code#s")
                     With lvSmartCommandUpdateSync
                         .SetParameter("Code", dr.Item("Code").ToString)
