@@ -59,7 +59,10 @@ Public Class SyncNotice2GoStore
                                                                                         "@Notice2GoNewUserEndPoint#s, @Notice2GoEditUserEndPoint#s, @Notice2GoRemoveUserEndPoint#s, @Notice2GoSendNotificationEndPoint#s, " + _
                                                                                         "@Notice2GoGetNotificationResultEndPoint#s, @Notice2GoClientID#s, @Notice2GoClientSecret#s, @Notice2GoTenantId#s, @Notice2GoAccessToken#s, " + _
                                                                                         "@Notice2GoRefreshToken#s, @Notice2GoAccessTokenExpiresOn#t, @Notice2GoRefreshTokenExpiresOn#t, @IsActive#s, @CreateBy#s, " + _
-                                                                                        "@CreateDate#t, @EditBy#s, @EditDate#t, @Stamp#n, @Notice2GoCancelNotificationEndPoint#s" '2023.3 Build 0007
+                                                                                        "@CreateDate#t, @EditBy#s, @EditDate#t, @Stamp#n" '2023.3 Build 0007
+                    If SmartUpdaterInfo.Instance.POSVersion >= "2024.1 Build 0000" And SmartUpdaterInfo.Instance.DynaModVersionWithHotfix >= "2024.1 Build 0000 Hotfix 0000" Then
+                        SQLCQuerySource += ", @Notice2GoCancelNotificationEndPoint#s"
+                    End If
                     Dim cmdServer As New SmartSQLClientCommand(SQLCQuerySource)
                     ' ToString on a DBNull value gives an empty string. CDate and CType on DBNull
                     ' throw, which aborts the whole table before any SQL runs.
