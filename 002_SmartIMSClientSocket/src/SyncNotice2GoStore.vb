@@ -73,7 +73,10 @@ Public Class SyncNotice2GoStore
                     ' Keeps the form responsive while the script is built. Events raised here run
                     ' before the loop continues.
                     Application.DoEvents()
-                    Dim _cmd As String = "Exec pfSyncAcNotice2GoStoreInsert @AcNotice2GoStoreID#s, @AcNotice2GoStoreDesc#s, @AcCompanyID#s, @Notice2GoBaseUrl#s, @Notice2GoGetTokenEndPoint#s, @Notice2GoRefreshTokenEndPoint#s, @Notice2GoNewUserEndPoint#s, @Notice2GoEditUserEndPoint#s, @Notice2GoRemoveUserEndPoint#s, @Notice2GoSendNotificationEndPoint#s, @Notice2GoGetNotificationResultEndPoint#s, @Notice2GoClientID#s, @Notice2GoClientSecret#s, @Notice2GoTenantId#s, @Notice2GoAccessToken#s, @Notice2GoRefreshToken#s, @Notice2GoAccessTokenExpiresOn#t, @Notice2GoRefreshTokenExpiresOn#t, @IsActive#s, @CreateBy#s, @CreateDate#t, @EditBy#s, @EditDate#t, @Stamp#n, @Notice2GoCancelNotificationEndPoint#s"
+                    Dim _cmd As String = "Exec pfSyncAcNotice2GoStoreInsert @AcNotice2GoStoreID#s, @AcNotice2GoStoreDesc#s, @AcCompanyID#s, @Notice2GoBaseUrl#s, @Notice2GoGetTokenEndPoint#s, @Notice2GoRefreshTokenEndPoint#s, @Notice2GoNewUserEndPoint#s, @Notice2GoEditUserEndPoint#s, @Notice2GoRemoveUserEndPoint#s, @Notice2GoSendNotificationEndPoint#s, @Notice2GoGetNotificationResultEndPoint#s, @Notice2GoClientID#s, @Notice2GoClientSecret#s, @Notice2GoTenantId#s, @Notice2GoAccessToken#s, @Notice2GoRefreshToken#s, @Notice2GoAccessTokenExpiresOn#t, @Notice2GoRefreshTokenExpiresOn#t, @IsActive#s, @CreateBy#s, @CreateDate#t, @EditBy#s, @EditDate#t, @Stamp#n"
+                    If SmartUpdaterInfo.Instance().POSVersion >= "2024.1 Build 0000" And SmartUpdaterInfo.Instance().DynaModVersionWithHotfix >= "2024.1 Build 0000 Hotfix 0000" Then
+                        _cmd = _cmd + ", @Notice2GoCancelNotificationEndPoint#s"
+                    End If
                     ' This test must stay identical to the one that sets the cash-out parameter,
                     ' so the placeholder and its value are always added together.
                     If SmartUpdaterInfo.Instance().POSVersion >= "2026.1 Build 0006" AndAlso SmartUpdaterInfo.Instance().DynaModVersionWithHotfix >= "2026.1 Build 0000 Hotfix 0006" Then
