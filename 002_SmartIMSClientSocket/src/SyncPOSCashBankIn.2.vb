@@ -40,12 +40,17 @@ Public Class SyncPOSCashBankIn
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             Application.DoEvents()
 
+            ' A fresh list per document keeps only this document's exception text in the Catch
+            ' below.
+            Dim eSyncMReturnData As New SmartAccErrMsgList
+
+            Try
             Dim sb As New System.Text.StringBuilder
             Dim cmd As SmartCommand = Nothing
 
-            ' Convert.ToDateTime, ToDecimal and ToInt32 throw on DBNull, and these calls sit
-            ' outside the Try. A null date or amount therefore ends the whole run instead of being
-            ' logged. ToString turns a null text column into an empty string.
+            ' Convert.ToDateTime, ToDecimal and ToInt32 throw on DBNull. These calls sit inside
+            ' the Try, so a null date or amount is logged and the run moves on to the next
+            ' document. ToString turns a null text column into an empty string.
             cmd = New SmartCommand("Exec pfSyncAcPOSCashBankInMInsert @DocumentNo#s, @BusinessDate#d, @AcLocationID#s, @AcTerminalID#s, @AcPersonalID#s, @CashAmountUpdateDate#d, @CashAmountUpdateDateTime#t, @Status#s, @AcPersonalIDClosedBy#s, @ClosedDate#t, @IsSync#s, @CashAmount#n, @TotalBankInAmount#n, @TotalPettyCashAmount#n, @TotalOtherAmount#n, @TotalLooseChangeAmount#n, @TotalReconAmount#n, @OutstandingAmount#n, @CreateBy#s, @CreateDate#t, @EditBy#s, @EditDate#t, @Stamp#n")
             cmd.SetParameter("DocumentNo", drData("DocumentNo").ToString)
             cmd.SetParameter("BusinessDate", Convert.ToDateTime(drData("BusinessDate")))
@@ -93,11 +98,11 @@ Public Class SyncPOSCashBankIn
                 cmdDetail.SetParameter("LooseChangeAmount", Convert.ToDecimal(drDData("LooseChangeAmount")))
                 cmdDetail.SetParameter("BeginTime", Convert.ToDateTime(drDData("BeginTime")))
                 cmdDetail.SetParameter("EndTime", Convert.ToDateTime(drDData("EndTime")))
-                cmdDetail.SetParameter("CreateBy", drData("CreateBy").ToString)
-                cmdDetail.SetParameter("CreateDate", Convert.ToDateTime(drData("CreateDate")))
-                cmdDetail.SetParameter("EditBy", drData("EditBy").ToString)
-                cmdDetail.SetParameter("EditDate", Convert.ToDateTime(drData("EditDate")))
-                cmdDetail.SetParameter("Stamp", Convert.ToInt32(drData("Stamp")))
+                cmdDetail.SetParameter("CreateBy", drDData("CreateBy").ToString)
+                cmdDetail.SetParameter("CreateDate", Convert.ToDateTime(drDData("CreateDate")))
+                cmdDetail.SetParameter("EditBy", drDData("EditBy").ToString)
+                cmdDetail.SetParameter("EditDate", Convert.ToDateTime(drDData("EditDate")))
+                cmdDetail.SetParameter("Stamp", Convert.ToInt32(drDData("Stamp")))
                 sb.AppendLine(cmdDetail.GenerateScript())
             Next
 
@@ -108,20 +113,15 @@ Public Class SyncPOSCashBankIn
             cmdPost.SetParameter("DocumentNo", drData("DocumentNo").ToString)
             sb.AppendLine(cmdPost.GenerateScript())
 
-            ' A fresh list per document keeps only this document's exception text in the Catch
-            ' below.
-            Dim eSyncMReturnData As New SmartAccErrMsgList
-
-            Try
                 Dim cmdRun As New SmartCommand(sb.ToString)
+                Dim iErrCountBefore As Integer = eRscMaster.Count
                 ' Header, details and post go out as one command, and any failure is reported into
                 ' eRscMaster.
                 cmdRun.ExecuteNonQueryCommand(eRscMaster)
 
-                ' eRscMaster is shared by the whole run, including the initial select. After any
-                ' earlier error, no further document is marked as synced, even one whose script
-                ' just ran cleanly.
-                If eRscMaster.Count = 0 Then
+                ' eRscMaster is shared by the whole run, including the initial select, so only
+                ' errors added by this document's script hold back its sync mark.
+                If eRscMaster.Count = iErrCountBefore Then
                     Using sqlComm As New SqlClient.SqlCommand With {
                         .CommandType = CommandType.StoredProcedure,
                         .CommandText = "pfSyncAcPOSCashBankInMUpdateSync"}
