@@ -29,13 +29,15 @@ Public Class SyncPOSCashBankIn : Inherits SmartSync
 
             ' One script per document: master insert, each detail insert, then posting. They are
             ' sent as one batch so posting follows its rows.
+            Dim eRscSQL As New SmartAccErrMsgList
+            Try
             Dim sSQL As New StringBuilder
 
             Dim oClientCmd2 As New SmartCommand("Exec pfSyncAcPOSCashBankInMInsert @DocumentNo#s, @BusinessDate#d, @AcLocationID#s, @AcTerminalID#s, @AcPersonalID#s, @CashAmountUpdateDate#d, @CashAmountUpdateDateTime#t, @Status#s, @AcPersonalIDClosedBy#s, @ClosedDate#t, @IsSync#s, @CashAmount#n, @TotalBankInAmount#n, @TotalPettyCashAmount#n, @TotalOtherAmount#n, @TotalLooseChangeAmount#n, @TotalReconAmount#n, @OutstandingAmount#n, @CreateBy#s, @CreateDate#t, @EditBy#s, @EditDate#t, @Stamp#n")
             With oClientCmd2
                 .SetParameter("DocumentNo", drClientData("DocumentNo").ToString)
-                ' A NULL date or amount makes Convert throw here, outside the Try, which ends the
-                ' whole upload.
+                ' A NULL date or amount makes Convert throw here; the Catch below records it and
+                ' the upload moves on to the next document.
                 .SetParameter("BusinessDate", Convert.ToDateTime(drClientData("BusinessDate")))
                 ' The server location comes from the upload counter, not from the row.
                 .SetParameter("AcLocationID", strServerLocationID)
@@ -86,13 +88,11 @@ Public Class SyncPOSCashBankIn : Inherits SmartSync
                     .SetParameter("LooseChangeAmount", Convert.ToDouble(Convert.ToDecimal(drClientDetail("LooseChangeAmount"))))
                     .SetParameter("BeginTime", Convert.ToDateTime(drClientDetail("BeginTime")))
                     .SetParameter("EndTime", Convert.ToDateTime(drClientDetail("EndTime")))
-                    ' Detail rows take CreateBy, CreateDate, EditBy, EditDate and Stamp from the
-                    ' master row, not from their own columns.
-                    .SetParameter("CreateBy", drClientData("CreateBy").ToString)
-                    .SetParameter("CreateDate", Convert.ToDateTime(drClientData("CreateDate")))
-                    .SetParameter("EditBy", drClientData("EditBy").ToString)
-                    .SetParameter("EditDate", Convert.ToDateTime(drClientData("EditDate")))
-                    .SetParameter("Stamp", Convert.ToInt32(drClientData("Stamp")))
+                    .SetParameter("CreateBy", drClientDetail("CreateBy").ToString)
+                    .SetParameter("CreateDate", Convert.ToDateTime(drClientDetail("CreateDate")))
+                    .SetParameter("EditBy", drClientDetail("EditBy").ToString)
+                    .SetParameter("EditDate", Convert.ToDateTime(drClientDetail("EditDate")))
+                    .SetParameter("Stamp", Convert.ToInt32(drClientDetail("Stamp")))
                 End With
                 sSQL.AppendLine(oClientCmd4.GenerateScript(False))
             Next
@@ -103,14 +103,12 @@ Public Class SyncPOSCashBankIn : Inherits SmartSync
             oClientCmd5.SetParameter("DocumentNo", drClientData("DocumentNo").ToString)
             sSQL.AppendLine(oClientCmd5.GenerateScript(False))
 
-            Dim eRscSQL As New SmartAccErrMsgList
-            Try
                 Dim oClientCmd6 As New SmartCommand(sSQL.ToString)
-                oClientCmd6.ExecuteNonQueryCommand(eRscMaster)
+                oClientCmd6.ExecuteNonQueryCommand(eRscSQL)
 
-                ' eRscMaster builds up across the loop. After one document fails, later documents
-                ' are still sent but none is marked synced in this run.
-                If eRscMaster.Count = 0 Then
+                ' Errors are checked per document, so a failed document does not stop later
+                ' documents from being marked synced in this run.
+                If eRscSQL.Count = 0 Then
                     Using ocmd As New SqlClient.SqlCommand
                         ocmd.CommandType = CommandType.StoredProcedure
                         ocmd.CommandText = "pfSyncAcPOSCashBankInMUpdateSync"
@@ -125,6 +123,8 @@ Public Class SyncPOSCashBankIn : Inherits SmartSync
                             eRscMaster.Add(eRscSQL.Text)
                         End If
                     End Using
+                Else
+                    eRscMaster.Add(eRscSQL.Text)
                 End If
             Catch ex As Exception
                 ' The exception is recorded and the loop moves on to the next document.
