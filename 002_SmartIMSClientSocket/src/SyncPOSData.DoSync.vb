@@ -13,6 +13,7 @@ Partial Public Class SyncPOSDataBackup
 
         Dim cmdRs As New SmartSQLClientCommand("EXEC pfSyncBackupAcCSMRazerDirectPaymentLinkSelect ")
         Dim dtRs As DataTable = cmdRs.ExecuteDataTable(erscTemp)
+        If erscTemp.Count <> 0 Then erscMaster.Add(erscTemp.Text)
         If erscMaster.Count <> 0 Then Exit Sub
 
         InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -65,8 +66,9 @@ Partial Public Class SyncPOSDataBackup
             Dim erscTemp2 As New SmartAccErrMsgList
             Try
                 Dim cmdBA As New SmartCommand(sbSQL.ToString)
-                cmdBA.ExecuteNonQueryCommand(erscMaster)
-                If erscMaster.Count = 0 Then
+                cmdBA.ExecuteNonQueryCommand(erscTemp2)
+                If erscTemp2.Count <> 0 Then erscMaster.Add(erscTemp2.Text)
+                If erscTemp2.Count = 0 Then
                     Using sqlCommand As New SqlClient.SqlCommand With {.CommandType = CommandType.Text, .CommandText = "UPDATE AcCSMRazerDirectPaymentLink SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE invoiceId = @invoiceId "}
                         sqlCommand.Parameters.Add("@invoiceId", SqlDbType.NVarChar).Value = dr.Item("invoiceId").ToString
                         erscTemp2 = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCommand).Result
@@ -89,6 +91,7 @@ Partial Public Class SyncPOSDataBackup
 
         Dim cmdRs As New SmartSQLClientCommand("EXEC pfSyncBackupAcCSMRazerMerchantServicesSelect ")
         Dim dtRs As DataTable = cmdRs.ExecuteDataTable(erscTemp)
+        If erscTemp.Count <> 0 Then erscMaster.Add(erscTemp.Text)
         If erscMaster.Count <> 0 Then Exit Sub
 
         InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -141,8 +144,9 @@ Partial Public Class SyncPOSDataBackup
             Dim erscTemp2 As New SmartAccErrMsgList
             Try
                 Dim cmdBA As New SmartCommand(sbSQL.ToString)
-                cmdBA.ExecuteNonQueryCommand(erscMaster)
-                If erscMaster.Count = 0 Then
+                cmdBA.ExecuteNonQueryCommand(erscTemp2)
+                If erscTemp2.Count <> 0 Then erscMaster.Add(erscTemp2.Text)
+                If erscTemp2.Count = 0 Then
                     Using sqlCommand As New SqlClient.SqlCommand With {.CommandType = CommandType.Text, .CommandText = "UPDATE AcCSMRazerMerchantServices SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE DocumentNo = @DocumentNo "}
                         sqlCommand.Parameters.Add("@DocumentNo", SqlDbType.NVarChar).Value = dr.Item("DocumentNo").ToString
                         erscTemp2 = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCommand).Result
@@ -165,6 +169,7 @@ Partial Public Class SyncPOSDataBackup
 
         Dim cmdRs As New SmartSQLClientCommand("EXEC pfSyncBackupAcCSMSurveyResultSelect ")
         Dim dtRs As DataTable = cmdRs.ExecuteDataTable(erscTemp)
+        If erscTemp.Count <> 0 Then erscMaster.Add(erscTemp.Text)
         If erscMaster.Count <> 0 Then Exit Sub
 
         InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -217,8 +222,9 @@ Partial Public Class SyncPOSDataBackup
             Dim erscTemp2 As New SmartAccErrMsgList
             Try
                 Dim cmdBA As New SmartCommand(sbSQL.ToString)
-                cmdBA.ExecuteNonQueryCommand(erscMaster)
-                If erscMaster.Count = 0 Then
+                cmdBA.ExecuteNonQueryCommand(erscTemp2)
+                If erscTemp2.Count <> 0 Then erscMaster.Add(erscTemp2.Text)
+                If erscTemp2.Count = 0 Then
                     Using sqlCommand As New SqlClient.SqlCommand With {.CommandType = CommandType.Text, .CommandText = "UPDATE AcCSMSurveyResult SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE DocumentNo = @DocumentNo AND ItemNo = @ItemNo "}
                         sqlCommand.Parameters.Add("@DocumentNo", SqlDbType.NVarChar).Value = dr.Item("DocumentNo").ToString
                         sqlCommand.Parameters.Add("@ItemNo", SqlDbType.Int).Value = Convert.ToInt32(dr.Item("ItemNo"))
@@ -242,6 +248,7 @@ Partial Public Class SyncPOSDataBackup
 
         Dim cmdRs As New SmartSQLClientCommand("EXEC pfSyncBackupAcDeliveryOrderStatusHistorySelect ")
         Dim dtRs As DataTable = cmdRs.ExecuteDataTable(erscTemp)
+        If erscTemp.Count <> 0 Then erscMaster.Add(erscTemp.Text)
         If erscMaster.Count <> 0 Then Exit Sub
 
         InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -294,8 +301,9 @@ Partial Public Class SyncPOSDataBackup
             Dim erscTemp2 As New SmartAccErrMsgList
             Try
                 Dim cmdBA As New SmartCommand(sbSQL.ToString)
-                cmdBA.ExecuteNonQueryCommand(erscMaster)
-                If erscMaster.Count = 0 Then
+                cmdBA.ExecuteNonQueryCommand(erscTemp2)
+                If erscTemp2.Count <> 0 Then erscMaster.Add(erscTemp2.Text)
+                If erscTemp2.Count = 0 Then
                     Using sqlCommand As New SqlClient.SqlCommand With {.CommandType = CommandType.Text, .CommandText = "UPDATE AcDeliveryOrderStatusHistory SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE AcDeliveryOrderStatusHistoryID = @AcDeliveryOrderStatusHistoryID "}
                         sqlCommand.Parameters.Add("@AcDeliveryOrderStatusHistoryID", SqlDbType.NVarChar).Value = dr.Item("AcDeliveryOrderStatusHistoryID").ToString
                         erscTemp2 = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCommand).Result
@@ -318,6 +326,7 @@ Partial Public Class SyncPOSDataBackup
 
         Dim cmdRs As New SmartSQLClientCommand("EXEC pfSyncBackupAcHomeDeliveryServiceDocNoSelect ")
         Dim dtRs As DataTable = cmdRs.ExecuteDataTable(erscTemp)
+        If erscTemp.Count <> 0 Then erscMaster.Add(erscTemp.Text)
         If erscMaster.Count <> 0 Then Exit Sub
 
         InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -370,9 +379,10 @@ Partial Public Class SyncPOSDataBackup
             Dim erscTemp2 As New SmartAccErrMsgList
             Try
                 Dim cmdBA As New SmartCommand(sbSQL.ToString)
-                cmdBA.ExecuteNonQueryCommand(erscMaster)
-                If erscMaster.Count = 0 Then
-                    Using sqlCommand As New SqlClient.SqlCommand With {.CommandType = CommandType.Text, .CommandText = "UPDATE AcHomeDeliveryServiceDocNo SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE AcHomeDeliveryServiceOrderMGUID = @AcHomeDeliveryServiceOrderMGUID "}
+                cmdBA.ExecuteNonQueryCommand(erscTemp2)
+                If erscTemp2.Count <> 0 Then erscMaster.Add(erscTemp2.Text)
+                If erscTemp2.Count = 0 Then
+                    Using sqlCommand As New SqlClient.SqlCommand With {.CommandType = CommandType.Text, .CommandText = "UPDATE AcHomeDeliveryServiceDocNo SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE AcHomeDeliveryServiceOrderMGUID = @AcHomeDeliveryServiceOrderMGUID AND DocumentNo = @DocumentNo "}
                         sqlCommand.Parameters.Add("@AcHomeDeliveryServiceOrderMGUID", SqlDbType.NVarChar).Value = dr.Item("AcHomeDeliveryServiceOrderMGUID").ToString
                         sqlCommand.Parameters.Add("@DocumentNo", SqlDbType.NVarChar).Value = dr.Item("DocumentNo").ToString
                         erscTemp2 = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCommand).Result
