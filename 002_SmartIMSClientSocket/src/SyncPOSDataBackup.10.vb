@@ -127,11 +127,13 @@ Partial Public Class SyncPOSDataBackup
 
         Call InvokeIfRequired_lblProgressStatus(lblProgressStatus, $"Backup AcCSM...")
 
-        ' Errors from the select commands go to this local list, not to the caller's list.
+        ' Errors from the document select go to this local list and are copied into the caller's
+        ' list.
         Dim ersMaster As New SmartAccErrMsgList
 
         Dim SmartSQLCommand As New SmartSQLClientCommand("EXEC pfSyncBackupAcCSMSelect ")
         Dim dtblAcCSM As DataTable = SmartSQLCommand.ExecuteDataTable(ersMaster)
+        If ersMaster.Count > 0 Then erscMaster.Add(ersMaster.Text)
 
         ' The upload runs only while the caller's error list is still empty.
         If erscMaster.Count = 0 Then
@@ -172,6 +174,7 @@ Partial Public Class SyncPOSDataBackup
 
                     ' DocumentNo is the key for every child select and for the final mark.
                     Dim strDocumentNo As String = dtrow("DocumentNo").ToString
+                    Dim intErrCount As Integer = erscMaster.Count
 
                     'Backlog: Check existing UniqueID in DynaPos. If not exists, insert a new record else update the existing record
 
@@ -231,7 +234,8 @@ Partial Public Class SyncPOSDataBackup
                     ' belongs to this document only.
                     SSQLCommand.SetParameter("DocumentNo", strDocumentNo)
 
-                    Dim dtblAcCSMPayment As DataTable = SSQLCommand.ExecuteDataTable(ersMaster)
+                    Dim dtblAcCSMPayment As DataTable = SSQLCommand.ExecuteDataTable(erscMaster)
+                    If dtblAcCSMPayment Is Nothing Then dtblAcCSMPayment = New DataTable
 
                     ' A document with no payments adds no payment script and is still sent.
                     For Each dtrowPayment As DataRow In dtblAcCSMPayment.Rows
@@ -291,7 +295,8 @@ Partial Public Class SyncPOSDataBackup
                     ' remark.
                     SSQLCommand.SetParameter("DocumentNo", strDocumentNo)
 
-                    Dim dtblAcCSD As DataTable = SSQLCommand.ExecuteDataTable(ersMaster)
+                    Dim dtblAcCSD As DataTable = SSQLCommand.ExecuteDataTable(erscMaster)
+                    If dtblAcCSD Is Nothing Then dtblAcCSD = New DataTable
 
                     For Each dtrowCSD As DataRow In dtblAcCSD.Rows
 
@@ -344,7 +349,8 @@ Partial Public Class SyncPOSDataBackup
                     ' script.
                     SSQLCommand.SetParameter("DocumentNo", strDocumentNo)
 
-                    Dim dtblAcCSDItemBonusPointPlan As DataTable = SSQLCommand.ExecuteDataTable(ersMaster)
+                    Dim dtblAcCSDItemBonusPointPlan As DataTable = SSQLCommand.ExecuteDataTable(erscMaster)
+                    If dtblAcCSDItemBonusPointPlan Is Nothing Then dtblAcCSDItemBonusPointPlan = New DataTable
 
                     For Each dtrowBonusPointPlan As DataRow In dtblAcCSDItemBonusPointPlan.Rows
 
@@ -399,7 +405,8 @@ Partial Public Class SyncPOSDataBackup
                     ' Promotion type rows for this document follow the bonus point plan rows.
                     SSQLCommand.SetParameter("DocumentNo", strDocumentNo)
 
-                    Dim dtblACCSDPromotionType As DataTable = SSQLCommand.ExecuteDataTable(ersMaster)
+                    Dim dtblACCSDPromotionType As DataTable = SSQLCommand.ExecuteDataTable(erscMaster)
+                    If dtblACCSDPromotionType Is Nothing Then dtblACCSDPromotionType = New DataTable
 
                     For Each dtrowPromotionType As DataRow In dtblACCSDPromotionType.Rows
 
@@ -452,7 +459,8 @@ Partial Public Class SyncPOSDataBackup
                     ' Stock remark rows come last in the document's script.
                     SSQLCommand.SetParameter("DocumentNo", strDocumentNo)
 
-                    Dim dtblACCSDStockRemark As DataTable = SSQLCommand.ExecuteDataTable(ersMaster)
+                    Dim dtblACCSDStockRemark As DataTable = SSQLCommand.ExecuteDataTable(erscMaster)
+                    If dtblACCSDStockRemark Is Nothing Then dtblACCSDStockRemark = New DataTable
 
                     For Each dtrowStockRemark As DataRow In dtblACCSDStockRemark.Rows
 
@@ -507,23 +515,23 @@ Partial Public Class SyncPOSDataBackup
                     ' document.
                     Try
 
-                        ' The whole document, with all its children, goes in one command. Errors
-                        ' from this command go straight to the caller's list.
+                        ' The whole document, with all its children, goes in one command, and
+                        ' only when none of its selects failed. Errors from this command go
+                        ' straight to the caller's list.
                         Dim sCommand As New SmartCommand(SCStringBuilder.ToString)
-                        sCommand.ExecuteNonQueryCommand(erscMaster)
+                        If erscMaster.Count = intErrCount Then sCommand.ExecuteNonQueryCommand(erscMaster)
 
-                        ' If no error
-                        If erscMaster.Count = 0 Then
+                        ' If no error for this document
+                        If erscMaster.Count = intErrCount Then
 
                             Using dbCmd As New System.Data.SqlClient.SqlCommand
 
                                 With dbCmd ' General
 
                                     .CommandType = System.Data.CommandType.Text
-                                    ' The document is marked only after its script ran with no
-                                    ' error on the caller's list. Because that list is cumulative,
-                                    ' once one document fails, later documents in this run are
-                                    ' still sent but none of them is marked.
+                                    ' The document is marked only after its selects and script
+                                    ' added no error to the caller's list, so one failed document
+                                    ' does not stop the marking of later ones.
                                     .CommandText = $"EXEC pfSyncBackupAcCSMUpdateByDocument @DocumentNo "
 
                                 End With ' General
