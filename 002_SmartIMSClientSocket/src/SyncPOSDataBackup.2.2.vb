@@ -19,6 +19,7 @@ Partial Public Class SyncPOSDataBackup
         Dim ersc As New SmartAccErrMsgList
         Dim cm As New SmartSQLClientCommand("EXEC pfSyncBackupAcAuditTrackSelect ")
         Dim dt As DataTable = cm.ExecuteDataTable(ersc)
+        If ersc.Count > 0 Then erscMaster.Add(ersc.Text)
 
         ' Exits when an earlier backup step has already reported an error. The select above has
         ' still run by then.
@@ -96,13 +97,13 @@ Partial Public Class SyncPOSDataBackup
             Dim erscUpdateBackupData As New SmartAccErrMsgList
             Try
                 Dim cmBackup As New SmartCommand(sbScrip.ToString)
-                ' Errors go straight into the shared erscMaster so that the check below sees them.
-                cmBackup.ExecuteNonQueryCommand(erscMaster)
+                ' Errors go into this row's list first and are then copied into erscMaster.
+                cmBackup.ExecuteNonQueryCommand(erscUpdateBackupData)
+                If erscUpdateBackupData.Count > 0 Then erscMaster.Add(erscUpdateBackupData.Text)
 
-                ' The row is marked only while erscMaster holds no error at all. Because the list
-                ' is shared across every row and every table, one earlier error means later rows
-                ' are still sent but no longer marked as backed up.
-                If erscMaster.Count = 0 Then
+                ' The row is marked only if its own send added no error, so one earlier error does
+                ' not stop later rows from being marked as backed up.
+                If erscUpdateBackupData.Count = 0 Then
                     Using cmUpdate As New SqlClient.SqlCommand
 
                         cmUpdate.CommandType = CommandType.Text
@@ -134,6 +135,7 @@ Partial Public Class SyncPOSDataBackup
         Dim ersc As New SmartAccErrMsgList
         Dim cm As New SmartSQLClientCommand("EXEC pfSyncBackupAcAuditTrailDSelect ")
         Dim dt As DataTable = cm.ExecuteDataTable(ersc)
+        If ersc.Count > 0 Then erscMaster.Add(ersc.Text)
 
         ' Exits when an earlier backup step has already reported an error.
         If erscMaster.Count > 0 Then Exit Sub
@@ -193,10 +195,11 @@ Partial Public Class SyncPOSDataBackup
             Dim erscUpdateBackupData As New SmartAccErrMsgList
             Try
                 Dim cmBackup As New SmartCommand(sbScrip.ToString)
-                cmBackup.ExecuteNonQueryCommand(erscMaster)
+                cmBackup.ExecuteNonQueryCommand(erscUpdateBackupData)
+                If erscUpdateBackupData.Count > 0 Then erscMaster.Add(erscUpdateBackupData.Text)
 
-                ' Marked only while the shared erscMaster holds no error from any row or table.
-                If erscMaster.Count = 0 Then
+                ' Marked only if this row's own send added no error.
+                If erscUpdateBackupData.Count = 0 Then
                     Using cmUpdate As New SqlClient.SqlCommand
 
                         cmUpdate.CommandType = CommandType.Text
@@ -222,6 +225,7 @@ Partial Public Class SyncPOSDataBackup
         Dim ersc As New SmartAccErrMsgList
         Dim cm As New SmartSQLClientCommand("EXEC pfSyncBackupAcAuditTrailMSelect ")
         Dim dt As DataTable = cm.ExecuteDataTable(ersc)
+        If ersc.Count > 0 Then erscMaster.Add(ersc.Text)
 
         ' Exits when an earlier backup step has already reported an error.
         If erscMaster.Count > 0 Then Exit Sub
@@ -281,10 +285,11 @@ Partial Public Class SyncPOSDataBackup
             Dim erscUpdateBackupData As New SmartAccErrMsgList
             Try
                 Dim cmBackup As New SmartCommand(sbScrip.ToString)
-                cmBackup.ExecuteNonQueryCommand(erscMaster)
+                cmBackup.ExecuteNonQueryCommand(erscUpdateBackupData)
+                If erscUpdateBackupData.Count > 0 Then erscMaster.Add(erscUpdateBackupData.Text)
 
-                ' Marked only while the shared erscMaster holds no error from any row or table.
-                If erscMaster.Count = 0 Then
+                ' Marked only if this row's own send added no error.
+                If erscUpdateBackupData.Count = 0 Then
                     Using cmUpdate As New SqlClient.SqlCommand
 
                         cmUpdate.CommandType = CommandType.Text
@@ -311,6 +316,7 @@ Partial Public Class SyncPOSDataBackup
         Dim ersc As New SmartAccErrMsgList
         Dim cm As New SmartSQLClientCommand("EXEC pfSyncBackupAcCshCntSelect ")
         Dim dt As DataTable = cm.ExecuteDataTable(ersc)
+        If ersc.Count > 0 Then erscMaster.Add(ersc.Text)
 
         ' Exits when an earlier backup step has already reported an error.
         If erscMaster.Count > 0 Then Exit Sub
@@ -370,10 +376,11 @@ Partial Public Class SyncPOSDataBackup
             Dim erscUpdateBackupData As New SmartAccErrMsgList
             Try
                 Dim cmBackup As New SmartCommand(sbScrip.ToString)
-                cmBackup.ExecuteNonQueryCommand(erscMaster)
+                cmBackup.ExecuteNonQueryCommand(erscUpdateBackupData)
+                If erscUpdateBackupData.Count > 0 Then erscMaster.Add(erscUpdateBackupData.Text)
 
-                ' Marked only while the shared erscMaster holds no error from any row or table.
-                If erscMaster.Count = 0 Then
+                ' Marked only if this row's own send added no error.
+                If erscUpdateBackupData.Count = 0 Then
                     Using cmUpdate As New SqlClient.SqlCommand
 
                         cmUpdate.CommandType = CommandType.Text
@@ -401,6 +408,7 @@ Partial Public Class SyncPOSDataBackup
         Dim ersc As New SmartAccErrMsgList
         Dim cm As New SmartSQLClientCommand("EXEC pfSyncBackupAcCshCntDSelect ")
         Dim dt As DataTable = cm.ExecuteDataTable(ersc)
+        If ersc.Count > 0 Then erscMaster.Add(ersc.Text)
 
         ' Exits when an earlier backup step has already reported an error.
         If erscMaster.Count > 0 Then Exit Sub
@@ -460,10 +468,11 @@ Partial Public Class SyncPOSDataBackup
             Dim erscUpdateBackupData As New SmartAccErrMsgList
             Try
                 Dim cmBackup As New SmartCommand(sbScrip.ToString)
-                cmBackup.ExecuteNonQueryCommand(erscMaster)
+                cmBackup.ExecuteNonQueryCommand(erscUpdateBackupData)
+                If erscUpdateBackupData.Count > 0 Then erscMaster.Add(erscUpdateBackupData.Text)
 
-                ' Marked only while the shared erscMaster holds no error from any row or table.
-                If erscMaster.Count = 0 Then
+                ' Marked only if this row's own send added no error.
+                If erscUpdateBackupData.Count = 0 Then
                     Using cmUpdate As New SqlClient.SqlCommand
 
                         cmUpdate.CommandType = CommandType.Text
