@@ -9,8 +9,8 @@ Partial Public Class SyncPOSDataBackup
 
     ''' <summary>
     ''' Backs up each sales document as one batch: header, then payments, lines, bonus point plans,
-    ''' promotion types and stock remarks. The document is marked as backed up only if that batch
-    ''' and every earlier step added nothing to erscMaster.
+    ''' promotion types and stock remarks. The document is marked as backed up only if its child
+    ''' selects and that batch reported no error.
     ''' </summary>
     Private Sub DoBackup_AcCSM(ByVal pbarMaster As DevExpress.XtraEditors.ProgressBarControl, ByVal lblProgressStatus As DevExpress.XtraEditors.LabelControl, ByRef erscMaster As SmartAccErrMsgList)
 
@@ -22,9 +22,12 @@ Partial Public Class SyncPOSDataBackup
 
         Dim dtSource As DataTable
         dtSource = cmdSelect.ExecuteDataTable(e)
+        If e.Count > 0 Then
+            erscMaster.Add(e.Text)
+        End If
 
-        ' This checks erscMaster, the list passed in, and not e from the select above. If an
-        ' earlier step already reported errors, nothing is sent.
+        ' A select error is copied into erscMaster above. If an earlier step already reported
+        ' errors, nothing is sent.
         If erscMaster.Count = 0 Then
 
             ' The bar is reset and sized to the document count before the empty check, so an empty
@@ -59,8 +62,8 @@ Partial Public Class SyncPOSDataBackup
             Dim dtStockRemarkAddNewUpdateExists As DataTable
             dtStockRemarkAddNewUpdateExists = GetServerStoredProcParameters("pfSyncPOS_AcCSDStockRemarkAddNewUpdateExists")
 
-            ' erscMaster is shared across the whole loop. After the first failure, later documents
-            ' are still sent, but the marking step is skipped for them, so they stay unmarked.
+            ' Each document is sent and marked on its own, so one failed document does not stop
+            ' the marking of later ones.
             For Each dr As DataRow In dtSource.Rows
 
                 iCount += 1
@@ -135,6 +138,7 @@ Partial Public Class SyncPOSDataBackup
 
                     Dim dtCSMPayment As DataTable
                     dtCSMPayment = cmdSelectPayment.ExecuteDataTable(e)
+                    If dtCSMPayment Is Nothing Then dtCSMPayment = New DataTable
 
                     For Each rowCSMPayment As DataRow In dtCSMPayment.Rows
                         Dim currentPaymentStringBuilder As StringBuilder
@@ -186,6 +190,7 @@ Partial Public Class SyncPOSDataBackup
 
                     Dim dtCSD As DataTable
                     dtCSD = cmdSelectDoc.ExecuteDataTable(e)
+                    If dtCSD Is Nothing Then dtCSD = New DataTable
 
                     For Each rowCSD As DataRow In dtCSD.Rows
                         Dim currentDocStringBuilder As StringBuilder
@@ -235,6 +240,7 @@ Partial Public Class SyncPOSDataBackup
 
                     Dim dtCSDItemBonusPointPlan As DataTable
                     dtCSDItemBonusPointPlan = cmdSelectBonusSet.ExecuteDataTable(e)
+                    If dtCSDItemBonusPointPlan Is Nothing Then dtCSDItemBonusPointPlan = New DataTable
 
                     For Each rowCSDItemBonusPointPlan As DataRow In dtCSDItemBonusPointPlan.Rows
                         Dim currentItemBonusSetStringBuilder As StringBuilder
@@ -286,6 +292,7 @@ Partial Public Class SyncPOSDataBackup
 
                     Dim dtCSDPromotionType As DataTable
                     dtCSDPromotionType = cmdSelectPromotionType.ExecuteDataTable(e)
+                    If dtCSDPromotionType Is Nothing Then dtCSDPromotionType = New DataTable
 
                     For Each rowCSDPromotionType As DataRow In dtCSDPromotionType.Rows
                         Dim currentPromotionTypeStringBuilder As StringBuilder
@@ -336,6 +343,7 @@ Partial Public Class SyncPOSDataBackup
 
                     Dim dtCSDStockRemark As DataTable
                     dtCSDStockRemark = cmdSelectStockRemark.ExecuteDataTable(e)
+                    If dtCSDStockRemark Is Nothing Then dtCSDStockRemark = New DataTable
 
                     For Each rowCSDStockRemark As DataRow In dtCSDStockRemark.Rows
                         Dim currentStockRemarkStringBuilder As StringBuilder
@@ -379,20 +387,26 @@ Partial Public Class SyncPOSDataBackup
 
                     Next
 
-                    ' Collects the result of the marking call only. Send errors go straight into
-                    ' erscMaster.
+                    ' Collects this document's select, send and marking errors. They are copied
+                    ' into erscMaster.
                     Dim e1 As New SmartAccErrMsgList
 
                     Try
                         Dim currentFinalSmartCommand As SmartCommand
                         currentFinalSmartCommand = New SmartCommand(docStringBuilder.ToString)
-                        ' Failures of the batch are added to erscMaster rather than thrown, and
-                        ' the check below relies on that.
-                        currentFinalSmartCommand.ExecuteNonQueryCommand(erscMaster)
+                        ' Failures of the child selects or the batch are added to e1 rather than
+                        ' thrown, and the check below relies on that.
+                        If e.Count > 0 Then
+                            e1.Add(e.Text)
+                            e = New SmartAccErrMsgList
+                        Else
+                            currentFinalSmartCommand.ExecuteNonQueryCommand(e1)
+                        End If
+                        If e1.Count > 0 Then erscMaster.Add(e1.Text)
 
                         ' Only this document's row is marked. A document whose batch reported
                         ' errors keeps its unmarked state.
-                        If erscMaster.Count = 0 Then
+                        If e1.Count = 0 Then
 
                             Dim cmd As New SqlCommand
                             cmd.CommandType = CommandType.Text
@@ -443,6 +457,10 @@ Partial Public Class SyncPOSDataBackup
 
         Dim dtSource As DataTable
         dtSource = cmdSelect.ExecuteDataTable(e)
+        If e.Count > 0 Then
+            erscMaster.Add(e.Text)
+            Exit Sub
+        End If
 
         ' The bar is not reset or resized here. It advances from the position and maximum left by
         ' the previous step.
@@ -509,14 +527,17 @@ Partial Public Class SyncPOSDataBackup
             End With
 
             Dim currentFinalSmartCommand As New SmartCommand(currentStringBuilder1.ToString)
-            ' Errors go into erscMaster and are not checked before the log update below.
+            ' Errors go into erscMaster and are checked before the log update below.
+            Dim iErrCountBefore As Integer = erscMaster.Count
             currentFinalSmartCommand.ExecuteNonQueryCommand(erscMaster)
 
-            ' The log update runs for every row, whatever erscMaster holds after the delete call.
-            Dim cmdSelectUpdate1 As New SmartSQLClientCommand("EXEC pfAcPosQuotationDeletedLogUpdate @DocumentNo#s ")
-            cmdSelectUpdate1.SetParameter("DocumentNo", strDocumentNo)
-            Dim dtDeletedLogUpdate As DataTable
-            dtDeletedLogUpdate = cmdSelectUpdate1.ExecuteDataTable(e)
+            ' The log update runs only when the delete call added nothing to erscMaster.
+            If erscMaster.Count = iErrCountBefore Then
+                Dim cmdSelectUpdate1 As New SmartSQLClientCommand("EXEC pfAcPosQuotationDeletedLogUpdate @DocumentNo#s ")
+                cmdSelectUpdate1.SetParameter("DocumentNo", strDocumentNo)
+                Dim dtDeletedLogUpdate As DataTable
+                dtDeletedLogUpdate = cmdSelectUpdate1.ExecuteDataTable(e)
+            End If
 
         Next
 
@@ -536,6 +557,9 @@ Partial Public Class SyncPOSDataBackup
 
         Dim dtSource As DataTable
         dtSource = cmdSelect.ExecuteDataTable(e)
+        If e.Count > 0 Then
+            erscMaster.Add(e.Text)
+        End If
 
         ' As in DoBackup_AcCSM, nothing runs if erscMaster already holds errors from an earlier
         ' step.
@@ -614,11 +638,12 @@ Partial Public Class SyncPOSDataBackup
                     Try
                         Dim currentFinalSmartCommand As SmartCommand
                         currentFinalSmartCommand = New SmartCommand(docStringBuilder.ToString)
-                        ' Because erscMaster is shared, one failed row stops the marking of every
-                        ' later row in this run.
-                        currentFinalSmartCommand.ExecuteNonQueryCommand(erscMaster)
+                        ' Send errors go into e1 first, so one failed row does not stop the marking
+                        ' of later rows.
+                        currentFinalSmartCommand.ExecuteNonQueryCommand(e1)
+                        If e1.Count > 0 Then erscMaster.Add(e1.Text)
 
-                        If erscMaster.Count = 0 Then
+                        If e1.Count = 0 Then
                             Dim cmd As New SqlCommand
                             cmd.CommandType = CommandType.Text
                             ' Marks the local row by RecordID, using the database server's clock
