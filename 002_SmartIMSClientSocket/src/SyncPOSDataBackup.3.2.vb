@@ -17,6 +17,10 @@ Partial Public Class SyncPOSDataBackup
         'Select
         Dim scSelect1 As New SmartSQLClientCommand("EXEC pfSyncBackupAcCshInOutSelect ")
         Dim dtSelectMaster1 As DataTable = scSelect1.ExecuteDataTable(erscTmp1)
+        If erscTmp1.Count > 0 Then
+            erscMaster.Add(erscTmp1.Text)
+            Exit Sub
+        End If
 
         ' The gate reads erscMaster, not erscTmp1. If a message is already recorded when this
         ' method is called, the whole table is skipped.
@@ -90,12 +94,13 @@ Partial Public Class SyncPOSDataBackup
                 Dim erscTmp As New SmartAccErrMsgList
                 Try
                     Dim scUpdateIsBackupSync As New SmartCommand(sbUpdateIsBackupSync.ToString)
-                    ' Copy errors go straight into erscMaster, which the next check reads.
-                    scUpdateIsBackupSync.ExecuteNonQueryCommand(erscMaster)
-                    ' The source is marked only after the copy reported no error, so a record
-                    ' whose copy failed stays unmarked. erscMaster keeps messages across rows and
-                    ' tables, so one failure also stops the marking of every later row.
-                    If erscMaster.Count = 0 Then
+                    ' Copy errors go into erscTmp, which the next check reads, and into erscMaster.
+                    scUpdateIsBackupSync.ExecuteNonQueryCommand(erscTmp)
+                    If erscTmp.Count > 0 Then erscMaster.Add(erscTmp.Text)
+                    ' The source is marked only after its own copy reported no error, so a record
+                    ' whose copy failed stays unmarked and one failure does not stop the marking
+                    ' of later rows.
+                    If erscTmp.Count = 0 Then
                         ' This runs through SmartSQLClient, the client the rows were selected
                         ' with, not through SmartCommand. It is keyed by DocumentNo alone, so
                         ' every row sharing that number is marked together.
@@ -133,6 +138,10 @@ Partial Public Class SyncPOSDataBackup
         'Select
         Dim scSelect1 As New SmartSQLClientCommand("EXEC pfSyncBackupAcCSMCouponAwardSelect ")
         Dim dtSelectMaster1 As DataTable = scSelect1.ExecuteDataTable(erscTmp1)
+        If erscTmp1.Count > 0 Then
+            erscMaster.Add(erscTmp1.Text)
+            Exit Sub
+        End If
 
         ' Skipped entirely when an earlier table has already recorded an error in erscMaster.
         If erscMaster.Count = 0 Then
@@ -191,9 +200,10 @@ Partial Public Class SyncPOSDataBackup
                 Dim erscTmp As New SmartAccErrMsgList
                 Try
                     Dim scUpdateIsBackupSync As New SmartCommand(sbUpdateIsBackupSync.ToString)
-                    scUpdateIsBackupSync.ExecuteNonQueryCommand(erscMaster)
-                    ' A copy error here, or in any earlier row or table, leaves this row unmarked.
-                    If erscMaster.Count = 0 Then
+                    scUpdateIsBackupSync.ExecuteNonQueryCommand(erscTmp)
+                    If erscTmp.Count > 0 Then erscMaster.Add(erscTmp.Text)
+                    ' A copy error for this row leaves it unmarked.
+                    If erscTmp.Count = 0 Then
                         Using scmdUpdateIsBackupSyncInServer As New SqlCommand With {.CommandType = CommandType.Text, .CommandText = "UPDATE AcCSMCouponAward SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE DocumentNo = @DocumentNo AND ItemNo = @ItemNo "}
                             scmdUpdateIsBackupSyncInServer.Parameters.Add("@DocumentNo", SqlDbType.NVarChar).Value = drMaster("DocumentNo").ToString
                             ' Convert.ToInt32 throws on a DBNull ItemNo. The catch records it and
@@ -229,6 +239,10 @@ Partial Public Class SyncPOSDataBackup
         'Select
         Dim scSelect1 As New SmartSQLClientCommand("EXEC pfSyncBackupAcCSMFullTaxInvSelect ")
         Dim dtSelectMaster1 As DataTable = scSelect1.ExecuteDataTable(erscTmp1)
+        If erscTmp1.Count > 0 Then
+            erscMaster.Add(erscTmp1.Text)
+            Exit Sub
+        End If
 
         ' Skipped entirely when an earlier table has already recorded an error in erscMaster.
         If erscMaster.Count = 0 Then
@@ -287,9 +301,10 @@ Partial Public Class SyncPOSDataBackup
                 Dim erscTmp As New SmartAccErrMsgList
                 Try
                     Dim scUpdateIsBackupSync As New SmartCommand(sbUpdateIsBackupSync.ToString)
-                    scUpdateIsBackupSync.ExecuteNonQueryCommand(erscMaster)
-                    ' Marking waits for a clean erscMaster, so a failed copy stays unmarked.
-                    If erscMaster.Count = 0 Then
+                    scUpdateIsBackupSync.ExecuteNonQueryCommand(erscTmp)
+                    If erscTmp.Count > 0 Then erscMaster.Add(erscTmp.Text)
+                    ' Marking waits for a clean erscTmp, so a failed copy stays unmarked.
+                    If erscTmp.Count = 0 Then
                         ' Every invoice row with this DocumentNo is flagged at once.
                         Using scmdUpdateIsBackupSyncInServer As New SqlCommand With {.CommandType = CommandType.Text, .CommandText = "UPDATE AcCSMFullTaxInv SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE DocumentNo = @DocumentNo "}
                             scmdUpdateIsBackupSyncInServer.Parameters.Add("@DocumentNo", SqlDbType.NVarChar).Value = drMaster("DocumentNo").ToString
@@ -322,6 +337,10 @@ Partial Public Class SyncPOSDataBackup
         'Select
         Dim scSelect1 As New SmartSQLClientCommand("EXEC pfSyncBackupAcCSMInCardPrePaidTrxSelect ")
         Dim dtSelectMaster1 As DataTable = scSelect1.ExecuteDataTable(erscTmp1)
+        If erscTmp1.Count > 0 Then
+            erscMaster.Add(erscTmp1.Text)
+            Exit Sub
+        End If
 
         ' Skipped entirely when an earlier table has already recorded an error in erscMaster.
         If erscMaster.Count = 0 Then
@@ -380,9 +399,10 @@ Partial Public Class SyncPOSDataBackup
                 Dim erscTmp As New SmartAccErrMsgList
                 Try
                     Dim scUpdateIsBackupSync As New SmartCommand(sbUpdateIsBackupSync.ToString)
-                    scUpdateIsBackupSync.ExecuteNonQueryCommand(erscMaster)
-                    ' Marking waits for a clean erscMaster, so a failed copy stays unmarked.
-                    If erscMaster.Count = 0 Then
+                    scUpdateIsBackupSync.ExecuteNonQueryCommand(erscTmp)
+                    If erscTmp.Count > 0 Then erscMaster.Add(erscTmp.Text)
+                    ' Marking waits for a clean erscTmp, so a failed copy stays unmarked.
+                    If erscTmp.Count = 0 Then
                         Using scmdUpdateIsBackupSyncInServer As New SqlCommand With {.CommandType = CommandType.Text, .CommandText = "UPDATE AcCSMInCardPrePaidTrx SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE DocumentNo = @DocumentNo "}
                             scmdUpdateIsBackupSyncInServer.Parameters.Add("@DocumentNo", SqlDbType.NVarChar).Value = drMaster("DocumentNo").ToString
                             erscTmp = SmartSQLClient.Instance().ExecuteNonQueryAsync(scmdUpdateIsBackupSyncInServer).Result
@@ -414,6 +434,10 @@ Partial Public Class SyncPOSDataBackup
         'Select
         Dim scSelect1 As New SmartSQLClientCommand("EXEC pfSyncBackupAcCSMInCardStampTrxSelect ")
         Dim dtSelectMaster1 As DataTable = scSelect1.ExecuteDataTable(erscTmp1)
+        If erscTmp1.Count > 0 Then
+            erscMaster.Add(erscTmp1.Text)
+            Exit Sub
+        End If
 
         ' Skipped entirely when an earlier table has already recorded an error in erscMaster.
         If erscMaster.Count = 0 Then
@@ -472,9 +496,10 @@ Partial Public Class SyncPOSDataBackup
                 Dim erscTmp As New SmartAccErrMsgList
                 Try
                     Dim scUpdateIsBackupSync As New SmartCommand(sbUpdateIsBackupSync.ToString)
-                    scUpdateIsBackupSync.ExecuteNonQueryCommand(erscMaster)
-                    ' Marking waits for a clean erscMaster, so a failed copy stays unmarked.
-                    If erscMaster.Count = 0 Then
+                    scUpdateIsBackupSync.ExecuteNonQueryCommand(erscTmp)
+                    If erscTmp.Count > 0 Then erscMaster.Add(erscTmp.Text)
+                    ' Marking waits for a clean erscTmp, so a failed copy stays unmarked.
+                    If erscTmp.Count = 0 Then
                         Using scmdUpdateIsBackupSyncInServer As New SqlCommand With {.CommandType = CommandType.Text, .CommandText = "UPDATE AcCSMInCardStampTrx SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE DocumentNo = @DocumentNo AND AcIncardStampId = @AcIncardStampId "}
                             scmdUpdateIsBackupSyncInServer.Parameters.Add("@DocumentNo", SqlDbType.NVarChar).Value = drMaster("DocumentNo").ToString
                             ' AcIncardStampId is sent as text through ToString, so a DBNull value
