@@ -23,6 +23,7 @@ Partial Public Class SyncPOSDataBackup
         Dim lerscTemp As New SmartAccErrMsgList
         Dim lcmmdTemp As New SmartSQLClientCommand("EXEC pfSyncBackupAcAuditTrailDSelect ")
         Dim ldtTemp As DataTable = lcmmdTemp.ExecuteDataTable(lerscTemp)
+        If lerscTemp.Count > 0 Then erscMaster.Add(lerscTemp.Text)
 
         If erscMaster.Count > 0 Then Exit Sub
 
@@ -102,13 +103,13 @@ Partial Public Class SyncPOSDataBackup
                 Try
                     Dim RecCommand As New SmartCommand(lstrSQLParam.ToString)
 
-                    ' The server call writes into erscMaster, the same list the caller passed in.
-                    ' The local flag below runs only while that list is empty. So a row is flagged
-                    ' as backed up only if no error has been recorded. After the first error in
-                    ' this pass, later rows are still sent but stay unflagged locally.
-                    RecCommand.ExecuteNonQueryCommand(erscMaster)
+                    ' The server call writes into lerscResult, which is copied into erscMaster.
+                    ' The local flag below runs only while lerscResult is empty. So a row is flagged
+                    ' as backed up only if its own send recorded no error.
+                    RecCommand.ExecuteNonQueryCommand(lerscResult)
+                    If lerscResult.Count > 0 Then erscMaster.Add(lerscResult.Text)
 
-                    If erscMaster.Count = 0 Then
+                    If lerscResult.Count = 0 Then
                         Dim ldtReader As New SqlClient.SqlCommand
                         With ldtReader
                             .CommandType = CommandType.Text
@@ -128,8 +129,8 @@ Partial Public Class SyncPOSDataBackup
                         End With
                     End If
                 Catch ex As Exception
-                    ' The exception text goes into erscMaster, which also stops any later row in
-                    ' this pass from being flagged locally.
+                    ' The exception text goes into erscMaster, and the loop moves on to the next
+                    ' row.
                     lerscResult.Add(ex.ToString)
                     erscMaster.Add(lerscResult.Text)
                 End Try
@@ -151,6 +152,7 @@ Partial Public Class SyncPOSDataBackup
         Dim lerscTemp As New SmartAccErrMsgList
         Dim lcmmdTemp As New SmartSQLClientCommand("EXEC pfSyncBackupAcAuditTrailMSelect ")
         Dim ldtTemp As DataTable = lcmmdTemp.ExecuteDataTable(lerscTemp)
+        If lerscTemp.Count > 0 Then erscMaster.Add(lerscTemp.Text)
 
         If erscMaster.Count > 0 Then Exit Sub
 
@@ -213,11 +215,12 @@ Partial Public Class SyncPOSDataBackup
                 Try
                     Dim RecCommand As New SmartCommand(lstrSQLParam.ToString)
 
-                    ' As in the other tables, a row is flagged locally only while erscMaster is
-                    ' still empty.
-                    RecCommand.ExecuteNonQueryCommand(erscMaster)
+                    ' As in the other tables, a row is flagged locally only if its own send
+                    ' recorded no error.
+                    RecCommand.ExecuteNonQueryCommand(lerscResult)
+                    If lerscResult.Count > 0 Then erscMaster.Add(lerscResult.Text)
 
-                    If erscMaster.Count = 0 Then
+                    If lerscResult.Count = 0 Then
                         Dim ldtReader As New SqlClient.SqlCommand
                         With ldtReader
                             .CommandType = CommandType.Text
@@ -250,6 +253,7 @@ Partial Public Class SyncPOSDataBackup
         Dim lerscTemp As New SmartAccErrMsgList
         Dim lcmmdTemp As New SmartSQLClientCommand("EXEC pfSyncBackupAcCshCntSelect ")
         Dim ldtTemp As DataTable = lcmmdTemp.ExecuteDataTable(lerscTemp)
+        If lerscTemp.Count > 0 Then erscMaster.Add(lerscTemp.Text)
 
         If erscMaster.Count > 0 Then Exit Sub
 
@@ -312,11 +316,12 @@ Partial Public Class SyncPOSDataBackup
                 Try
                     Dim RecCommand As New SmartCommand(lstrSQLParam.ToString)
 
-                    ' As in the other tables, a row is flagged locally only while erscMaster is
-                    ' still empty.
-                    RecCommand.ExecuteNonQueryCommand(erscMaster)
+                    ' As in the other tables, a row is flagged locally only if its own send
+                    ' recorded no error.
+                    RecCommand.ExecuteNonQueryCommand(lerscResult)
+                    If lerscResult.Count > 0 Then erscMaster.Add(lerscResult.Text)
 
-                    If erscMaster.Count = 0 Then
+                    If lerscResult.Count = 0 Then
                         Dim ldtReader As New SqlClient.SqlCommand
                         With ldtReader
                             .CommandType = CommandType.Text
@@ -352,6 +357,7 @@ Partial Public Class SyncPOSDataBackup
         Dim lerscTemp As New SmartAccErrMsgList
         Dim lcmmdTemp As New SmartSQLClientCommand("EXEC pfSyncBackupAcCshCntDSelect ")
         Dim ldtTemp As DataTable = lcmmdTemp.ExecuteDataTable(lerscTemp)
+        If lerscTemp.Count > 0 Then erscMaster.Add(lerscTemp.Text)
 
         If erscMaster.Count > 0 Then Exit Sub
 
@@ -414,11 +420,12 @@ Partial Public Class SyncPOSDataBackup
                 Try
                     Dim RecCommand As New SmartCommand(lstrSQLParam.ToString)
 
-                    ' As in the other tables, a row is flagged locally only while erscMaster is
-                    ' still empty.
-                    RecCommand.ExecuteNonQueryCommand(erscMaster)
+                    ' As in the other tables, a row is flagged locally only if its own send
+                    ' recorded no error.
+                    RecCommand.ExecuteNonQueryCommand(lerscResult)
+                    If lerscResult.Count > 0 Then erscMaster.Add(lerscResult.Text)
 
-                    If erscMaster.Count = 0 Then
+                    If lerscResult.Count = 0 Then
                         Dim ldtReader As New SqlClient.SqlCommand
                         With ldtReader
                             .CommandType = CommandType.Text
@@ -456,6 +463,7 @@ Partial Public Class SyncPOSDataBackup
         Dim lerscTemp As New SmartAccErrMsgList
         Dim lcmmdTemp As New SmartSQLClientCommand("EXEC pfSyncBackupAcCshInOutSelect ")
         Dim ldtTemp As DataTable = lcmmdTemp.ExecuteDataTable(lerscTemp)
+        If lerscTemp.Count > 0 Then erscMaster.Add(lerscTemp.Text)
 
         If erscMaster.Count > 0 Then Exit Sub
 
@@ -518,11 +526,12 @@ Partial Public Class SyncPOSDataBackup
                 Try
                     Dim RecCommand As New SmartCommand(lstrSQLParam.ToString)
 
-                    ' As in the other tables, a row is flagged locally only while erscMaster is
-                    ' still empty.
-                    RecCommand.ExecuteNonQueryCommand(erscMaster)
+                    ' As in the other tables, a row is flagged locally only if its own send
+                    ' recorded no error.
+                    RecCommand.ExecuteNonQueryCommand(lerscResult)
+                    If lerscResult.Count > 0 Then erscMaster.Add(lerscResult.Text)
 
-                    If erscMaster.Count = 0 Then
+                    If lerscResult.Count = 0 Then
                         Dim ldtReader As New SqlClient.SqlCommand
                         With ldtReader
                             .CommandType = CommandType.Text
