@@ -28,8 +28,11 @@ Partial Public Class SyncPOSDataBackup
 
         Dim ersc As New SmartAccErrMsgList
         Dim sqlclientcmd As New SmartSQLClientCommand("EXEC pfSyncBackupAcCSMPaymentSettleSelect ")
-        ' The select reports into ersc, while the guard below tests erscMaster.
+        ' The select reports into ersc, which is copied into erscMaster for the guard below.
         Dim dtBackup As DataTable = sqlclientcmd.ExecuteDataTable(ersc)
+        If ersc.Count > 0 Then
+            erscMaster.Add(ersc.Text)
+        End If
 
         ' erscMaster comes in by reference and is shared across steps, so an error already
         ' recorded by the caller or by an earlier table skips this table entirely.
@@ -104,12 +107,13 @@ Partial Public Class SyncPOSDataBackup
                     Dim erscDataClient As New SmartAccErrMsgList
                     Try
                         Dim sc As New SmartCommand(sbSmartClientSQL.ToString)
-                        ' Server errors go straight into erscMaster. That list only grows, so once
-                        ' one row fails, every later row is still sent but skips the local mark
-                        ' below.
-                        sc.ExecuteNonQueryCommand(erscMaster)
+                        ' Server errors go into this row's list first and are then copied into
+                        ' erscMaster, so one failed row does not make later rows skip the local
+                        ' mark below.
+                        sc.ExecuteNonQueryCommand(erscDataClient)
+                        If erscDataClient.Count > 0 Then erscMaster.Add(erscDataClient.Text)
 
-                        If erscMaster.Count = 0 Then
+                        If erscDataClient.Count = 0 Then
                             ' The local mark runs only when the server call added no error, so a
                             ' row is not flagged as backed up unless its send reported success.
                             ' GETDATE() uses the local SQL Server clock, not the client Now sent
@@ -162,6 +166,9 @@ Partial Public Class SyncPOSDataBackup
         Dim ersc As New SmartAccErrMsgList
         Dim sqlclientcmd As New SmartSQLClientCommand("EXEC pfSyncBackupAcCSMRazerDirectPaymentLinkSelect ")
         Dim dtBackup As DataTable = sqlclientcmd.ExecuteDataTable(ersc)
+        If ersc.Count > 0 Then
+            erscMaster.Add(ersc.Text)
+        End If
 
         If erscMaster.Count = 0 Then
             Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -214,9 +221,10 @@ Partial Public Class SyncPOSDataBackup
                     Dim erscDataClient As New SmartAccErrMsgList
                     Try
                         Dim sc As New SmartCommand(sbSmartClientSQL.ToString)
-                        sc.ExecuteNonQueryCommand(erscMaster)
+                        sc.ExecuteNonQueryCommand(erscDataClient)
+                        If erscDataClient.Count > 0 Then erscMaster.Add(erscDataClient.Text)
 
-                        If erscMaster.Count = 0 Then
+                        If erscDataClient.Count = 0 Then
                             ' invoiceId is bound as NVarChar from ToString, so a DBNull id becomes
                             ' an empty string and marks nothing.
                             Using sqlcmd As New SqlClient.SqlCommand With {.CommandType = CommandType.Text, .CommandText = "UPDATE AcCSMRazerDirectPaymentLink SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE invoiceId = @invoiceId "}
@@ -254,6 +262,9 @@ Partial Public Class SyncPOSDataBackup
         Dim ersc As New SmartAccErrMsgList
         Dim sqlclientcmd As New SmartSQLClientCommand("EXEC pfSyncBackupAcCSMRazerMerchantServicesSelect ")
         Dim dtBackup As DataTable = sqlclientcmd.ExecuteDataTable(ersc)
+        If ersc.Count > 0 Then
+            erscMaster.Add(ersc.Text)
+        End If
 
         If erscMaster.Count = 0 Then
             Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -306,9 +317,10 @@ Partial Public Class SyncPOSDataBackup
                     Dim erscDataClient As New SmartAccErrMsgList
                     Try
                         Dim sc As New SmartCommand(sbSmartClientSQL.ToString)
-                        sc.ExecuteNonQueryCommand(erscMaster)
+                        sc.ExecuteNonQueryCommand(erscDataClient)
+                        If erscDataClient.Count > 0 Then erscMaster.Add(erscDataClient.Text)
 
-                        If erscMaster.Count = 0 Then
+                        If erscDataClient.Count = 0 Then
                             Using sqlcmd As New SqlClient.SqlCommand With {.CommandType = CommandType.Text, .CommandText = "UPDATE AcCSMRazerMerchantServices SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE DocumentNo = @DocumentNo "}
                                 With sqlcmd
                                     .Parameters.Add("@DocumentNo", SqlDbType.NVarChar).Value = rowMaster("DocumentNo").ToString
@@ -344,6 +356,9 @@ Partial Public Class SyncPOSDataBackup
         Dim ersc As New SmartAccErrMsgList
         Dim sqlclientcmd As New SmartSQLClientCommand("EXEC pfSyncBackupAcCSMSurveyResultSelect ")
         Dim dtBackup As DataTable = sqlclientcmd.ExecuteDataTable(ersc)
+        If ersc.Count > 0 Then
+            erscMaster.Add(ersc.Text)
+        End If
 
         If erscMaster.Count = 0 Then
             Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -396,9 +411,10 @@ Partial Public Class SyncPOSDataBackup
                     Dim erscDataClient As New SmartAccErrMsgList
                     Try
                         Dim sc As New SmartCommand(sbSmartClientSQL.ToString)
-                        sc.ExecuteNonQueryCommand(erscMaster)
+                        sc.ExecuteNonQueryCommand(erscDataClient)
+                        If erscDataClient.Count > 0 Then erscMaster.Add(erscDataClient.Text)
 
-                        If erscMaster.Count = 0 Then
+                        If erscDataClient.Count = 0 Then
                             Using sqlcmd As New SqlClient.SqlCommand With {.CommandType = CommandType.Text, .CommandText = "UPDATE AcCSMSurveyResult SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE DocumentNo = @DocumentNo AND ItemNo = @ItemNo "}
                                 With sqlcmd
                                     .Parameters.Add("@DocumentNo", SqlDbType.NVarChar).Value = rowMaster("DocumentNo").ToString
@@ -438,6 +454,9 @@ Partial Public Class SyncPOSDataBackup
         Dim ersc As New SmartAccErrMsgList
         Dim sqlclientcmd As New SmartSQLClientCommand("EXEC pfSyncBackupAcDeliveryOrderStatusHistorySelect ")
         Dim dtBackup As DataTable = sqlclientcmd.ExecuteDataTable(ersc)
+        If ersc.Count > 0 Then
+            erscMaster.Add(ersc.Text)
+        End If
 
         If erscMaster.Count = 0 Then
             Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -490,9 +509,10 @@ Partial Public Class SyncPOSDataBackup
                     Dim erscDataClient As New SmartAccErrMsgList
                     Try
                         Dim sc As New SmartCommand(sbSmartClientSQL.ToString)
-                        sc.ExecuteNonQueryCommand(erscMaster)
+                        sc.ExecuteNonQueryCommand(erscDataClient)
+                        If erscDataClient.Count > 0 Then erscMaster.Add(erscDataClient.Text)
 
-                        If erscMaster.Count = 0 Then
+                        If erscDataClient.Count = 0 Then
                             Using sqlcmd As New SqlClient.SqlCommand With {.CommandType = CommandType.Text, .CommandText = "UPDATE AcDeliveryOrderStatusHistory SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE AcDeliveryOrderStatusHistoryID = @AcDeliveryOrderStatusHistoryID "}
                                 With sqlcmd
                                     ' The ID is bound as NVarChar text whatever its type in the
