@@ -26,7 +26,7 @@ Partial Public Class SyncPOSDataBackup
                                             ByRef erscMaster As SmartAccErrMsgList)
 
         InvokeIfRequired_lblProgressStatus(lblProgressStatus, String.Format("Backup AcCSMCouponAward..."))
-        ' Errors from the local select go into zErr. Only erscMaster decides the early exit below.
+        ' Errors from the local select go into zErr and are passed on to erscMaster below.
         Dim zErr As New SmartAccErrMsgList
         Dim zSQLCmd As New SmartSQLClientCommand("EXEC pfSyncBackupAcCSMCouponAwardSelect ")
         Dim M_BCU_TBL As DataTable = zSQLCmd.ExecuteDataTable(zErr)
@@ -38,6 +38,11 @@ Partial Public Class SyncPOSDataBackup
         ' This check comes after the local select, so the select still runs when an earlier step
         ' has already failed.
         If erscMaster.Count > 0 Then
+            Exit Sub
+        End If
+
+        If zErr.Count > 0 Then
+            erscMaster.Add(zErr.Text)
             Exit Sub
         End If
 
@@ -116,11 +121,11 @@ Partial Public Class SyncPOSDataBackup
                     Dim zExeCmd As New SmartCommand(zUpdateScript.ToString)
                     ' The server write comes before the local mark. If the mark then fails, the
                     ' row has reached the server but stays unmarked locally.
-                    zExeCmd.ExecuteNonQueryCommand(erscMaster)
-                    ' This tests the shared list, not just this row. After any error, including
-                    ' one from an earlier row, later rows are still sent to the server but none of
-                    ' them is marked locally.
-                    If erscMaster.Count = 0 Then
+                    zExeCmd.ExecuteNonQueryCommand(zErrSub1)
+                    If zErrSub1.Count > 0 Then erscMaster.Add(zErrSub1.Text)
+                    ' This tests this row's list only, so an error from an earlier row does not
+                    ' stop later rows from being marked locally.
+                    If zErrSub1.Count = 0 Then
                         Dim zCmd As New System.Data.SqlClient.SqlCommand
                         zCmd.CommandType = CommandType.Text
                         ' The local row is identified by DocumentNo and ItemNo together.
@@ -173,6 +178,11 @@ Partial Public Class SyncPOSDataBackup
 
         ' As above, this exit comes after the local select has already run.
         If erscMaster.Count > 0 Then
+            Exit Sub
+        End If
+
+        If zErr.Count > 0 Then
+            erscMaster.Add(zErr.Text)
             Exit Sub
         End If
 
@@ -235,10 +245,10 @@ Partial Public Class SyncPOSDataBackup
                 Dim zErrSub1 As New SmartAccErrMsgList
                 Try
                     Dim zExeCmd As New SmartCommand(zUpdateScript.ToString)
-                    zExeCmd.ExecuteNonQueryCommand(erscMaster)
-                    ' This tests the shared list, so after any earlier error later rows are sent
-                    ' but not marked.
-                    If erscMaster.Count = 0 Then
+                    zExeCmd.ExecuteNonQueryCommand(zErrSub1)
+                    If zErrSub1.Count > 0 Then erscMaster.Add(zErrSub1.Text)
+                    ' This tests this row's list only, as above.
+                    If zErrSub1.Count = 0 Then
                         Dim zCmd As New System.Data.SqlClient.SqlCommand
                         zCmd.CommandType = CommandType.Text
                         zCmd.CommandText = "UPDATE AcCSMFullTaxInv SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE DocumentNo = @DocumentNo "
@@ -280,6 +290,11 @@ Partial Public Class SyncPOSDataBackup
         Dim zServerRow As DataRow
 
         If erscMaster.Count > 0 Then
+            Exit Sub
+        End If
+
+        If zErr.Count > 0 Then
+            erscMaster.Add(zErr.Text)
             Exit Sub
         End If
 
@@ -342,10 +357,10 @@ Partial Public Class SyncPOSDataBackup
                 Dim zErrSub1 As New SmartAccErrMsgList
                 Try
                     Dim zExeCmd As New SmartCommand(zUpdateScript.ToString)
-                    zExeCmd.ExecuteNonQueryCommand(erscMaster)
-                    ' This tests the shared list, so after any earlier error later rows are sent
-                    ' but not marked.
-                    If erscMaster.Count = 0 Then
+                    zExeCmd.ExecuteNonQueryCommand(zErrSub1)
+                    If zErrSub1.Count > 0 Then erscMaster.Add(zErrSub1.Text)
+                    ' This tests this row's list only, as above.
+                    If zErrSub1.Count = 0 Then
                         Dim zCmd As New System.Data.SqlClient.SqlCommand
                         zCmd.CommandType = CommandType.Text
                         zCmd.CommandText = "UPDATE AcCSMInCardPrePaidTrx SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE DocumentNo = @DocumentNo "
@@ -387,6 +402,11 @@ Partial Public Class SyncPOSDataBackup
         Dim zServerRow As DataRow
 
         If erscMaster.Count > 0 Then
+            Exit Sub
+        End If
+
+        If zErr.Count > 0 Then
+            erscMaster.Add(zErr.Text)
             Exit Sub
         End If
 
@@ -449,10 +469,10 @@ Partial Public Class SyncPOSDataBackup
                 Dim zErrSub1 As New SmartAccErrMsgList
                 Try
                     Dim zExeCmd As New SmartCommand(zUpdateScript.ToString)
-                    zExeCmd.ExecuteNonQueryCommand(erscMaster)
-                    ' This tests the shared list, so after any earlier error later rows are sent
-                    ' but not marked.
-                    If erscMaster.Count = 0 Then
+                    zExeCmd.ExecuteNonQueryCommand(zErrSub1)
+                    If zErrSub1.Count > 0 Then erscMaster.Add(zErrSub1.Text)
+                    ' This tests this row's list only, as above.
+                    If zErrSub1.Count = 0 Then
                         Dim zCmd As New System.Data.SqlClient.SqlCommand
                         zCmd.CommandType = CommandType.Text
                         zCmd.CommandText = "UPDATE AcCSMInCardStampTrx SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE DocumentNo = @DocumentNo AND AcIncardStampId = @AcIncardStampId "
@@ -497,6 +517,11 @@ Partial Public Class SyncPOSDataBackup
         Dim zServerRow As DataRow
 
         If erscMaster.Count > 0 Then
+            Exit Sub
+        End If
+
+        If zErr.Count > 0 Then
+            erscMaster.Add(zErr.Text)
             Exit Sub
         End If
 
@@ -559,10 +584,10 @@ Partial Public Class SyncPOSDataBackup
                 Dim zErrSub1 As New SmartAccErrMsgList
                 Try
                     Dim zExeCmd As New SmartCommand(zUpdateScript.ToString)
-                    zExeCmd.ExecuteNonQueryCommand(erscMaster)
-                    ' This tests the shared list, so after any earlier error later rows are sent
-                    ' but not marked.
-                    If erscMaster.Count = 0 Then
+                    zExeCmd.ExecuteNonQueryCommand(zErrSub1)
+                    If zErrSub1.Count > 0 Then erscMaster.Add(zErrSub1.Text)
+                    ' This tests this row's list only, as above.
+                    If zErrSub1.Count = 0 Then
                         Dim zCmd As New System.Data.SqlClient.SqlCommand
                         zCmd.CommandType = CommandType.Text
                         ' TransactionDate must equal the stored value exactly, so it is passed as
