@@ -24,6 +24,7 @@ Partial Public Class SyncPOSDataBackup
         Dim erscMasterBackup As New SmartAccLibrary.SmartAccErrMsgList
         Dim scmd As New SmartAccLibrary.SmartSQLClientCommand("EXEC pfSyncBackupAcHomeDeliveryServiceDocNoSelect ")
         Dim rsBackup As DataTable = scmd.ExecuteDataTable(erscMasterBackup)
+        If erscMasterBackup.Count > 0 Then erscMaster.Add(erscMasterBackup.Text)
         ' If erscMaster already holds errors on entry, this table is skipped entirely and the
         ' progress bar is left untouched.
         If erscMaster.Count = 0 Then
@@ -94,13 +95,14 @@ Partial Public Class SyncPOSDataBackup
                 Dim erscsync As New SmartAccLibrary.SmartAccErrMsgList
                 Try
                     Dim scmdsync As New SmartCommand(sb2.ToString())
-                    ' Errors from the server call go straight into the shared erscMaster list.
-                    scmdsync.ExecuteNonQueryCommand(erscMaster)
+                    ' Errors from the server call go into this row's list and then into the shared
+                    ' erscMaster list.
+                    scmdsync.ExecuteNonQueryCommand(erscsync)
+                    If erscsync.Count > 0 Then erscMaster.Add(erscsync.Text)
 
-                    ' erscMaster holds errors from earlier rows and earlier tables. Once any error
-                    ' is present, later rows may still be sent to the server but are not marked
-                    ' locally, so the next run selects them again.
-                    If erscMaster.Count = 0 Then
+                    ' Only a row whose own send added no error is marked locally. A row whose send
+                    ' failed stays unmarked, so the next run selects it again.
+                    If erscsync.Count = 0 Then
                         Dim sqlStr As New System.Data.SqlClient.SqlCommand
                         With sqlStr
                             .CommandType = CommandType.Text
@@ -110,7 +112,7 @@ Partial Public Class SyncPOSDataBackup
                             .CommandText = "UPDATE AcHomeDeliveryServiceDocNo SET " & _
                                 "IsBackupSync = 'Y', " & _
                                 "BackupSyncDate = GETDATE() " & _
-                                "WHERE AcHomeDeliveryServiceOrderMGUID = @AcHomeDeliveryServiceOrderMGUID "
+                                "WHERE AcHomeDeliveryServiceOrderMGUID = @AcHomeDeliveryServiceOrderMGUID AND DocumentNo = @DocumentNo "
 
                             Using sqlStr
                                 .Parameters.Add("@AcHomeDeliveryServiceOrderMGUID", SqlDbType.NVarChar).Value = dr("AcHomeDeliveryServiceOrderMGUID").ToString()
@@ -147,6 +149,7 @@ Partial Public Class SyncPOSDataBackup
         Dim erscMasterBackup As New SmartAccLibrary.SmartAccErrMsgList
         Dim scmd As New SmartAccLibrary.SmartSQLClientCommand("EXEC pfSyncBackupAcHomeDeliveryServiceOrderMSelect ")
         Dim rsBackup As DataTable = scmd.ExecuteDataTable(erscMasterBackup)
+        If erscMasterBackup.Count > 0 Then erscMaster.Add(erscMasterBackup.Text)
         ' Skipped entirely when erscMaster already holds errors.
         If erscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -200,10 +203,11 @@ Partial Public Class SyncPOSDataBackup
                 Dim erscsync As New SmartAccLibrary.SmartAccErrMsgList
                 Try
                     Dim scmdsync As New SmartCommand(sb2.ToString())
-                    scmdsync.ExecuteNonQueryCommand(erscMaster)
+                    scmdsync.ExecuteNonQueryCommand(erscsync)
+                    If erscsync.Count > 0 Then erscMaster.Add(erscsync.Text)
 
-                    ' Also skipped for this row once any earlier row or table has added an error.
-                    If erscMaster.Count = 0 Then
+                    ' Also skipped for this row when its own send added an error.
+                    If erscsync.Count = 0 Then
                         Dim sqlStr As New System.Data.SqlClient.SqlCommand
                         With sqlStr
                             .CommandType = CommandType.Text
@@ -245,6 +249,7 @@ Partial Public Class SyncPOSDataBackup
         Dim erscMasterBackup As New SmartAccLibrary.SmartAccErrMsgList
         Dim scmd As New SmartAccLibrary.SmartSQLClientCommand("EXEC pfSyncBackupAcInCardRenewSelect ")
         Dim rsBackup As DataTable = scmd.ExecuteDataTable(erscMasterBackup)
+        If erscMasterBackup.Count > 0 Then erscMaster.Add(erscMasterBackup.Text)
         ' Skipped entirely when erscMaster already holds errors.
         If erscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -297,10 +302,11 @@ Partial Public Class SyncPOSDataBackup
                 Dim erscsync As New SmartAccLibrary.SmartAccErrMsgList
                 Try
                     Dim scmdsync As New SmartCommand(sb2.ToString())
-                    scmdsync.ExecuteNonQueryCommand(erscMaster)
+                    scmdsync.ExecuteNonQueryCommand(erscsync)
+                    If erscsync.Count > 0 Then erscMaster.Add(erscsync.Text)
 
-                    ' Skipped for this row once any earlier error is present.
-                    If erscMaster.Count = 0 Then
+                    ' Skipped for this row when its own send added an error.
+                    If erscsync.Count = 0 Then
                         Dim sqlStr As New System.Data.SqlClient.SqlCommand
                         With sqlStr
                             .CommandType = CommandType.Text
@@ -347,6 +353,7 @@ Partial Public Class SyncPOSDataBackup
         Dim erscMasterBackup As New SmartAccLibrary.SmartAccErrMsgList
         Dim scmd As New SmartAccLibrary.SmartSQLClientCommand("EXEC pfSyncBackupAcLalamoveDeliveryOrderDSelect ")
         Dim rsBackup As DataTable = scmd.ExecuteDataTable(erscMasterBackup)
+        If erscMasterBackup.Count > 0 Then erscMaster.Add(erscMasterBackup.Text)
         ' Skipped entirely when erscMaster already holds errors.
         If erscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -399,10 +406,11 @@ Partial Public Class SyncPOSDataBackup
                 Dim erscsync As New SmartAccLibrary.SmartAccErrMsgList
                 Try
                     Dim scmdsync As New SmartCommand(sb2.ToString())
-                    scmdsync.ExecuteNonQueryCommand(erscMaster)
+                    scmdsync.ExecuteNonQueryCommand(erscsync)
+                    If erscsync.Count > 0 Then erscMaster.Add(erscsync.Text)
 
-                    ' Skipped for this row once any earlier error is present.
-                    If erscMaster.Count = 0 Then
+                    ' Skipped for this row when its own send added an error.
+                    If erscsync.Count = 0 Then
                         Dim sqlStr As New System.Data.SqlClient.SqlCommand
                         With sqlStr
                             .CommandType = CommandType.Text
@@ -448,6 +456,7 @@ Partial Public Class SyncPOSDataBackup
         Dim erscMasterBackup As New SmartAccLibrary.SmartAccErrMsgList
         Dim scmd As New SmartAccLibrary.SmartSQLClientCommand("EXEC pfSyncBackupAcLalamoveDeliveryOrderMSelect ")
         Dim rsBackup As DataTable = scmd.ExecuteDataTable(erscMasterBackup)
+        If erscMasterBackup.Count > 0 Then erscMaster.Add(erscMasterBackup.Text)
         ' Skipped entirely when erscMaster already holds errors.
         If erscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -500,10 +509,11 @@ Partial Public Class SyncPOSDataBackup
                 Dim erscsync As New SmartAccLibrary.SmartAccErrMsgList
                 Try
                     Dim scmdsync As New SmartCommand(sb2.ToString())
-                    scmdsync.ExecuteNonQueryCommand(erscMaster)
+                    scmdsync.ExecuteNonQueryCommand(erscsync)
+                    If erscsync.Count > 0 Then erscMaster.Add(erscsync.Text)
 
-                    ' Skipped for this row once any earlier error is present.
-                    If erscMaster.Count = 0 Then
+                    ' Skipped for this row when its own send added an error.
+                    If erscsync.Count = 0 Then
                         Dim sqlStr As New System.Data.SqlClient.SqlCommand
                         With sqlStr
                             .CommandType = CommandType.Text
