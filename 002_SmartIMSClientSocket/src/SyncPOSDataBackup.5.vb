@@ -35,6 +35,9 @@ Partial Public Class SyncPOSDataBackup
         sSQL = "EXEC pfSyncBackupAcHomeDeliveryServiceOrderMSelect "
         Dim cmdAcHomeDeliveryServiceOrderM As SmartSQLClientCommand = New SmartSQLClientCommand(sSQL)
         Dim AcHomeDeliveryServiceOrderM As System.Data.DataTable = cmdAcHomeDeliveryServiceOrderM.ExecuteDataTable(slst)
+        If slst.Count > 0 Then
+            erscMaster.Add(slst.Text)
+        End If
 
         ' Gate on the shared error list: if erscMaster already holds errors on entry, no row from
         ' this table is sent.
@@ -106,16 +109,16 @@ Partial Public Class SyncPOSDataBackup
                     Try
                         'execute adding new record
                         Dim cmd2 As SmartCommand = New SmartCommand(sbSQL.ToString())
-                        ' Server errors go straight into the shared list. After the first failure,
-                        ' erscMaster.Count stays above zero, so every later row is still sent but
-                        ' no longer marked locally.
-                        cmd2.ExecuteNonQueryCommand(erscMaster)
+                        ' Server errors go into this row's list first and are then copied into the
+                        ' shared list, so a failure does not stop the marking of later rows.
+                        cmd2.ExecuteNonQueryCommand(erscAcHomeDeliveryServiceOrderM)
+                        If erscAcHomeDeliveryServiceOrderM.Count > 0 Then erscMaster.Add(erscAcHomeDeliveryServiceOrderM.Text)
 
                         ' The local mark comes only after the server call, so a row whose send
                         ' failed keeps its unmarked state. If the mark itself fails after a
                         ' successful send, the row stays unmarked and the next run sends it again
                         ' through the same upsert call.
-                        If erscMaster.Count = 0 Then
+                        If erscAcHomeDeliveryServiceOrderM.Count = 0 Then
                             'Update IsBackupSync = 'Y', BackupSyncDate = GETDATE()
                             Dim cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand()
                             cmd.CommandType = CommandType.Text
@@ -161,6 +164,9 @@ Partial Public Class SyncPOSDataBackup
         sSQL = "EXEC pfSyncBackupAcInCardRenewSelect "
         Dim cmdAcInCardRenew As SmartSQLClientCommand = New SmartSQLClientCommand(sSQL)
         Dim AcInCardRenew As System.Data.DataTable = cmdAcInCardRenew.ExecuteDataTable(slst)
+        If slst.Count > 0 Then
+            erscMaster.Add(slst.Text)
+        End If
 
         ' Errors already in erscMaster on entry skip this whole table.
         If erscMaster.Count = 0 Then
@@ -217,11 +223,10 @@ Partial Public Class SyncPOSDataBackup
                     Try
                         'execute adding new record
                         Dim cmd2 As SmartCommand = New SmartCommand(sbSQL.ToString())
-                        ' One failed send leaves erscMaster non-empty, so later rows in this table
-                        ' are sent but not marked.
-                        cmd2.ExecuteNonQueryCommand(erscMaster)
+                        cmd2.ExecuteNonQueryCommand(erscAcInCardRenew)
+                        If erscAcInCardRenew.Count > 0 Then erscMaster.Add(erscAcInCardRenew.Text)
 
-                        If erscMaster.Count = 0 Then
+                        If erscAcInCardRenew.Count = 0 Then
                             'Update IsBackupSync = 'Y', BackupSyncDate = GETDATE()
                             Dim cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand()
                             cmd.CommandType = CommandType.Text
@@ -262,6 +267,9 @@ Partial Public Class SyncPOSDataBackup
         sSQL = "EXEC pfSyncBackupAcLalamoveDeliveryOrderDSelect "
         Dim cmdAcLalamoveDeliveryOrderD As SmartSQLClientCommand = New SmartSQLClientCommand(sSQL)
         Dim AcLalamoveDeliveryOrderD As System.Data.DataTable = cmdAcLalamoveDeliveryOrderD.ExecuteDataTable(slst)
+        If slst.Count > 0 Then
+            erscMaster.Add(slst.Text)
+        End If
 
         ' Errors already in erscMaster on entry skip this whole table.
         If erscMaster.Count = 0 Then
@@ -317,11 +325,10 @@ Partial Public Class SyncPOSDataBackup
                     Try
                         'execute adding new record
                         Dim cmd2 As SmartCommand = New SmartCommand(sbSQL.ToString())
-                        ' After the first failed send, later stops are still sent but stay
-                        ' unmarked locally.
-                        cmd2.ExecuteNonQueryCommand(erscMaster)
+                        cmd2.ExecuteNonQueryCommand(erscAcLalamoveDeliveryOrderD)
+                        If erscAcLalamoveDeliveryOrderD.Count > 0 Then erscMaster.Add(erscAcLalamoveDeliveryOrderD.Text)
 
-                        If erscMaster.Count = 0 Then
+                        If erscAcLalamoveDeliveryOrderD.Count = 0 Then
                             'Update IsBackupSync = 'Y', BackupSyncDate = GETDATE()
                             Dim cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand()
                             cmd.CommandType = CommandType.Text
@@ -366,6 +373,9 @@ Partial Public Class SyncPOSDataBackup
         sSQL = "EXEC pfSyncBackupAcLalamoveDeliveryOrderMSelect "
         Dim cmdAcLalamoveDeliveryOrderM As SmartSQLClientCommand = New SmartSQLClientCommand(sSQL)
         Dim AcLalamoveDeliveryOrderM As System.Data.DataTable = cmdAcLalamoveDeliveryOrderM.ExecuteDataTable(slst)
+        If slst.Count > 0 Then
+            erscMaster.Add(slst.Text)
+        End If
 
         ' Errors already in erscMaster on entry skip this whole table.
         If erscMaster.Count = 0 Then
@@ -420,11 +430,10 @@ Partial Public Class SyncPOSDataBackup
                     Try
                         'execute adding new record
                         Dim cmd2 As SmartCommand = New SmartCommand(sbSQL.ToString())
-                        ' After the first failed send, later orders are still sent but stay
-                        ' unmarked locally.
-                        cmd2.ExecuteNonQueryCommand(erscMaster)
+                        cmd2.ExecuteNonQueryCommand(erscAcLalamoveDeliveryOrderM)
+                        If erscAcLalamoveDeliveryOrderM.Count > 0 Then erscMaster.Add(erscAcLalamoveDeliveryOrderM.Text)
 
-                        If erscMaster.Count = 0 Then
+                        If erscAcLalamoveDeliveryOrderM.Count = 0 Then
                             'Update IsBackupSync = 'Y', BackupSyncDate = GETDATE()
                             Dim cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand()
                             cmd.CommandType = CommandType.Text
@@ -464,6 +473,9 @@ Partial Public Class SyncPOSDataBackup
         sSQL = "EXEC pfSyncBackupAcLalamoveDODocumentNoSelect "
         Dim cmdAcLalamoveDODocumentNo As SmartSQLClientCommand = New SmartSQLClientCommand(sSQL)
         Dim AcLalamoveDODocumentNo As System.Data.DataTable = cmdAcLalamoveDODocumentNo.ExecuteDataTable(slst)
+        If slst.Count > 0 Then
+            erscMaster.Add(slst.Text)
+        End If
 
         ' Errors already in erscMaster on entry skip this whole table.
         If erscMaster.Count = 0 Then
@@ -519,11 +531,10 @@ Partial Public Class SyncPOSDataBackup
                     Try
                         'execute adding new record
                         Dim cmd2 As SmartCommand = New SmartCommand(sbSQL.ToString())
-                        ' After the first failed send, later document numbers are still sent but
-                        ' stay unmarked locally.
-                        cmd2.ExecuteNonQueryCommand(erscMaster)
+                        cmd2.ExecuteNonQueryCommand(erscAcLalamoveDODocumentNo)
+                        If erscAcLalamoveDODocumentNo.Count > 0 Then erscMaster.Add(erscAcLalamoveDODocumentNo.Text)
 
-                        If erscMaster.Count = 0 Then
+                        If erscAcLalamoveDODocumentNo.Count = 0 Then
                             'Update IsBackupSync = 'Y', BackupSyncDate = GETDATE()
                             Dim cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand()
                             cmd.CommandType = CommandType.Text
