@@ -57,7 +57,10 @@ Public Class SyncAcTax
                 sqlCmdAddUpdate.Parameters.Add("@TaxType", Data.SqlDbType.NVarChar).Value = dr("TaxType")
                 ' Result blocks until the procedure finishes, so rows are applied one at a time in
                 ' server order.
-                eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmdAddUpdate).Result
+                Dim eRscRow As SmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmdAddUpdate).Result
+                If eRscRow.Count > 0 Then
+                    eRscMaster.Add(eRscRow.Text)
+                End If
             End Using
         Next
 
@@ -66,8 +69,9 @@ Public Class SyncAcTax
         Dim dtClear As DataTable = sqlClientCmdClear.ExecuteDataTable(eRscMaster)
 
         ' Deletion runs only when eRscMaster is still empty, so no local code is removed after an
-        ' error earlier in this run.
-        If eRscMaster.Count = 0 Then
+        ' error earlier in this run. It also runs only on a fresh download, when the server returns
+        ' every code.
+        If eRscMaster.Count = 0 AndAlso IsFreshDownloadAll Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
             InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtClear.Rows.Count)
 
