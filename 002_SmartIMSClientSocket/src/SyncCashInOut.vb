@@ -79,9 +79,9 @@ Public Class SyncCashInOut
                         sm1.SetParameter("DocumentNo", R("DocumentNo").ToString)
                         Dim scErr1 = New SmartAccErrMsgList
                         Dim retdt = sm1.ExecuteDataTable(scErr1)
-                        ' If the lookup returns no row, the record is neither marked synced nor
-                        ' reported.
-                        If retdt.Rows.Count > 0 Then
+                        ' If the lookup fails or returns no row, the record is not marked synced
+                        ' and the error is reported.
+                        If retdt IsNot Nothing AndAlso retdt.Rows.Count > 0 Then
                             If retdt.Rows(0).Item(0).ToString = R("DocumentTime").ToString Then
                                 Dim sqlcmd As New SqlClient.SqlCommand
                                 sqlcmd.CommandType = CommandType.StoredProcedure
@@ -98,6 +98,8 @@ Public Class SyncCashInOut
                             Else
                                 eRscMaster.Add(R("DocumentNo").ToString & " - " & scErr.Text & vbCr)
                             End If
+                        Else
+                            eRscMaster.Add(R("DocumentNo").ToString & " - " & scErr.Text & scErr1.Text & vbCr)
                         End If
                     Else
                         eRscMaster.Add(R("DocumentNo").ToString & " - " & scErr.Text & vbCr)
