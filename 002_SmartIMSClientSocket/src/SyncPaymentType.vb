@@ -61,9 +61,10 @@ Public Class SyncPaymentType : Inherits SmartSync
                 If SmartUpdaterInfo.Instance.POSVersion >= "2021.3 Build 0157" And SmartUpdaterInfo.Instance.DynaModVersionWithHotfix >= "2021.3 Build 0140" Then
                     ocmd.Parameters.Add("@IsEnableDeposit", SqlDbType.NVarChar).Value = drServerData("IsEnableDeposit").ToString
                 End If
-                ' Each result replaces eRscMaster rather than adding to it. After the loop it
-                ' holds only the last call's errors.
-                eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync(ocmd).Result
+                Dim eRscUpsert As SmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(ocmd).Result
+                If eRscUpsert.Count > 0 Then
+                    eRscMaster.Add(eRscUpsert.Text)
+                End If
             End Using
         Next
 
