@@ -87,11 +87,12 @@ Public Class SyncPaymentType
                     cmd.Parameters.Add("@IsCalculateOtherBalance", SqlDbType.NVarChar).Value = drServer("IsCalculateOtherBalance")
                 End If
 
-                ' The result replaces eRscMaster instead of being added to it. After the loop the
-                ' list holds only the last row's outcome plus whatever later steps add. .Result
-                ' waits for each row to be written before the next one starts, so rows go in
-                ' server order.
-                eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync(cmd).Result
+                ' The errors of each row are added to eRscMaster. .Result waits for each row to be
+                ' written before the next one starts, so rows go in server order.
+                Dim eRscUpsert As SmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(cmd).Result
+                If eRscUpsert.Count > 0 Then
+                    eRscMaster.Add(eRscUpsert.Text)
+                End If
 
             End Using
 
