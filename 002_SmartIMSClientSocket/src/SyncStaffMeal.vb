@@ -125,11 +125,12 @@ Public Class SyncStaffMeal
                 ' The header insert and every line insert go to the server as one script in one
                 ' call, so a receipt and its lines are sent together.
                 Dim oRawDataQry As New SmartCommand(sbSQL.ToString)
+                Dim errCountBefore As Integer = eRscMaster.Count
                 oRawDataQry.ExecuteNonQueryCommand(eRscMaster)
 
-                ' eRscMaster collects errors across all receipts. After the first error, no later
-                ' receipt in this run is marked as synchronized, even if its own insert succeeded.
-                If eRscMaster.Count = 0 Then
+                ' The receipt is marked as synchronized only when its own insert added no error
+                ' to eRscMaster. Errors from earlier receipts in this run do not block it.
+                If eRscMaster.Count = errCountBefore Then
                     Dim sqlCmdUpl As New SqlClient.SqlCommand()
                     sqlCmdUpl.CommandType = CommandType.StoredProcedure
                     sqlCmdUpl.CommandText = "pfSyncAcCSMStaffMealUpdateSync"
