@@ -155,11 +155,11 @@ Public Class SyncStaffMeal : Inherits SmartSync
             Try
                 Dim sCmd As New SmartCommand(SQL.ToString)
                 ' Errors from the upload batch land in eRscMaster, not in eRscDetail.
+                Dim errCountBefore As Integer = eRscMaster.Count
                 sCmd.ExecuteNonQueryCommand(eRscMaster)
-                ' A receipt is marked synchronised only when eRscMaster is still empty after its
-                ' batch. If the batch fails, or anything earlier left an error in the list, the
-                ' receipt stays unmarked.
-                If eRscMaster.Count = 0 Then
+                ' A receipt is marked synchronised only when its batch added no error to
+                ' eRscMaster. If the batch fails, the receipt stays unmarked.
+                If eRscMaster.Count = errCountBefore Then
                     ' Marking happens after the server accepted the batch. A failure at this step
                     ' leaves the receipt unmarked even though it was uploaded.
                     Using InsCmd As New SqlCommand
