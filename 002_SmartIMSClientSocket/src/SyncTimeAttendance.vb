@@ -55,10 +55,11 @@ Public Class SyncTimeAttendance : Inherits SmartSync
 			Dim TempError As New SmartAccErrMsgList
 			Try
 				Dim comItems As New SmartCommand(SqlRowIns.ToString)
+				Dim errCountBefore As Integer = eRscMaster.Count
 				comItems.ExecuteNonQueryCommand(eRscMaster)
-				' The check reads the shared error list, so once any earlier row has failed, later
-				' rows are still uploaded but none of them is marked as synced.
-				If eRscMaster.Count = 0 Then
+				' The row is marked as synced only when its own upload added no error to the
+				' shared error list. Errors from earlier rows do not block it.
+				If eRscMaster.Count = errCountBefore Then
 					' Only complete shifts, with both times filled, or forced-out ones are marked
 					' as synced. Open shifts stay unmarked.
 					If (dr1("SwapTimeIn").ToString <> String.Empty And dr1("SwapTimeOut").ToString <> String.Empty) Or dr1("IsForceOut").ToString = "Y" Then
