@@ -60,11 +60,12 @@ Public Class SyncTimeAttendance
             Dim Err As Exception
             Try
                 Dim scCmd As New SmartCommand(InsertQuery.ToString)
+                Dim errCountBefore As Integer = eRscMaster.Count
                 scCmd.ExecuteNonQueryCommand(eRscMaster)
                 ' The row is marked synced only when the swipe is complete, meaning both in and
                 ' out times are present, or it was forced out. Swipes with only a time in stay
-                ' unmarked. Any earlier error in the shared list also stops the marking.
-                If eRscMaster.Count = 0 AndAlso ((dr("SwapTimeIn").ToString <> String.Empty And dr("SwapTimeOut").ToString <> String.Empty) Or dr("IsForceOut").ToString = "Y") Then
+                ' unmarked. An error from this row's upload also stops the marking.
+                If eRscMaster.Count = errCountBefore AndAlso ((dr("SwapTimeIn").ToString <> String.Empty And dr("SwapTimeOut").ToString <> String.Empty) Or dr("IsForceOut").ToString = "Y") Then
                     Dim Com As New SqlCommand
                     Com.CommandType = CommandType.StoredProcedure
                     Com.CommandText = "pfSyncAcTimeAttendUpdateSync"
