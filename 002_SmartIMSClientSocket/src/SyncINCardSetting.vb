@@ -783,15 +783,15 @@ Public Class SyncINCardSetting
                 sqlInCardPointExemptID.Parameters.Add("@AcINCardPointExemptID", SqlDbType.NVarChar).Value = dRow.Item("AcINCardPointExemptID").ToString
                 sqlInCardPointExemptID.Parameters.Add("@AcINCardPointExemptDesc", SqlDbType.NVarChar).Value = dRow.Item("AcINCardPointExemptDesc").ToString
                 sqlInCardPointExemptID.Parameters.Add("@AcCompanyID", SqlDbType.NVarChar).Value = dRow.Item("AcCompanyID").ToString
-                sqlInCardPointExemptID.Parameters.Add("@PlanStartDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dRow.Item("PlanStartDate"))
-                sqlInCardPointExemptID.Parameters.Add("@PlanEndDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dRow.Item("PlanEndDate"))
+                sqlInCardPointExemptID.Parameters.Add("@PlanStartDate", SqlDbType.DateTime).Value = dRow.Item("PlanStartDate")
+                sqlInCardPointExemptID.Parameters.Add("@PlanEndDate", SqlDbType.DateTime).Value = dRow.Item("PlanEndDate")
                 sqlInCardPointExemptID.Parameters.Add("@IsStoreWide", SqlDbType.NVarChar).Value = dRow.Item("IsStoreWide").ToString
                 sqlInCardPointExemptID.Parameters.Add("@IsPOSCanDownload", SqlDbType.NVarChar).Value = dRow.Item("IsPOSCanDownload").ToString
                 sqlInCardPointExemptID.Parameters.Add("@CreateBy", SqlDbType.NVarChar).Value = dRow.Item("CreateBy").ToString
-                sqlInCardPointExemptID.Parameters.Add("@CreateDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dRow.Item("CreateDate"))
+                sqlInCardPointExemptID.Parameters.Add("@CreateDate", SqlDbType.DateTime).Value = dRow.Item("CreateDate")
                 sqlInCardPointExemptID.Parameters.Add("@EditBy", SqlDbType.NVarChar).Value = dRow.Item("EditBy").ToString
-                sqlInCardPointExemptID.Parameters.Add("@EditDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dRow.Item("EditDate"))
-                sqlInCardPointExemptID.Parameters.Add("@Stamp", SqlDbType.Int).Value = Convert.ToInt32(dRow.Item("Stamp"))
+                sqlInCardPointExemptID.Parameters.Add("@EditDate", SqlDbType.DateTime).Value = dRow.Item("EditDate")
+                sqlInCardPointExemptID.Parameters.Add("@Stamp", SqlDbType.Int).Value = dRow.Item("Stamp")
 
                 Dim eInsertErrMsg As New SmartAccErrMsgList
                 eInsertErrMsg = SmartSQLClient.Instance().ExecuteNonQueryAsync(sqlInCardPointExemptID).Result
