@@ -94,10 +94,9 @@ Public Class SyncLalamove
                 cmd.Parameters.Add("@AcLalamoveStoreID", SqlDbType.NVarChar).Value = row("AcLalamoveStoreID").ToString
                 cmd.Parameters.Add("@AcTerminalID", SqlDbType.NVarChar).Value = row("AcTerminalID").ToString
                 cmd.Parameters.Add("@POSAddress", SqlDbType.NVarChar).Value = row("POSAddress").ToString
-                ' Convert.ToDecimal throws on DBNull. This exception is not caught here, so a
-                ' missing coordinate ends the whole sync instead of being added to eRscMaster.
-                cmd.Parameters.Add("@POSLongitude", SqlDbType.Decimal).Value = Convert.ToDecimal(row("POSLongitude"))
-                cmd.Parameters.Add("@POSLatitude", SqlDbType.Decimal).Value = Convert.ToDecimal(row("POSLatitude"))
+                ' A missing coordinate is passed through as NULL rather than converted.
+                cmd.Parameters.Add("@POSLongitude", SqlDbType.Decimal).Value = If(IsDBNull(row("POSLongitude")), CObj(DBNull.Value), Convert.ToDecimal(row("POSLongitude")))
+                cmd.Parameters.Add("@POSLatitude", SqlDbType.Decimal).Value = If(IsDBNull(row("POSLatitude")), CObj(DBNull.Value), Convert.ToDecimal(row("POSLatitude")))
                 cmd.Parameters.Add("@AcStockIDShipping", SqlDbType.NVarChar).Value = row("AcStockIDShipping").ToString
                 cmd.Parameters.Add("@AcStockUOMIDShipping", SqlDbType.NVarChar).Value = row("AcStockUOMIDShipping").ToString
                 cmd.Parameters.Add("@LalamoveApiKey", SqlDbType.NVarChar).Value = row("LalamoveApiKey").ToString
@@ -194,13 +193,13 @@ Public Class SyncLalamove
             sqlCmd.CommandText = sql.ToString()
             sqlCmd.CommandTimeout = 120
             Using cmd As SqlCommand = sqlCmd
-                ' Text values fall back to "" on DBNull, and the coordinates still throw on DBNull
+                ' Text values fall back to "" on DBNull, and a missing coordinate is passed as NULL
                 ' as in V1.
                 cmd.Parameters.Add("@AcLalamoveStoreID", SqlDbType.NVarChar).Value = row("AcLalamoveStoreID").ToString
                 cmd.Parameters.Add("@AcTerminalID", SqlDbType.NVarChar).Value = row("AcTerminalID").ToString
                 cmd.Parameters.Add("@POSAddress", SqlDbType.NVarChar).Value = row("POSAddress").ToString
-                cmd.Parameters.Add("@POSLongitude", SqlDbType.Decimal).Value = Convert.ToDecimal(row("POSLongitude"))
-                cmd.Parameters.Add("@POSLatitude", SqlDbType.Decimal).Value = Convert.ToDecimal(row("POSLatitude"))
+                cmd.Parameters.Add("@POSLongitude", SqlDbType.Decimal).Value = If(IsDBNull(row("POSLongitude")), CObj(DBNull.Value), Convert.ToDecimal(row("POSLongitude")))
+                cmd.Parameters.Add("@POSLatitude", SqlDbType.Decimal).Value = If(IsDBNull(row("POSLatitude")), CObj(DBNull.Value), Convert.ToDecimal(row("POSLatitude")))
                 cmd.Parameters.Add("@AcStockIDShipping", SqlDbType.NVarChar).Value = row("AcStockIDShipping").ToString
                 cmd.Parameters.Add("@AcStockUOMIDShipping", SqlDbType.NVarChar).Value = row("AcStockUOMIDShipping").ToString
                 cmd.Parameters.Add("@LalamoveApiKey", SqlDbType.NVarChar).Value = row("LalamoveApiKey").ToString
