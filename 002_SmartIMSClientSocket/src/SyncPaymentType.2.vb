@@ -382,11 +382,9 @@ Public Class SyncPaymentType
                         Using cmd2 As SqlClient.SqlCommand = cmd
                             cmd2.Parameters.Add("@AcLalamoveStoreID", SqlDbType.NVarChar).Value = drLalamoveServerData("AcLalamoveStoreID").ToString()
                             cmd2.Parameters.Add("@POSAddress", SqlDbType.NVarChar).Value = drLalamoveServerData("POSAddress").ToString()
-                            ' Convert.ToDecimal throws on DBNull, and nothing in this method
-                            ' catches it. A store with no coordinates ends the whole sync at this
-                            ' point.
-                            cmd2.Parameters.Add("@POSLongitude", SqlDbType.Decimal).Value = Convert.ToDecimal(drLalamoveServerData("POSLongitude"))
-                            cmd2.Parameters.Add("@POSLatitude", SqlDbType.Decimal).Value = Convert.ToDecimal(drLalamoveServerData("POSLatitude"))
+                            ' A store with no coordinates has them passed through as NULL.
+                            cmd2.Parameters.Add("@POSLongitude", SqlDbType.Decimal).Value = If(IsDBNull(drLalamoveServerData("POSLongitude")), CObj(DBNull.Value), Convert.ToDecimal(drLalamoveServerData("POSLongitude")))
+                            cmd2.Parameters.Add("@POSLatitude", SqlDbType.Decimal).Value = If(IsDBNull(drLalamoveServerData("POSLatitude")), CObj(DBNull.Value), Convert.ToDecimal(drLalamoveServerData("POSLatitude")))
                             cmd2.Parameters.Add("@AcStockIDShipping", SqlDbType.NVarChar).Value = drLalamoveServerData("AcStockIDShipping").ToString()
                             cmd2.Parameters.Add("@AcStockUOMIDShipping", SqlDbType.NVarChar).Value = drLalamoveServerData("AcStockUOMIDShipping").ToString()
                             cmd2.Parameters.Add("@LalamoveApiKey", SqlDbType.NVarChar).Value = drLalamoveServerData("LalamoveApiKey").ToString()
