@@ -187,7 +187,7 @@ Inherits SmartSync
         Dim vEndTime As DateTime = DateTime.Now
         Dim duration As TimeSpan = vEndTime - vStartTime
 
-        s = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", vEndTime.ToString("HH:mm:ss:ffff"), LState.ChunkNo, duration.Milliseconds.ToString)
+        s = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", vEndTime.ToString("HH:mm:ss:ffff"), LState.ChunkNo, CLng(duration.TotalMilliseconds).ToString)
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), s, True, False)
 
         ' When we're done, detect and flag the main thread.
@@ -226,11 +226,13 @@ Inherits SmartSync
         ' throttles the number of concurrent I/Os.
         ThreadPool.SetMaxThreads(10, 10 + 512)
 
-        ' The For upper bound is evaluated once, at loop entry. ChunkCount, with its server
-        ' listing and counter reset, therefore runs once before the first item is queued.
+        ' ChunkCount, with its server listing and counter reset, runs once before the first
+        ' item is queued. With no chunks no worker closes the stream, so it is closed here.
         ' ThreadPool.SetMaxThreads above changes the pool for the whole process, not just these
         ' downloads.
-        For index As Integer = 1 To ChunkCount
+        Dim chunkTotal As Integer = ChunkCount
+        If chunkTotal = 0 Then newFileStream.Close()
+        For index As Integer = 1 To chunkTotal
             ' Pick up one task and place it on a thread.
             Dim state As DownloadThreadState = New DownloadThreadState(String.Empty, sFileName, sLocalPath, newFileStream, ChunkSize, index)
 
