@@ -194,7 +194,7 @@ Public Class SyncStock
 
         Dim FCurrent As DateTime = DateTime.Now
         Dim FISpan As TimeSpan = FCurrent - FStart
-        sMsg = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", FCurrent.ToString("HH:mm:ss:ffff"), MyState.ChunkNo, FISpan.Milliseconds.ToString)
+        sMsg = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", FCurrent.ToString("HH:mm:ss:ffff"), MyState.ChunkNo, CLng(FISpan.TotalMilliseconds).ToString)
 
         'Invoke do not to be blocking
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), New Object() {sMsg, True, False})
@@ -244,10 +244,12 @@ Public Class SyncStock
         'only a few threads in the server that queue the requests.
         System.Threading.ThreadPool.SetMaxThreads(10, 512)
 
-        ' The For bound is evaluated once, before the first work item is queued. So ChunkCount,
-        ' which also resets AsyncOpsCount and the progress maximum, is read only that once per
-        ' download.
-        For idx As Integer = 1 To ChunkCount
+        ' ChunkCount, which also resets AsyncOpsCount and the progress maximum, is read only
+        ' once per download, before the first work item is queued. With no chunks no worker
+        ' closes the stream, so it is closed here.
+        Dim iChunkCount As Integer = ChunkCount
+        If iChunkCount = 0 Then FStream.Close()
+        For idx As Integer = 1 To iChunkCount
             ' Every work item gets the same stream and chunk size; only the 1-based chunk number
             ' differs.
             Dim myState As New DownloadThreadState(String.Empty, sFilename, sdownloadPath, FStream, ChunkSize, idx)
