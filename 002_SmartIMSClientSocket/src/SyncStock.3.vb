@@ -182,7 +182,7 @@ Public Class SyncStock
 
         Dim xEndTime As DateTime = DateTime.Now
         Dim xDuration As TimeSpan = xEndTime - xStartTime
-        xMsg = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", xEndTime.ToString("HH:mm:ss:ffff"), xState.ChunkNo, xDuration.Milliseconds.ToString)
+        xMsg = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", xEndTime.ToString("HH:mm:ss:ffff"), xState.ChunkNo, CLng(xDuration.TotalMilliseconds).ToString)
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), New Object() {xMsg, True, False})
 
         ' Only the worker whose decrement brings the shared counter to zero flushes and closes
@@ -216,9 +216,11 @@ Public Class SyncStock
             ' ignored when the value is below the processor count.
             ThreadPool.SetMaxThreads(10, 512)
             Dim xChunkNo As Integer
-            ' VB evaluates the For upper bound once, before the first pass. That single read
-            ' of ChunkCount primes AsyncOpsCount before any worker is queued.
-            For xChunkNo = 1 To Me.ChunkCount
+            ' That single read of ChunkCount primes AsyncOpsCount before any worker is queued.
+            ' With no chunks no worker closes the stream, so it is closed here.
+            Dim xChunkCount As Integer = Me.ChunkCount
+            If xChunkCount = 0 Then xFileStream.Close()
+            For xChunkNo = 1 To xChunkCount
                 ' The file stream is shared by every chunk. The last chunk to finish closes
                 ' it, not this method.
                 Dim xDownloadThreadState As New DownloadThreadState(String.Empty, xFileName, xFileLocalPath, xFileStream, Me.ChunkSize, xChunkNo)
