@@ -186,7 +186,7 @@ Public Class SyncStockImage
 
         Dim iEndTime As DateTime = DateTime.Now
         Dim iDuration As TimeSpan = iEndTime - iStartTime
-        iValue = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", iEndTime.ToString("HH:mm:ss:ffff"), iThreadState.ChunkNo, iDuration.Milliseconds.ToString())
+        iValue = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", iEndTime.ToString("HH:mm:ss:ffff"), iThreadState.ChunkNo, CLng(iDuration.TotalMilliseconds).ToString())
 
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), iValue, True, False)
 
@@ -221,7 +221,9 @@ Public Class SyncStockImage
         System.Threading.ThreadPool.SetMaxThreads(10, 512)
 
         ' Initializing ThreadPool threads according to number of chunks.
-        For i As Integer = 1 To ChunkCount
+        Dim iChunkCount As Integer = ChunkCount
+        If iChunkCount = 0 Then iFileStream.Close()
+        For i As Integer = 1 To iChunkCount
             Dim iThreadState As New DownloadThreadState(String.Empty, iTargetFileName, iTargetDirectory, iFileStream, ChunkSize, i)
             System.Threading.ThreadPool.QueueUserWorkItem(AddressOf DownloadFilePart, iThreadState)
         Next
