@@ -199,7 +199,7 @@ Public Class SyncStockImage : Inherits SmartSync
         Dim dtFinish As DateTime = DateTime.Now
         Dim tsprocesstime As TimeSpan = dtFinish - dtStarttime
         sResult = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.",
-                    dtFinish.ToString("HH:mm:ss:ffff"), lState.ChunkNo, tsprocesstime.Milliseconds.ToString())
+                    dtFinish.ToString("HH:mm:ss:ffff"), lState.ChunkNo, CLng(tsprocesstime.TotalMilliseconds).ToString())
 
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), sResult, True, False)
 
@@ -238,8 +238,11 @@ Public Class SyncStockImage : Inherits SmartSync
         ' downloads.
         ThreadPool.SetMaxThreads(10, 512)
 
-        ' VB evaluates the For limit once, so ChunkCount queries the server a single time here.
-        For lCount As Integer = 1 To ChunkCount
+        ' ChunkCount queries the server a single time here. With no chunks no worker closes the
+        ' stream, so it is closed here.
+        Dim lChunkCount As Integer = ChunkCount
+        If lChunkCount = 0 Then lTargetStream.Close()
+        For lCount As Integer = 1 To lChunkCount
             Dim lThreadState As New DownloadThreadState(String.Empty, lFileName, lTargetDirectory, lTargetStream, ChunkSize, lCount)
 
             ThreadPool.QueueUserWorkItem(New WaitCallback(AddressOf DownloadFilePart), lThreadState)
