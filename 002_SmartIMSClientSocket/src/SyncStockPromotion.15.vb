@@ -150,7 +150,7 @@ Partial Public Class SyncStockPromotion
         End SyncLock
         Dim vDownloadDoneTime As DateTime = DateTime.Now
         Dim vDownloadTime As TimeSpan = vDownloadDoneTime - vDownloadBeginTime
-        Dim vMsg_DoneDownload As String = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", vDownloadDoneTime.ToString("HH:mm:ss:ffff"), vDownloadThreadState.ChunkNo, vDownloadTime.Milliseconds.ToString)
+        Dim vMsg_DoneDownload As String = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", vDownloadDoneTime.ToString("HH:mm:ss:ffff"), vDownloadThreadState.ChunkNo, CLng(vDownloadTime.TotalMilliseconds).ToString)
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), vMsg_DoneDownload, True, False)
         ' Only the thread that brings the shared counter to zero signals the event and closes the
         ' stream. The counter is set as a side effect of reading ChunkCount, so it must be read
@@ -174,8 +174,11 @@ Partial Public Class SyncStockPromotion
         Dim vFileStream As New FileStream(vTargetDirectory & "\" & vFileName, FileMode.Create, FileAccess.Write)
         ' These limits apply to the whole process's thread pool, not just this download.
         ThreadPool.SetMaxThreads(10, 512)
-        ' The For upper bound is evaluated once, so ChunkCount is read only once per download.
-        For ICount As Integer = 1 To ChunkCount
+        ' ChunkCount is read only once per download. With no chunks no worker closes the stream,
+        ' so it is closed here.
+        Dim vChunkCount As Integer = ChunkCount
+        If vChunkCount = 0 Then vFileStream.Close()
+        For ICount As Integer = 1 To vChunkCount
             Dim vDownloadThreadState As New DownloadThreadState(String.Empty, vFileName, vTargetDirectory, vFileStream, ChunkSize, ICount)
             ThreadPool.QueueUserWorkItem(AddressOf DownloadFilePart, vDownloadThreadState)
         Next
