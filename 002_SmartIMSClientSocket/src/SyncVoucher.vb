@@ -160,7 +160,7 @@ Public Class SyncVoucher
 
         Dim loEndDate As Date = Date.Now
         Dim loExecutionTime As TimeSpan = loEndDate - loStartDate
-        Dim lsEndInfo As String = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", loEndDate.ToString("HH:mm:ss:ffff"), lDownloadThreadState.ChunkNo, loExecutionTime.Milliseconds.ToString)
+        Dim lsEndInfo As String = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", loEndDate.ToString("HH:mm:ss:ffff"), lDownloadThreadState.ChunkNo, CLng(loExecutionTime.TotalMilliseconds).ToString)
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), lsEndInfo, True, False)
 
         ' Decrement returns the new count, and only the thread that brings it to zero signals
@@ -194,9 +194,11 @@ Public Class SyncVoucher
         Dim lFileStream As New IO.FileStream(lDirectoryName & "\" & lFileName, IO.FileMode.Create, IO.FileAccess.Write)
         ' This caps worker threads for the whole process pool, not just for these downloads.
         ThreadPool.SetMaxThreads(10, 512)
-        ' The For bound is evaluated once, so ChunkCount primes the countdown before any chunk is
-        ' queued.
-        For i As Integer = 1 To Me.ChunkCount 'Loop though how many file blocks we need to get for a complete file
+        ' ChunkCount primes the countdown before any chunk is queued. With no chunks no worker
+        ' closes the stream, so it is closed here.
+        Dim lChunkCount As Integer = Me.ChunkCount
+        If lChunkCount = 0 Then lFileStream.Close()
+        For i As Integer = 1 To lChunkCount 'Loop though how many file blocks we need to get for a complete file
             Dim lDownloadThreadState = New DownloadThreadState(String.Empty, lFileName, lDirectoryName, lFileStream, Me.ChunkSize, i)
             ThreadPool.QueueUserWorkItem(New WaitCallback(AddressOf DownloadFilePart), lDownloadThreadState)
         Next
