@@ -158,7 +158,7 @@ Public Class SyncVoucher
         End SyncLock
         Dim vEndTime As Date = DateTime.Now
         Dim vDiffTime As TimeSpan = vEndTime - vStartTime
-        vMsg = $"{vEndTime.ToString("HH:mm:ss:ffff")}: Chunk #{vState.ChunkNo} was downloaded successfully, download takes {vDiffTime.Milliseconds.ToString} ms."
+        vMsg = $"{vEndTime.ToString("HH:mm:ss:ffff")}: Chunk #{vState.ChunkNo} was downloaded successfully, download takes {CLng(vDiffTime.TotalMilliseconds).ToString} ms."
         Me.FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), New Object() {vMsg, True, False}) 'Sharing Form Control to thread main form
         ' Only the work item that brings the counter to zero flushes and closes the shared stream.
         ' Closing it earlier would fail writes still pending on other threads.
@@ -184,9 +184,11 @@ Public Class SyncVoucher
             Dim vStream As New System.IO.FileStream($"{vDestinationPath}\{vFilename}", IO.FileMode.Create, IO.FileAccess.Write)
             ' The limit applies to the whole process's thread pool, not only these downloads.
             ThreadPool.SetMaxThreads(10, 512)
-            ' VB evaluates the upper bound once, so the counter is reset before any chunk is
-            ' queued.
-            For i As Integer = 1 To ChunkCount
+            ' The counter is reset before any chunk is queued. With no chunks no worker closes
+            ' the stream, so it is closed here.
+            Dim vChunkCount As Integer = ChunkCount
+            If vChunkCount = 0 Then vStream.Close()
+            For i As Integer = 1 To vChunkCount
                 Dim vState As New DownloadThreadState(String.Empty, vFilename, vDestinationPath, vStream, ChunkSize, i)
                 ThreadPool.QueueUserWorkItem(AddressOf DownloadFilePart, vState)
             Next
