@@ -11,8 +11,9 @@ Partial Public Class SyncPOSDataBackup
         Dim ers As New SmartAccErrMsgList
         Dim dcSQL As New SmartSQLClientCommand("EXEC pfSyncBackupAcLalamoveDoQuotationSelect ")
         Dim dtData As DataTable = dcSQL.ExecuteDataTable(ers)
+        If ers.Count > 0 Then erscMaster.Add(ers.Text)
 
-        ' This gate tests erscMaster, not ers. Errors from the select above stay in ers, and an
+        ' This gate tests erscMaster. Errors from the select above are copied into it, and an
         ' error left by an earlier backup step makes this whole table skip.
         If erscMaster.Count = 0 Then
             Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -92,14 +93,13 @@ Partial Public Class SyncPOSDataBackup
                     Dim ersUpdItem As New SmartAccErrMsgList
                     Try
                         Dim dcCmdItem As SmartCommand = New SmartCommand(sbSQL.ToString)
-                        ' Errors from the send go straight into erscMaster, which the caller
-                        ' receives by reference.
-                        dcCmdItem.ExecuteNonQueryCommand(erscMaster)
-                        ' The row is marked locally only while erscMaster is empty. The send above
-                        ' adds its errors straight to erscMaster, so one failed row stops every
-                        ' later row in this table from being marked. Those later rows are still
-                        ' sent to the server.
-                        If erscMaster.Count = 0 Then
+                        ' Errors from the send go into ersUpdItem and are copied into erscMaster,
+                        ' which the caller receives by reference.
+                        dcCmdItem.ExecuteNonQueryCommand(ersUpdItem)
+                        If ersUpdItem.Count > 0 Then erscMaster.Add(ersUpdItem.Text)
+                        ' The row is marked locally only if its own send added no error, so one
+                        ' failed row does not stop later rows in this table from being marked.
+                        If ersUpdItem.Count = 0 Then
                             Dim sqlcomd As New SqlClient.SqlCommand()
                             With sqlcomd
                                 .CommandType = CommandType.Text
@@ -137,9 +137,9 @@ Partial Public Class SyncPOSDataBackup
         Dim ers As New SmartAccErrMsgList
         Dim dcSQL As New SmartSQLClientCommand("EXEC pfSyncBackupAcLalamoveDriverSelect ")
         Dim dtData As DataTable = dcSQL.ExecuteDataTable(ers)
+        If ers.Count > 0 Then erscMaster.Add(ers.Text)
 
-        ' An error left by an earlier step skips the drivers entirely. Errors from this select
-        ' stay in ers.
+        ' An error left by an earlier step or by this select skips the drivers entirely.
         If erscMaster.Count = 0 Then
             Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
             Me.InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtData.Rows.Count)
@@ -204,10 +204,11 @@ Partial Public Class SyncPOSDataBackup
                     Dim ersUpdItem As New SmartAccErrMsgList
                     Try
                         Dim dcCmdItem As SmartCommand = New SmartCommand(sbSQL.ToString)
-                        dcCmdItem.ExecuteNonQueryCommand(erscMaster)
-                        ' As with quotations, once erscMaster holds an error, no later driver row
-                        ' is marked locally.
-                        If erscMaster.Count = 0 Then
+                        dcCmdItem.ExecuteNonQueryCommand(ersUpdItem)
+                        If ersUpdItem.Count > 0 Then erscMaster.Add(ersUpdItem.Text)
+                        ' As with quotations, a driver row is marked locally only if its own send
+                        ' added no error.
+                        If ersUpdItem.Count = 0 Then
                             Dim sqlcomd As New SqlClient.SqlCommand()
                             With sqlcomd
                                 .CommandType = CommandType.Text
@@ -239,6 +240,7 @@ Partial Public Class SyncPOSDataBackup
         Dim ers As New SmartAccErrMsgList
         Dim dcSQL As New SmartSQLClientCommand("EXEC pfSyncBackupAcMagentoOrderVoucherSelect ")
         Dim dtData As DataTable = dcSQL.ExecuteDataTable(ers)
+        If ers.Count > 0 Then erscMaster.Add(ers.Text)
 
         ' An error left by an earlier step skips the vouchers entirely.
         If erscMaster.Count = 0 Then
@@ -301,9 +303,10 @@ Partial Public Class SyncPOSDataBackup
                     Dim ersUpdItem As New SmartAccErrMsgList
                     Try
                         Dim dcCmdItem As SmartCommand = New SmartCommand(sbSQL.ToString)
-                        dcCmdItem.ExecuteNonQueryCommand(erscMaster)
-                        ' Once erscMaster holds an error, no later voucher row is marked locally.
-                        If erscMaster.Count = 0 Then
+                        dcCmdItem.ExecuteNonQueryCommand(ersUpdItem)
+                        If ersUpdItem.Count > 0 Then erscMaster.Add(ersUpdItem.Text)
+                        ' A voucher row is marked locally only if its own send added no error.
+                        If ersUpdItem.Count = 0 Then
                             Dim sqlcomd As New SqlClient.SqlCommand()
                             With sqlcomd
                                 .CommandType = CommandType.Text
@@ -334,6 +337,7 @@ Partial Public Class SyncPOSDataBackup
         Dim ers As New SmartAccErrMsgList
         Dim dcSQL As New SmartSQLClientCommand("EXEC pfSyncBackupAcMagentoOrderDSelect ")
         Dim dtData As DataTable = dcSQL.ExecuteDataTable(ers)
+        If ers.Count > 0 Then erscMaster.Add(ers.Text)
 
         ' An error left by an earlier step skips the order lines entirely.
         If erscMaster.Count = 0 Then
@@ -396,9 +400,10 @@ Partial Public Class SyncPOSDataBackup
                     Dim ersUpdItem As New SmartAccErrMsgList
                     Try
                         Dim dcCmdItem As SmartCommand = New SmartCommand(sbSQL.ToString)
-                        dcCmdItem.ExecuteNonQueryCommand(erscMaster)
-                        ' Once erscMaster holds an error, no later order line is marked locally.
-                        If erscMaster.Count = 0 Then
+                        dcCmdItem.ExecuteNonQueryCommand(ersUpdItem)
+                        If ersUpdItem.Count > 0 Then erscMaster.Add(ersUpdItem.Text)
+                        ' A order line is marked locally only if its own send added no error.
+                        If ersUpdItem.Count = 0 Then
                             Dim sqlcomd As New SqlClient.SqlCommand()
                             With sqlcomd
                                 .CommandType = CommandType.Text
@@ -430,6 +435,7 @@ Partial Public Class SyncPOSDataBackup
         Dim ers As New SmartAccErrMsgList
         Dim dcSQL As New SmartSQLClientCommand("EXEC pfSyncBackupAcMagentoOrderMSelect ")
         Dim dtData As DataTable = dcSQL.ExecuteDataTable(ers)
+        If ers.Count > 0 Then erscMaster.Add(ers.Text)
 
         ' An error left by an earlier step skips the order headers entirely.
         If erscMaster.Count = 0 Then
@@ -492,9 +498,10 @@ Partial Public Class SyncPOSDataBackup
                     Dim ersUpdItem As New SmartAccErrMsgList
                     Try
                         Dim dcCmdItem As SmartCommand = New SmartCommand(sbSQL.ToString)
-                        dcCmdItem.ExecuteNonQueryCommand(erscMaster)
-                        ' Once erscMaster holds an error, no later order header is marked locally.
-                        If erscMaster.Count = 0 Then
+                        dcCmdItem.ExecuteNonQueryCommand(ersUpdItem)
+                        If ersUpdItem.Count > 0 Then erscMaster.Add(ersUpdItem.Text)
+                        ' A order header is marked locally only if its own send added no error.
+                        If ersUpdItem.Count = 0 Then
                             Dim sqlcomd As New SqlClient.SqlCommand()
                             With sqlcomd
                                 .CommandType = CommandType.Text
