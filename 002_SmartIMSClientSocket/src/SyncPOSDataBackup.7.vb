@@ -20,6 +20,7 @@ Partial Public Class SyncPOSDataBackup
         Dim strSQLStatement As String = "EXEC pfSyncBackupAcRazerRMSExceptionalTrxRecordsSelect "
         '[AcRazerRMSExceptionalTrxRecords]
         Dim dtbMaster As DataTable = (New SmartSQLClientCommand(strSQLStatement)).ExecuteDataTable(erscInfo)
+        If erscInfo.Count > 0 Then erscMaster.Add(erscInfo.Text)
         ' Work proceeds only when erscMaster holds no error on entry; otherwise this table is
         ' skipped entirely.
         If erscMaster.Count = 0 Then
@@ -100,14 +101,13 @@ Partial Public Class SyncPOSDataBackup
                         Dim erscInfo2 As New SmartAccErrMsgList
                         Try
                             Dim scommon As New SmartCommand(sbInsert.ToString())
-                            ' Errors from this call go straight into erscMaster, which the check
-                            ' below relies on.
-                            scommon.ExecuteNonQueryCommand(erscMaster)
-                            ' This check reads the shared error list, so it passes only while no
-                            ' error has been recorded for this row or any earlier row. After the
-                            ' first error, later rows are still sent but are no longer marked
-                            ' here.
-                            If erscMaster.Count = 0 Then
+                            ' Errors from this call go into erscInfo2 and are copied into
+                            ' erscMaster.
+                            scommon.ExecuteNonQueryCommand(erscInfo2)
+                            If erscInfo2.Count > 0 Then erscMaster.Add(erscInfo2.Text)
+                            ' This check reads this row's list only, so an error from an earlier
+                            ' row does not stop this row from being marked.
+                            If erscInfo2.Count = 0 Then
 
                                 '//Update Record to IsBackupSync = 'Y'
                                 Using SQLComm As New SqlClient.SqlCommand With {.CommandType = CommandType.Text, .CommandText = "UPDATE AcRazerRMSExceptionalTrxRecords SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE RecordID = @RecordID"}
@@ -146,6 +146,7 @@ Partial Public Class SyncPOSDataBackup
         Dim strSQLStatement As String = "EXEC pfSyncBackupAcRazerRMSUploadTNGTrxRecordsSelect "
         '[AcRazerRMSUploadTNGTrxRecords]
         Dim dtbMaster As DataTable = (New SmartSQLClientCommand(strSQLStatement)).ExecuteDataTable(erscInfo)
+        If erscInfo.Count > 0 Then erscMaster.Add(erscInfo.Text)
         If erscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
             InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtbMaster.Rows.Count)
@@ -199,10 +200,11 @@ Partial Public Class SyncPOSDataBackup
                         Dim erscInfo2 As New SmartAccErrMsgList
                         Try
                             Dim scommon As New SmartCommand(sbInsert.ToString())
-                            scommon.ExecuteNonQueryCommand(erscMaster)
-                            ' As in the exceptional records backup, this passes only while no
-                            ' error has been recorded in this run.
-                            If erscMaster.Count = 0 Then
+                            scommon.ExecuteNonQueryCommand(erscInfo2)
+                            If erscInfo2.Count > 0 Then erscMaster.Add(erscInfo2.Text)
+                            ' As in the exceptional records backup, this passes only while this
+                            ' row's send recorded no error.
+                            If erscInfo2.Count = 0 Then
 
                                 '//Update Record to IsBackupSync = 'Y'
                                 Using SQLComm As New SqlClient.SqlCommand With {.CommandType = CommandType.Text, .CommandText = "UPDATE AcRazerRMSUploadTNGTrxRecords SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE RecordID = @RecordID"}
@@ -235,6 +237,7 @@ Partial Public Class SyncPOSDataBackup
         Dim strSQLStatement As String = "EXEC pfSyncBackupSysDocNoSelect "
         '[SysDocNo]
         Dim dtbMaster As DataTable = (New SmartSQLClientCommand(strSQLStatement)).ExecuteDataTable(erscInfo)
+        If erscInfo.Count > 0 Then erscMaster.Add(erscInfo.Text)
         If erscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
             InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtbMaster.Rows.Count)
@@ -288,10 +291,10 @@ Partial Public Class SyncPOSDataBackup
                         Dim erscInfo2 As New SmartAccErrMsgList
                         Try
                             Dim scommon As New SmartCommand(sbInsert.ToString())
-                            scommon.ExecuteNonQueryCommand(erscMaster)
-                            ' This passes only while no error has been recorded in this run by
-                            ' this row or an earlier one.
-                            If erscMaster.Count = 0 Then
+                            scommon.ExecuteNonQueryCommand(erscInfo2)
+                            If erscInfo2.Count > 0 Then erscMaster.Add(erscInfo2.Text)
+                            ' This passes only while this row's send recorded no error.
+                            If erscInfo2.Count = 0 Then
 
                                 '//Update Record to IsBackupSync = 'Y'
                                 Using SQLComm As New SqlClient.SqlCommand With {.CommandType = CommandType.Text, .CommandText = "UPDATE SysDocNo SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE Terminal = @Terminal AND DocumentGroup = @DocumentGroup AND DocumentType = @DocumentType"}
@@ -325,6 +328,7 @@ Partial Public Class SyncPOSDataBackup
         Dim strSQLStatement As String = "EXEC pfSyncBackupSysLogAPITrxRowSelect "
         '[SysLogAPITrxRow]
         Dim dtbMaster As DataTable = (New SmartSQLClientCommand(strSQLStatement)).ExecuteDataTable(erscInfo)
+        If erscInfo.Count > 0 Then erscMaster.Add(erscInfo.Text)
         If erscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
             InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtbMaster.Rows.Count)
@@ -378,8 +382,9 @@ Partial Public Class SyncPOSDataBackup
                         Dim erscInfo2 As New SmartAccErrMsgList
                         Try
                             Dim scommon As New SmartCommand(sbInsert.ToString())
-                            scommon.ExecuteNonQueryCommand(erscMaster)
-                            If erscMaster.Count = 0 Then
+                            scommon.ExecuteNonQueryCommand(erscInfo2)
+                            If erscInfo2.Count > 0 Then erscMaster.Add(erscInfo2.Text)
+                            If erscInfo2.Count = 0 Then
 
                                 '//Update Record to IsBackupSync = 'Y'
                                 Using SQLComm As New SqlClient.SqlCommand With {.CommandType = CommandType.Text, .CommandText = "UPDATE SysLogAPITrxRow SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE RecordID = @RecordID"}
@@ -410,6 +415,7 @@ Partial Public Class SyncPOSDataBackup
         Dim strSQLStatement As String = "EXEC pfSyncBackupSysLogCreditCardTerminalSelect "
         '[SysLogCreditCardTerminal]
         Dim dtbMaster As DataTable = (New SmartSQLClientCommand(strSQLStatement)).ExecuteDataTable(erscInfo)
+        If erscInfo.Count > 0 Then erscMaster.Add(erscInfo.Text)
         If erscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
             InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtbMaster.Rows.Count)
@@ -463,8 +469,9 @@ Partial Public Class SyncPOSDataBackup
                         Dim erscInfo2 As New SmartAccErrMsgList
                         Try
                             Dim scommon As New SmartCommand(sbInsert.ToString())
-                            scommon.ExecuteNonQueryCommand(erscMaster)
-                            If erscMaster.Count = 0 Then
+                            scommon.ExecuteNonQueryCommand(erscInfo2)
+                            If erscInfo2.Count > 0 Then erscMaster.Add(erscInfo2.Text)
+                            If erscInfo2.Count = 0 Then
 
                                 '//Update Record to IsBackupSync = 'Y'
                                 Using SQLComm As New SqlClient.SqlCommand With {.CommandType = CommandType.Text, .CommandText = "UPDATE SysLogCreditCardTerminal SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE RecordID = @RecordID"}
