@@ -15,8 +15,9 @@ Partial Public Class SyncPOSDataBackup
 
         Dim soUpload As New SmartSQLClientCommand("EXEC pfSyncBackupSysSettingSelect ")
         Dim dt As DataTable = soUpload.ExecuteDataTable(ersc)
+        If ersc.Count > 0 Then erscMaster.Add(ersc.Text)
 
-        ' Only errors already in erscMaster stop this step; if any earlier step failed, nothing
+        ' Errors in erscMaster stop this step; if the select or any earlier step failed, nothing
         ' here is sent.
         If erscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -88,12 +89,12 @@ Partial Public Class SyncPOSDataBackup
 
                 Try
                     Dim soTbl As SmartCommand = New SmartCommand(sSQLExec.ToString)
-                    soTbl.ExecuteNonQueryCommand(erscMaster)
+                    soTbl.ExecuteNonQueryCommand(erscUpd)
+                    If erscUpd.Count > 0 Then erscMaster.Add(erscUpd.Text)
 
-                    ' The local row is marked only while erscMaster is still empty. After the
-                    ' first failed row, later rows are still sent to the server but stay unmarked,
-                    ' so they are selected and sent again on the next run.
-                    If erscMaster.Count = 0 Then
+                    ' The local row is marked only if its own send added no error. A row whose
+                    ' send failed stays unmarked, so it is selected and sent again on the next run.
+                    If erscUpd.Count = 0 Then
                         Dim cmd As New SqlCommand
                         cmd.CommandType = CommandType.Text
                         ' Rows are matched by DownHost, so every local SysSetting row with the
@@ -134,6 +135,7 @@ Partial Public Class SyncPOSDataBackup
 
         Dim soUpload As New SmartSQLClientCommand("EXEC pfSyncBackupSysLogUserActivitySelect ")
         Dim dt As DataTable = soUpload.ExecuteDataTable(ersc)
+        If ersc.Count > 0 Then erscMaster.Add(ersc.Text)
 
         If erscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -198,12 +200,12 @@ Partial Public Class SyncPOSDataBackup
 
                 Try
                     Dim soTbl As SmartCommand = New SmartCommand(sSQLExec.ToString)
-                    soTbl.ExecuteNonQueryCommand(erscMaster)
+                    soTbl.ExecuteNonQueryCommand(erscUpd)
+                    If erscUpd.Count > 0 Then erscMaster.Add(erscUpd.Text)
 
-                    ' The local row is marked only while erscMaster is still empty. After the
-                    ' first failed row, later rows are still sent but stay unmarked, so they are
-                    ' sent again on the next run.
-                    If erscMaster.Count = 0 Then
+                    ' The local row is marked only if its own send added no error. A row whose
+                    ' send failed stays unmarked, so it is sent again on the next run.
+                    If erscUpd.Count = 0 Then
                         Dim cmd As New SqlCommand
                         cmd.CommandType = CommandType.Text
                         cmd.CommandText = "UPDATE SysLogUserActivity SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE RecordID = @RecordID"
