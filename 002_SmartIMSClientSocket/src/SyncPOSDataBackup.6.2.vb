@@ -35,6 +35,7 @@ Partial Public Class SyncPOSDataBackup
         seterrormsg = New SmartClientSocket.SmartAccountingClientSocket.SmartAccErrMsgList
         Dim oSelectData = New SmartSQLClientCommand("EXEC pfSyncBackupAcLalamoveDODocumentNoSelect ")
         dtbSelect = oSelectData.ExecuteDataTable(seterrormsg)
+        If seterrormsg.Count > 0 Then erscMaster.Add(seterrormsg.Text)
         ' The whole table is skipped when erscMaster already holds errors, including errors from
         ' steps run before this one.
         If erscMaster.Count = 0 Then
@@ -111,14 +112,12 @@ Partial Public Class SyncPOSDataBackup
                     ' Created before the Try so the Catch can add the exception text to it.
                     Try
                         Dim oExecute = New SmartCommand(sbSQL.ToString)
-                        ' The send is checked through erscMaster on the next line. Any message it
-                        ' adds there stops the local mark.
-                        oExecute.ExecuteNonQueryCommand(erscMaster)
+                        ' The send is checked through serrormsg on the next line. Any message it
+                        ' adds there stops the local mark for this row only.
+                        oExecute.ExecuteNonQueryCommand(serrormsg)
+                        If serrormsg.Count > 0 Then erscMaster.Add(serrormsg.Text)
 
-                        ' erscMaster builds up over all rows and all tables. After the first
-                        ' error, later rows are still sent to the server but stay unmarked
-                        ' locally.
-                        If erscMaster.Count = 0 Then
+                        If serrormsg.Count = 0 Then
                             Using sqlcm As New SqlClient.SqlCommand
                                 With sqlcm
                                     .CommandType = CommandType.Text
@@ -177,9 +176,10 @@ Partial Public Class SyncPOSDataBackup
 
         seterrormsg = New SmartClientSocket.SmartAccountingClientSocket.SmartAccErrMsgList
         Dim oSelectData = New SmartSQLClientCommand("EXEC pfSyncBackupAcLalamoveDoQuotationSelect ")
-        ' The select's messages stay in seterrormsg. Only erscMaster decides below whether this
-        ' table runs.
+        ' The select's messages are copied from seterrormsg into erscMaster, which decides below
+        ' whether this table runs.
         dtbSelect = oSelectData.ExecuteDataTable(seterrormsg)
+        If seterrormsg.Count > 0 Then erscMaster.Add(seterrormsg.Text)
         If erscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
             InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtbSelect.Rows.Count)
@@ -238,11 +238,11 @@ Partial Public Class SyncPOSDataBackup
                     serrormsg = New SmartClientSocket.SmartAccountingClientSocket.SmartAccErrMsgList
                     Try
                         Dim oExecute = New SmartCommand(sbSQL.ToString)
-                        ' Any error added here stops the local mark for this row and for every
-                        ' later row.
-                        oExecute.ExecuteNonQueryCommand(erscMaster)
+                        ' Any error added here stops the local mark for this row.
+                        oExecute.ExecuteNonQueryCommand(serrormsg)
+                        If serrormsg.Count > 0 Then erscMaster.Add(serrormsg.Text)
 
-                        If erscMaster.Count = 0 Then
+                        If serrormsg.Count = 0 Then
                             Using sqlcm As New SqlClient.SqlCommand
                                 With sqlcm
                                     .CommandType = CommandType.Text
@@ -293,6 +293,7 @@ Partial Public Class SyncPOSDataBackup
         seterrormsg = New SmartClientSocket.SmartAccountingClientSocket.SmartAccErrMsgList
         Dim oSelectData = New SmartSQLClientCommand("EXEC pfSyncBackupAcLalamoveDriverSelect ")
         dtbSelect = oSelectData.ExecuteDataTable(seterrormsg)
+        If seterrormsg.Count > 0 Then erscMaster.Add(seterrormsg.Text)
         If erscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
             InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtbSelect.Rows.Count)
@@ -351,11 +352,12 @@ Partial Public Class SyncPOSDataBackup
                     serrormsg = New SmartClientSocket.SmartAccountingClientSocket.SmartAccErrMsgList
                     Try
                         Dim oExecute = New SmartCommand(sbSQL.ToString)
-                        ' Errors from sending a driver row show up in erscMaster and block its
+                        ' Errors from sending a driver row show up in serrormsg and block its
                         ' local mark.
-                        oExecute.ExecuteNonQueryCommand(erscMaster)
+                        oExecute.ExecuteNonQueryCommand(serrormsg)
+                        If serrormsg.Count > 0 Then erscMaster.Add(serrormsg.Text)
 
-                        If erscMaster.Count = 0 Then
+                        If serrormsg.Count = 0 Then
                             Using sqlcm As New SqlClient.SqlCommand
                                 With sqlcm
                                     .CommandType = CommandType.Text
@@ -405,6 +407,7 @@ Partial Public Class SyncPOSDataBackup
         seterrormsg = New SmartClientSocket.SmartAccountingClientSocket.SmartAccErrMsgList
         Dim oSelectData = New SmartSQLClientCommand("EXEC pfSyncBackupAcMagentoOrderVoucherSelect ")
         dtbSelect = oSelectData.ExecuteDataTable(seterrormsg)
+        If seterrormsg.Count > 0 Then erscMaster.Add(seterrormsg.Text)
         If erscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
             InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtbSelect.Rows.Count)
@@ -462,11 +465,11 @@ Partial Public Class SyncPOSDataBackup
                     serrormsg = New SmartClientSocket.SmartAccountingClientSocket.SmartAccErrMsgList
                     Try
                         Dim oExecute = New SmartCommand(sbSQL.ToString)
-                        ' An error recorded here means this voucher and every later row are not
-                        ' marked locally.
-                        oExecute.ExecuteNonQueryCommand(erscMaster)
+                        ' An error recorded here means this voucher is not marked locally.
+                        oExecute.ExecuteNonQueryCommand(serrormsg)
+                        If serrormsg.Count > 0 Then erscMaster.Add(serrormsg.Text)
 
-                        If erscMaster.Count = 0 Then
+                        If serrormsg.Count = 0 Then
                             Using sqlcm As New SqlClient.SqlCommand
                                 With sqlcm
                                     .CommandType = CommandType.Text
@@ -515,6 +518,7 @@ Partial Public Class SyncPOSDataBackup
         seterrormsg = New SmartClientSocket.SmartAccountingClientSocket.SmartAccErrMsgList
         Dim oSelectData = New SmartSQLClientCommand("EXEC pfSyncBackupAcMagentoOrderDSelect ")
         dtbSelect = oSelectData.ExecuteDataTable(seterrormsg)
+        If seterrormsg.Count > 0 Then erscMaster.Add(seterrormsg.Text)
         If erscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
             InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtbSelect.Rows.Count)
@@ -570,11 +574,11 @@ Partial Public Class SyncPOSDataBackup
                     serrormsg = New SmartClientSocket.SmartAccountingClientSocket.SmartAccErrMsgList
                     Try
                         Dim oExecute = New SmartCommand(sbSQL.ToString)
-                        ' After any error in erscMaster, the remaining AcMagentoOrderD rows are
-                        ' still sent but left unmarked.
-                        oExecute.ExecuteNonQueryCommand(erscMaster)
+                        ' A row whose send added an error is left unmarked.
+                        oExecute.ExecuteNonQueryCommand(serrormsg)
+                        If serrormsg.Count > 0 Then erscMaster.Add(serrormsg.Text)
 
-                        If erscMaster.Count = 0 Then
+                        If serrormsg.Count = 0 Then
                             Using sqlcm As New SqlClient.SqlCommand
                                 With sqlcm
                                     .CommandType = CommandType.Text
