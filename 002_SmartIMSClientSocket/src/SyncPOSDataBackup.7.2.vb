@@ -25,6 +25,7 @@ Partial Public Class SyncPOSDataBackup
         Dim sqlCmd As New SmartSQLClientCommand("EXEC pfSyncBackupAcMagentoOrderMSelect ")
         Dim dtAcMagentoOrderM As DataTable
         dtAcMagentoOrderM = sqlCmd.ExecuteDataTable(lErrMsgList)
+        If lErrMsgList.Count > 0 Then erscMaster.Add(lErrMsgList.Text)
 
         ' The whole step is skipped when erscMaster already holds a message on entry.
         If erscMaster.Count = 0 Then
@@ -98,14 +99,15 @@ Partial Public Class SyncPOSDataBackup
                     Dim lErrLogList As New SmartAccErrMsgList
                     Try
                         Dim lExecuteCmd As New SmartCommand(lString.ToString)
-                        ' Server errors go straight into erscMaster, and that count decides
-                        ' whether the row is marked.
-                        lExecuteCmd.ExecuteNonQueryCommand(erscMaster)
+                        ' Server errors go into lErrLogList, and that count decides whether the
+                        ' row is marked.
+                        lExecuteCmd.ExecuteNonQueryCommand(lErrLogList)
+                        If lErrLogList.Count > 0 Then erscMaster.Add(lErrLogList.Text)
 
                         ' The local row is marked only after a clean send, so a failed send leaves
-                        ' it unmarked. erscMaster keeps every message, so after the first failure
-                        ' later rows in this loop are still sent but none is marked.
-                        If (erscMaster.Count = 0) Then
+                        ' it unmarked. A failure does not stop later rows in this loop from being
+                        ' marked.
+                        If (lErrLogList.Count = 0) Then
                             Dim updateCmd As New SqlClient.SqlCommand
                             updateCmd.CommandType = CommandType.Text
                             updateCmd.CommandText = "UPDATE AcMagentoOrderM SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE AcMagentoOrderMID = @AcMagentoOrderMID"
@@ -150,6 +152,7 @@ Partial Public Class SyncPOSDataBackup
         Dim sqlCmd As New SmartSQLClientCommand("EXEC pfSyncBackupAcRazerRMSExceptionalTrxRecordsSelect ")
         Dim dt As DataTable
         dt = sqlCmd.ExecuteDataTable(lErrMsgList)
+        If lErrMsgList.Count > 0 Then erscMaster.Add(lErrMsgList.Text)
 
         ' Skipped when erscMaster already holds a message on entry.
         If erscMaster.Count = 0 Then
@@ -211,11 +214,11 @@ Partial Public Class SyncPOSDataBackup
                     Dim lErrLogList As New SmartAccErrMsgList
                     Try
                         Dim lExecuteCmd As New SmartCommand(lString.ToString)
-                        lExecuteCmd.ExecuteNonQueryCommand(erscMaster)
+                        lExecuteCmd.ExecuteNonQueryCommand(lErrLogList)
+                        If lErrLogList.Count > 0 Then erscMaster.Add(lErrLogList.Text)
 
-                        ' As in DoBackup_AcMagentoOrderM, no row is marked after the first message
-                        ' lands in erscMaster.
-                        If (erscMaster.Count = 0) Then
+                        ' As in DoBackup_AcMagentoOrderM, a row is marked only after a clean send.
+                        If (lErrLogList.Count = 0) Then
                             Dim updateCmd As New SqlClient.SqlCommand
                             updateCmd.CommandType = CommandType.Text
                             updateCmd.CommandText = "UPDATE AcRazerRMSExceptionalTrxRecords SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE RecordID = @RecordID"
@@ -257,6 +260,7 @@ Partial Public Class SyncPOSDataBackup
         Dim sqlCmd As New SmartSQLClientCommand("EXEC pfSyncBackupAcRazerRMSUploadTNGTrxRecordsSelect ")
         Dim dt As DataTable
         dt = sqlCmd.ExecuteDataTable(lErrMsgList)
+        If lErrMsgList.Count > 0 Then erscMaster.Add(lErrMsgList.Text)
 
         ' Skipped when erscMaster already holds a message on entry.
         If erscMaster.Count = 0 Then
@@ -318,11 +322,11 @@ Partial Public Class SyncPOSDataBackup
                     Dim lErrLogList As New SmartAccErrMsgList
                     Try
                         Dim lExecuteCmd As New SmartCommand(lString.ToString)
-                        lExecuteCmd.ExecuteNonQueryCommand(erscMaster)
+                        lExecuteCmd.ExecuteNonQueryCommand(lErrLogList)
+                        If lErrLogList.Count > 0 Then erscMaster.Add(lErrLogList.Text)
 
-                        ' No row is marked once erscMaster holds any message, including one from
-                        ' an earlier row.
-                        If (erscMaster.Count = 0) Then
+                        ' A row is marked only after a clean send of that row.
+                        If (lErrLogList.Count = 0) Then
                             Dim updateCmd As New SqlClient.SqlCommand
                             updateCmd.CommandType = CommandType.Text
                             updateCmd.CommandText = "UPDATE AcRazerRMSUploadTNGTrxRecords SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE RecordID = @RecordID"
@@ -365,6 +369,7 @@ Partial Public Class SyncPOSDataBackup
         Dim sqlCmd As New SmartSQLClientCommand("EXEC pfSyncBackupSysDocNoSelect ")
         Dim dtSysDocNo As DataTable
         dtSysDocNo = sqlCmd.ExecuteDataTable(lErrMsgList)
+        If lErrMsgList.Count > 0 Then erscMaster.Add(lErrMsgList.Text)
 
         ' Skipped when erscMaster already holds a message on entry.
         If erscMaster.Count = 0 Then
@@ -426,11 +431,11 @@ Partial Public Class SyncPOSDataBackup
                     Dim lErrLogList As New SmartAccErrMsgList
                     Try
                         Dim lExecuteCmd As New SmartCommand(lString.ToString)
-                        lExecuteCmd.ExecuteNonQueryCommand(erscMaster)
+                        lExecuteCmd.ExecuteNonQueryCommand(lErrLogList)
+                        If lErrLogList.Count > 0 Then erscMaster.Add(lErrLogList.Text)
 
-                        ' No row is marked once erscMaster holds any message, including one from
-                        ' an earlier row.
-                        If (erscMaster.Count = 0) Then
+                        ' A row is marked only after a clean send of that row.
+                        If (lErrLogList.Count = 0) Then
                             Dim updateCmd As New SqlClient.SqlCommand
                             updateCmd.CommandType = CommandType.Text
                             ' All three key parts must match for a row to be marked.
@@ -475,6 +480,7 @@ Partial Public Class SyncPOSDataBackup
         Dim sqlCmd As New SmartSQLClientCommand("EXEC pfSyncBackupSysLogAPITrxRowSelect ")
         Dim dt As DataTable
         dt = sqlCmd.ExecuteDataTable(lErrMsgList)
+        If lErrMsgList.Count > 0 Then erscMaster.Add(lErrMsgList.Text)
 
         ' Skipped when erscMaster already holds a message on entry.
         If erscMaster.Count = 0 Then
@@ -536,11 +542,11 @@ Partial Public Class SyncPOSDataBackup
                     Dim lErrLogList As New SmartAccErrMsgList
                     Try
                         Dim lExecuteCmd As New SmartCommand(lString.ToString)
-                        lExecuteCmd.ExecuteNonQueryCommand(erscMaster)
+                        lExecuteCmd.ExecuteNonQueryCommand(lErrLogList)
+                        If lErrLogList.Count > 0 Then erscMaster.Add(lErrLogList.Text)
 
-                        ' No row is marked once erscMaster holds any message, including one from
-                        ' an earlier row.
-                        If (erscMaster.Count = 0) Then
+                        ' A row is marked only after a clean send of that row.
+                        If (lErrLogList.Count = 0) Then
                             Dim updateCmd As New SqlClient.SqlCommand
                             updateCmd.CommandType = CommandType.Text
                             updateCmd.CommandText = "UPDATE SysLogAPITrxRow SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE RecordID = @RecordID"
