@@ -23,6 +23,7 @@ Partial Public Class SyncPOSDataBackup
         Dim esc As New SmartAccErrMsgList
         Dim scBackup As New SmartSQLClientCommand("EXEC pfSyncBackupSysTerminalCounterHistSelect ")
         Dim dtSysTerminalCounterHist As DataTable = scBackup.ExecuteDataTable(esc)
+        If esc.Count > 0 Then erscMaster.Add(esc.Text)
 
         ' erscMaster is shared ByRef across the backup steps. When an earlier step already left
         ' errors, this step does nothing, not even resetting the progress bar.
@@ -104,13 +105,13 @@ Partial Public Class SyncPOSDataBackup
                 Dim esc1 As New SmartAccErrMsgList
                 Try
                     Dim scInner As New SmartCommand(sbExecute.ToString)
-                    ' Server errors for this row go straight into erscMaster, which is why the
-                    ' check below reads that list.
-                    scInner.ExecuteNonQueryCommand(erscMaster)
-                    ' This checks the shared list, not just this row's result. Once any earlier
-                    ' row or earlier step has added an error, this row and every later one are
-                    ' still sent to the server but are no longer marked as backed up locally.
-                    If erscMaster.Count = 0 Then
+                    ' Server errors for this row go into esc1 first, which is why the check
+                    ' below reads that list.
+                    scInner.ExecuteNonQueryCommand(esc1)
+                    If esc1.Count > 0 Then erscMaster.Add(esc1.Text)
+                    ' This checks this row's result only, so an error from an earlier row does
+                    ' not stop this row from being marked as backed up locally.
+                    If esc1.Count = 0 Then
                         Dim myCmd1 As New SqlCommand()
                         myCmd1.CommandType = CommandType.Text
                         ' The local mark runs only after the server call reported no error. If
@@ -150,6 +151,7 @@ Partial Public Class SyncPOSDataBackup
         Dim esc As New SmartAccErrMsgList
         Dim scBackup As New SmartSQLClientCommand("EXEC pfSyncBackupSysTerminalCounterShiftHistSelect ")
         Dim dtSysTerminalCounterShiftHist As DataTable = scBackup.ExecuteDataTable(esc)
+        If esc.Count > 0 Then erscMaster.Add(esc.Text)
 
         ' Skipped entirely when an earlier step left errors in erscMaster.
         If erscMaster.Count = 0 Then
@@ -210,10 +212,11 @@ Partial Public Class SyncPOSDataBackup
                 Dim esc1 As New SmartAccErrMsgList
                 Try
                     Dim scInner As New SmartCommand(sbExecute.ToString)
-                    scInner.ExecuteNonQueryCommand(erscMaster)
-                    ' As in the other steps, any error already in the shared list stops the local
-                    ' mark for this and every later row.
-                    If erscMaster.Count = 0 Then
+                    scInner.ExecuteNonQueryCommand(esc1)
+                    If esc1.Count > 0 Then erscMaster.Add(esc1.Text)
+                    ' As in the other steps, only an error from this row's send stops its local
+                    ' mark.
+                    If esc1.Count = 0 Then
                         Dim myCmd1 As New SqlCommand()
                         myCmd1.CommandType = CommandType.Text
                         ' Shift history is matched by ShiftNo as text, not by RecordID, so every
@@ -248,6 +251,7 @@ Partial Public Class SyncPOSDataBackup
         Dim esc As New SmartAccErrMsgList
         Dim scBackup As New SmartSQLClientCommand("EXEC pfSyncBackupSysLogUserLoginSelect ")
         Dim dtSysLogUserLogin As DataTable = scBackup.ExecuteDataTable(esc)
+        If esc.Count > 0 Then erscMaster.Add(esc.Text)
 
         ' Skipped entirely when an earlier step left errors in erscMaster.
         If erscMaster.Count = 0 Then
@@ -308,10 +312,11 @@ Partial Public Class SyncPOSDataBackup
                 Dim esc1 As New SmartAccErrMsgList
                 Try
                     Dim scInner As New SmartCommand(sbExecute.ToString)
-                    scInner.ExecuteNonQueryCommand(erscMaster)
-                    ' As in the other steps, any error already in the shared list stops the local
-                    ' mark for this and every later row.
-                    If erscMaster.Count = 0 Then
+                    scInner.ExecuteNonQueryCommand(esc1)
+                    If esc1.Count > 0 Then erscMaster.Add(esc1.Text)
+                    ' As in the other steps, only an error from this row's send stops its local
+                    ' mark.
+                    If esc1.Count = 0 Then
                         Dim myCmd1 As New SqlCommand()
                         myCmd1.CommandType = CommandType.Text
                         myCmd1.CommandText = "UPDATE SysLogUserLogin SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE RecordID = @RecordID"
@@ -342,6 +347,7 @@ Partial Public Class SyncPOSDataBackup
         Dim esc As New SmartAccErrMsgList
         Dim scBackup As New SmartSQLClientCommand("EXEC pfSyncBackupSysLogCreditCardTerminalSelect ")
         Dim dtSysLogCreditCardTerminal As DataTable = scBackup.ExecuteDataTable(esc)
+        If esc.Count > 0 Then erscMaster.Add(esc.Text)
 
         ' Skipped entirely when an earlier step left errors in erscMaster.
         If erscMaster.Count = 0 Then
@@ -402,10 +408,11 @@ Partial Public Class SyncPOSDataBackup
                 Dim esc1 As New SmartAccErrMsgList
                 Try
                     Dim scInner As New SmartCommand(sbExecute.ToString)
-                    scInner.ExecuteNonQueryCommand(erscMaster)
-                    ' As in the other steps, any error already in the shared list stops the local
-                    ' mark for this and every later row.
-                    If erscMaster.Count = 0 Then
+                    scInner.ExecuteNonQueryCommand(esc1)
+                    If esc1.Count > 0 Then erscMaster.Add(esc1.Text)
+                    ' As in the other steps, only an error from this row's send stops its local
+                    ' mark.
+                    If esc1.Count = 0 Then
                         Dim myCmd1 As New SqlCommand()
                         myCmd1.CommandType = CommandType.Text
                         myCmd1.CommandText = "UPDATE SysLogCreditCardTerminal SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE RecordID = @RecordID"
@@ -436,6 +443,7 @@ Partial Public Class SyncPOSDataBackup
         Dim esc As New SmartAccErrMsgList
         Dim scBackup As New SmartSQLClientCommand("EXEC pfSyncBackupSysLogRMSTNGTerminalSelect ")
         Dim dtSysLogRMSTNGTerminal As DataTable = scBackup.ExecuteDataTable(esc)
+        If esc.Count > 0 Then erscMaster.Add(esc.Text)
 
         ' Skipped entirely when an earlier step left errors in erscMaster.
         If erscMaster.Count = 0 Then
@@ -496,10 +504,11 @@ Partial Public Class SyncPOSDataBackup
                 Dim esc1 As New SmartAccErrMsgList
                 Try
                     Dim scInner As New SmartCommand(sbExecute.ToString)
-                    scInner.ExecuteNonQueryCommand(erscMaster)
-                    ' As in the other steps, any error already in the shared list stops the local
-                    ' mark for this and every later row.
-                    If erscMaster.Count = 0 Then
+                    scInner.ExecuteNonQueryCommand(esc1)
+                    If esc1.Count > 0 Then erscMaster.Add(esc1.Text)
+                    ' As in the other steps, only an error from this row's send stops its local
+                    ' mark.
+                    If esc1.Count = 0 Then
                         Dim myCmd1 As New SqlCommand()
                         myCmd1.CommandType = CommandType.Text
                         myCmd1.CommandText = "UPDATE SysLogRMSTNGTerminal SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE RecordID = @RecordID"
