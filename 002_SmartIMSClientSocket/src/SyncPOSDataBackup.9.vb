@@ -15,6 +15,7 @@ Partial Public Class SyncPOSDataBackup
         Dim sqlCommand As New SmartSQLClientCommand("EXEC pfSyncBackupSysTerminalSettingSelect ")
         Dim dt As DataTable
         dt = sqlCommand.ExecuteDataTable(eRsc)
+        If eRsc.Count > 0 Then erscMaster.Add(eRsc.Text)
 
         ' Proceed if no error
         If erscMaster.Count = 0 Then
@@ -83,12 +84,12 @@ Partial Public Class SyncPOSDataBackup
                     Dim erscSync As New SmartAccErrMsgList
                     Try
                         Dim smc As SmartCommand = New SmartCommand(sbSQL.ToString)
-                        smc.ExecuteNonQueryCommand(erscMaster)
-                        ' The local row is flagged only while erscMaster is empty after the server
+                        smc.ExecuteNonQueryCommand(erscSync)
+                        If erscSync.Count > 0 Then erscMaster.Add(erscSync.Text)
+                        ' The local row is flagged only while erscSync is empty after the server
                         ' call. A row that did not reach the server stays unflagged and is
-                        ' selected again next run. erscMaster is the run-wide list, so once any
-                        ' earlier row has failed, later rows are sent but not flagged.
-                        If erscMaster.Count = 0 Then
+                        ' selected again next run, while later rows are still flagged.
+                        If erscSync.Count = 0 Then
                             ' Update "IsBackupSync" = 'Y' At Backup POS
                             Dim sqlCmmd As New SqlClient.SqlCommand
                             sqlCmmd.CommandType = CommandType.Text
@@ -131,6 +132,7 @@ Partial Public Class SyncPOSDataBackup
         Dim sqlCommand As New SmartSQLClientCommand("EXEC pfSyncBackupSysSettingSelect ")
         Dim dt As DataTable
         dt = sqlCommand.ExecuteDataTable(eRsc)
+        If eRsc.Count > 0 Then erscMaster.Add(eRsc.Text)
 
         ' Proceed if no error
         If erscMaster.Count = 0 Then
@@ -188,8 +190,9 @@ Partial Public Class SyncPOSDataBackup
                     Dim erscSync As New SmartAccErrMsgList
                     Try
                         Dim smc As SmartCommand = New SmartCommand(sbSQL.ToString)
-                        smc.ExecuteNonQueryCommand(erscMaster)
-                        If erscMaster.Count = 0 Then
+                        smc.ExecuteNonQueryCommand(erscSync)
+                        If erscSync.Count > 0 Then erscMaster.Add(erscSync.Text)
+                        If erscSync.Count = 0 Then
                             ' Update "IsBackupSync" = 'Y' At Backup POS
                             Dim sqlCmmd As New SqlClient.SqlCommand
                             sqlCmmd.CommandType = CommandType.Text
