@@ -140,4 +140,20 @@ Public Class SyncTests
     End Sub
 #End Region
 
+#Region "POS data backup"
+    <Fact>
+    Public Sub Backup_POSDatabaseDown_RecordsSelectErrorInsteadOfThrowing()
+        Dim vBackup As MethodInfo = GetType(SyncPOSDataBackup).GetMethod("DoBackup_AcCSMRazerDirectPaymentLink", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim vOldConnection As String = SmartSQLClient.Instance.SmartSQLClientConnectionString
+        Dim vArgs As Object() = {New DevExpress.XtraEditors.ProgressBarControl, New DevExpress.XtraEditors.LabelControl, New SmartAccErrMsgList}
+        SmartSQLClient.Instance.SmartSQLClientConnectionString = String.Format("Data Source=127.0.0.1,{0};Initial Catalog=POS;User ID=sa;Password=pw;Connect Timeout=2", FreePort())
+        Try
+            vBackup.Invoke(New SyncPOSDataBackup(False), vArgs)
+        Finally
+            SmartSQLClient.Instance.SmartSQLClientConnectionString = vOldConnection
+        End Try
+        Assert.Contains("ExecuteDataTable Exception", CType(vArgs(2), SmartAccErrMsgList).Text)
+    End Sub
+#End Region
+
 End Class
