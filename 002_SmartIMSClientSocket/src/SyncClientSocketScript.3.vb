@@ -23,8 +23,9 @@ Public Class SyncClientSocketScript
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             Application.DoEvents()
             ' GO is a batch separator for SQL tools, not a T-SQL statement, so each script is
-            ' split into batches at every line that starts with GO, in any case.
-            Dim goSplitter As Regex = New Regex("^GO", RegexOptions.IgnoreCase Or RegexOptions.Multiline)
+            ' split into batches at every line that holds only GO (with an optional count), in
+            ' any case.
+            Dim goSplitter As Regex = New Regex("^[ \t]*GO(?:[ \t]+[0-9]+)?[ \t]*\r?$", RegexOptions.IgnoreCase Or RegexOptions.Multiline)
             Dim lines As String() = goSplitter.Split(docMRow("SQLScript").ToString)
             Dim rsc As New SmartAccErrMsgList
             For Each line As String In lines
