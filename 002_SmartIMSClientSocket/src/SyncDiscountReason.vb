@@ -50,7 +50,10 @@ Public Class SyncDiscountReason : Inherits SmartSync
                 cmd.Parameters.Add("@EditDate", SqlDbType.DateTime).Value = row("EditDate")
                 cmd.Parameters.Add("@Stamp", SqlDbType.Int).Value = row("Stamp")
 
-                eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync(cmd).Result
+                Dim erUpsert As SmartAccLibrary.SmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(cmd).Result
+                If erUpsert.Count > 0 Then
+                    eRscMaster.Add(erUpsert.Text)
+                End If
 
             End Using
         Next
@@ -146,7 +149,10 @@ Public Class SyncDiscountReason : Inherits SmartSync
                 cmd.Parameters.Add("@Stamp", SqlDbType.Int).Value = row("Stamp")
                 cmd.Parameters.Add("@IsAllowCustomRemark", SqlDbType.NVarChar).Value = row("IsAllowCustomRemark")
 
-                eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync(cmd).Result
+                Dim erUpsert As SmartAccLibrary.SmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(cmd).Result
+                If erUpsert.Count > 0 Then
+                    eRscMaster.Add(erUpsert.Text)
+                End If
 
             End Using
         Next
