@@ -75,9 +75,10 @@ Public Class SyncShoppe2GoStore
                         cmd.Parameters.Add("@AcStockIDShipping", SqlDbType.NVarChar).Value = dr("AcStockIDShipping")
                         cmd.Parameters.Add("@AcStockUOMIDShipping", SqlDbType.NVarChar).Value = dr("AcStockUOMIDShipping")
                         cmd.Parameters.Add("@IsEnableShoppe2GoDeliveryApp", SqlDbType.NVarChar).Value = dr("IsEnableShoppe2GoDeliveryApp")
-                        ' The call is awaited by blocking on Result, and erscMaster is replaced by
-                        ' that call's outcome.
-                        erscMaster = SmartSQLClient.Instance().ExecuteNonQueryAsync(cmd).Result
+                        ' The call is awaited by blocking on Result, and its errors are added to
+                        ' erscMaster.
+                        Dim erscMasterRow As SmartAccErrMsgList = SmartSQLClient.Instance().ExecuteNonQueryAsync(cmd).Result
+                        If erscMasterRow.Count > 0 Then erscMaster.Add(erscMasterRow.Text)
                     End Using
 
                 Next
@@ -130,7 +131,8 @@ Public Class SyncShoppe2GoStore
                     cmd.CommandText = "UPDATE SysSetting SET Shoppe2GoVendor = @Shoppe2GoVendor"
                     Using cmd
                         cmd.Parameters.Add("@Shoppe2GoVendor", SqlDbType.NVarChar).Value = dr("Shoppe2GoVendor").ToString
-                        erscMaster = SmartSQLClient.Instance().ExecuteNonQueryAsync(cmd).Result
+                        Dim erscMasterRow As SmartAccErrMsgList = SmartSQLClient.Instance().ExecuteNonQueryAsync(cmd).Result
+                        If erscMasterRow.Count > 0 Then erscMaster.Add(erscMasterRow.Text)
                     End Using
                 Next
             Else
@@ -164,7 +166,8 @@ Public Class SyncShoppe2GoStore
                     Using cmd
                         cmd.Parameters.Add("@O2OEcomAPIURL", SqlDbType.NVarChar).Value = dr("O2OEcomAPIURL").ToString
                         cmd.Parameters.Add("@O2OEcomAPIKey", SqlDbType.NVarChar).Value = dr("O2OEcomAPIKey").ToString
-                        erscMaster = SmartSQLClient.Instance().ExecuteNonQueryAsync(cmd).Result
+                        Dim erscMasterRow As SmartAccErrMsgList = SmartSQLClient.Instance().ExecuteNonQueryAsync(cmd).Result
+                        If erscMasterRow.Count > 0 Then erscMaster.Add(erscMasterRow.Text)
                     End Using
                 Next
             Else
