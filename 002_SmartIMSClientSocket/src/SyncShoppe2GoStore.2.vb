@@ -63,7 +63,8 @@ Public Class SyncShoppe2GoStore : Inherits SmartSync
                         InsCmd.Parameters.Add("@IsEnableShoppe2GoDeliveryApp", SqlDbType.NVarChar).Value = drServerData("IsEnableShoppe2GoDeliveryApp")
                         ' Result blocks until the write completes, so rows are applied one after
                         ' another in server order.
-                        eRscMaster = SmartSQLClient.Instance().ExecuteNonQueryAsync(InsCmd).Result
+                        Dim eRscMasterRow As SmartAccErrMsgList = SmartSQLClient.Instance().ExecuteNonQueryAsync(InsCmd).Result
+                        If eRscMasterRow.Count > 0 Then eRscMaster.Add(eRscMasterRow.Text)
                     End Using
                 Next
             Else
@@ -114,7 +115,8 @@ Public Class SyncShoppe2GoStore : Inherits SmartSync
                         ' the server returns several rows, the last one wins.
                         InsCmd.CommandText = "UPDATE SysSetting SET Shoppe2GoVendor = @Shoppe2GoVendor"
                         InsCmd.Parameters.Add("@Shoppe2GoVendor", SqlDbType.NVarChar).Value = drServerData("Shoppe2GoVendor").ToString
-                        eRscMaster = SmartSQLClient.Instance().ExecuteNonQueryAsync(InsCmd).Result
+                        Dim eRscMasterRow As SmartAccErrMsgList = SmartSQLClient.Instance().ExecuteNonQueryAsync(InsCmd).Result
+                        If eRscMasterRow.Count > 0 Then eRscMaster.Add(eRscMasterRow.Text)
                     End Using
                 Next
             Else
@@ -151,7 +153,8 @@ Public Class SyncShoppe2GoStore : Inherits SmartSync
                         InsCmd.CommandText = "UPDATE SysSetting SET O2OEcomAPIURL = @O2OEcomAPIURL, O2OEcomAPIKey = @O2OEcomAPIKey"
                         InsCmd.Parameters.Add("@O2OEcomAPIURL", SqlDbType.NVarChar).Value = drServerData("O2OEcomAPIURL").ToString
                         InsCmd.Parameters.Add("@O2OEcomAPIKey", SqlDbType.NVarChar).Value = drServerData("O2OEcomAPIKey").ToString
-                        eRscMaster = SmartSQLClient.Instance().ExecuteNonQueryAsync(InsCmd).Result
+                        Dim eRscMasterRow As SmartAccErrMsgList = SmartSQLClient.Instance().ExecuteNonQueryAsync(InsCmd).Result
+                        If eRscMasterRow.Count > 0 Then eRscMaster.Add(eRscMasterRow.Text)
                     End Using
                 Next
             Else
@@ -220,7 +223,8 @@ Public Class SyncShoppe2GoStore : Inherits SmartSync
                                 .Parameters.Add("@EditBy", SqlDbType.NVarChar).Value = drServerData("EditBy").ToString
                                 .Parameters.Add("@EditDate", SqlDbType.DateTime).Value = Convert.ToDateTime(drServerData("EditDate"))
                                 .Parameters.Add("@Stamp", SqlDbType.Int).Value = Convert.ToInt32(drServerData("Stamp"))
-                                eRscMaster = SmartSQLClient.Instance().ExecuteNonQueryAsync(InsCmd).Result
+                                Dim eRscMasterRow As SmartAccErrMsgList = SmartSQLClient.Instance().ExecuteNonQueryAsync(InsCmd).Result
+                                If eRscMasterRow.Count > 0 Then eRscMaster.Add(eRscMasterRow.Text)
                             End With
                         End Using
 
