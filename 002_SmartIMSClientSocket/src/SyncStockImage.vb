@@ -500,9 +500,9 @@ Public Class SyncStockImage
                                 _cmd.Parameters.Add("@EditDate", SqlDbType.DateTime).Value = iRow("EditDate")
                                 _cmd.Parameters.Add("@Stamp", SqlDbType.Int).Value = iRow("Stamp")
 
-                                ' Each call's result replaces eRscMaster, so after the loop it
-                                ' holds the outcome of the last insert.
-                                eRscMaster = SmartSQLClient.Instance().ExecuteNonQueryAsync(_cmd).Result
+                                ' Each call's errors are added to eRscMaster.
+                                Dim eRscMasterRow As SmartAccErrMsgList = SmartSQLClient.Instance().ExecuteNonQueryAsync(_cmd).Result
+                                If eRscMasterRow.Count > 0 Then eRscMaster.Add(eRscMasterRow.Text)
                             End Using
                         Next
 
@@ -597,7 +597,8 @@ Public Class SyncStockImage
                     _cmd.Parameters.Add("@EditBy", SqlDbType.NVarChar).Value = iRow("EditBy")
                     _cmd.Parameters.Add("@EditDate", SqlDbType.DateTime).Value = iRow("EditDate")
                     _cmd.Parameters.Add("@Stamp", SqlDbType.Int).Value = iRow("Stamp")
-                    eRscMaster = SmartSQLClient.Instance().ExecuteNonQueryAsync(_cmd).Result
+                    Dim eRscMasterRow As SmartAccErrMsgList = SmartSQLClient.Instance().ExecuteNonQueryAsync(_cmd).Result
+                    If eRscMasterRow.Count > 0 Then eRscMaster.Add(eRscMasterRow.Text)
                 End Using
             Next
         Catch ex As Exception
