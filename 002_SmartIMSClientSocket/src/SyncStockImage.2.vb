@@ -516,11 +516,12 @@ Public Class SyncStockImage : Inherits SmartSync
                                     .Parameters.Add("@EditBy", SqlDbType.NVarChar).Value = row.Item("EditBy")
                                     .Parameters.Add("@EditDate", SqlDbType.DateTime).Value = row.Item("EditDate")
                                     .Parameters.Add("@Stamp", SqlDbType.Int).Value = row.Item("Stamp")
-                                    ' The returned list replaces eRscMaster instead of being
-                                    ' merged into it. The error check for the final copy sees what
-                                    ' this call returned. .Result blocks until each insert
-                                    ' finishes, so rows are written one at a time in order.
-                                    eRscMaster = SmartSQLClient.Instance().ExecuteNonQueryAsync(sqlComm).Result
+                                    ' The returned errors are added to eRscMaster, which the
+                                    ' error check for the final copy reads. .Result blocks until
+                                    ' each insert finishes, so rows are written one at a time in
+                                    ' order.
+                                    Dim eRscMasterRow As SmartAccErrMsgList = SmartSQLClient.Instance().ExecuteNonQueryAsync(sqlComm).Result
+                                    If eRscMasterRow.Count > 0 Then eRscMaster.Add(eRscMasterRow.Text)
                                 End With
                             End Using
                         Next
@@ -615,8 +616,9 @@ Public Class SyncStockImage : Inherits SmartSync
                         .Parameters.Add("@EditBy", SqlDbType.NVarChar).Value = row.Item("EditBy")
                         .Parameters.Add("@EditDate", SqlDbType.DateTime).Value = row.Item("EditDate")
                         .Parameters.Add("@Stamp", SqlDbType.Int).Value = row.Item("Stamp")
-                        ' As in FreshDownload, the returned list replaces eRscMaster for each row.
-                        eRscMaster = SmartSQLClient.Instance().ExecuteNonQueryAsync(sqlComm).Result
+                        ' As in FreshDownload, the returned errors are added to eRscMaster.
+                        Dim eRscMasterRow As SmartAccErrMsgList = SmartSQLClient.Instance().ExecuteNonQueryAsync(sqlComm).Result
+                        If eRscMasterRow.Count > 0 Then eRscMaster.Add(eRscMasterRow.Text)
                     End With
                 End Using
             Next
