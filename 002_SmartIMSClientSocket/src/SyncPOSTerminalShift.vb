@@ -43,8 +43,9 @@ Public Class SyncPOSTerminalShift : Inherits SmartSync
                     Dim eCode As New SmartAccErrMsgList
                     Try
                         Dim mcommExecOrder As SmartCommand = New SmartCommand(mCommand.ToString)
+                        Dim vErrCountBefore As Integer = eRscMaster.Count
                         mcommExecOrder.ExecuteNonQueryCommand(eRscMaster)
-                        If eRscMaster.Count = 0 Then
+                        If eRscMaster.Count = vErrCountBefore Then
                             Dim sSQLCmd As New SqlClient.SqlCommand()
                             sSQLCmd.CommandType = CommandType.Text
                             sSQLCmd.CommandText = "UPDATE SysTerminalCounterShiftHist SET IsSync = 'Y' WHERE ShiftNo = @ShiftNo"
