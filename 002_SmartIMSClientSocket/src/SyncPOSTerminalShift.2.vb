@@ -77,10 +77,11 @@ Public Class SyncPOSTerminalShift
                     Dim eRscAdd As New SmartAccErrMsgList
                     Try
                         Dim sqlCommAdd As New SmartCommand(strBuilder.ToString)
+                        Dim vErrCountBefore As Integer = eRscMaster.Count
                         sqlCommAdd.ExecuteNonQueryCommand(eRscMaster)
-                        ' eRscMaster collects errors across rows, so after the first failure
-                        ' later rows are still sent but are no longer flagged 'Y'.
-                        If eRscMaster.Count = 0 Then
+                        ' A row is flagged 'Y' only when its own upload added no errors to
+                        ' eRscMaster.
+                        If eRscMaster.Count = vErrCountBefore Then
                             'Update Sync = Y
                             Using sqlComm1 As New SqlCommand()
                                 sqlComm1.CommandType = CommandType.Text
