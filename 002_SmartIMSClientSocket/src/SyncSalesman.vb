@@ -80,10 +80,11 @@ Public Class SyncSalesman
             Dim eMsg As New SmartAccErrMsgList
             Try
                 Dim cmdTemp = New SmartCommand(strSQL.ToString)
+                Dim vErrCountBefore As Integer = eRscMaster.Count
                 cmdTemp.ExecuteNonQueryCommand(eRscMaster)
-                ' eRscMaster holds errors from the whole run, so once any earlier step has logged
-                ' an error, no later salesman is marked IsNew = 'N'.
-                If eRscMaster.Count = 0 Then
+                ' A salesman is marked IsNew = 'N' only when its own upload added no errors to
+                ' eRscMaster.
+                If eRscMaster.Count = vErrCountBefore Then
                     Dim cmdUpdate = New SmartSQLClientCommand("Update AcSm Set IsNew = 'N' Where Code = @Code#s")
                     cmdUpdate.SetParameter("Code", dr("Code").ToString)
                     cmdUpdate.ExecuteNonQueryCommandAsync(eMsg)
