@@ -83,11 +83,12 @@ Public Class SyncSalesman : Inherits SmartSync
             Dim errCommand As New SmartAccErrMsgList
             Try
                 Dim cmdExecute As New SmartCommand(IMSScript.ToString)
+                Dim vErrCountBefore As Integer = eRscMaster.Count
                 cmdExecute.ExecuteNonQueryCommand(eRscMaster)
 
-                ' eRscMaster keeps every error from the whole run, so after the first failure no
-                ' later row has its IsNew flag cleared on the server.
-                If eRscMaster.Count = 0 Then
+                ' A row has its IsNew flag cleared only when its own upload added no errors to
+                ' eRscMaster.
+                If eRscMaster.Count = vErrCountBefore Then
                     Dim cmdUpdate As New SmartSQLClientCommand("Update AcSm Set IsNew = 'N' Where Code = @Code#s")
                     cmdUpdate.SetParameter("Code", dr("Code").ToString)
                     cmdUpdate.ExecuteNonQueryCommandAsync(errCommand)
@@ -239,9 +240,10 @@ Public Class SyncSalesman : Inherits SmartSync
             Dim errCommand As New SmartAccErrMsgList
             Try
                 Dim cmdExecute As New SmartCommand(IMSScript.ToString)
+                Dim vErrCountBefore As Integer = eRscMaster.Count
                 cmdExecute.ExecuteNonQueryCommand(eRscMaster)
 
-                If eRscMaster.Count = 0 Then
+                If eRscMaster.Count = vErrCountBefore Then
                     Dim cmdUpdate As New SmartSQLClientCommand("Update AcSalesmanCustomerStockAsAll Set IsNew = 'N' Where AcSalesmanCustomerStockAsID = @AcSalesmanCustomerStockAsID#s")
                     cmdUpdate.SetParameter("AcSalesmanCustomerStockAsID", dr("AcSalesmanCustomerStockAsID").ToString)
                     cmdUpdate.ExecuteNonQueryCommandAsync(errCommand)
