@@ -57,6 +57,7 @@ Public Class SyncSysTerminalHist
                 ' The script text built from cm is what runs. cm itself is never executed.
                 InsertQuery.AppendLine(cm.GenerateScript(cm.SQL, False))
                 Dim erMsg As New SmartAccErrMsgList
+                Dim vErrCountBefore As Integer = eRscMaster.Count
                 Dim Err As Exception
                 Try
                     Dim scCmd As New SmartCommand(InsertQuery.ToString)
@@ -66,9 +67,8 @@ Public Class SyncSysTerminalHist
                     erMsg.Add(Err.ToString)
                     eRscMaster.Add(erMsg.Text)
                 End Try
-                ' eRscMaster is shared by all rows. After one row fails, this is false for every
-                ' later row, so none of them is marked sent.
-                If eRscMaster.Count = 0 Then
+                ' A row is marked sent only when its own upload added no errors to eRscMaster.
+                If eRscMaster.Count = vErrCountBefore Then
                     ' The local row is matched on terminal, open time and opener, all passed as
                     ' strings taken from the DataRow.
                     Dim mCmd As New SmartSQLClientCommand("Update SysTerminalCounterHist Set IsSync='Y' Where Terminal = @Terminal#s AND CounterOpenTime = @CounterOpenTime#t AND [CounterOpenBy] = @CounterOpenBy#s")
