@@ -62,11 +62,12 @@ Public Class SyncPOSLogCreditCard
                     Dim cmdScript As New SmartCommand(sbStringBuilder.ToString())
                     ' Each row runs as its own one-statement script, so a rejected insert leaves
                     ' the other rows unaffected.
+                    Dim vErrCountBefore As Integer = eRscMaster.Count
                     cmdScript.ExecuteNonQueryCommand(eRscMaster)
 
-                    ' A row is marked only when eRscMaster holds no error from anywhere in this
-                    ' call. If marking fails, the row stays 'N' and is sent again on the next run.
-                    If eRscMaster.Count = 0 Then
+                    ' A row is marked only when its own upload added no error to eRscMaster. If
+                    ' marking fails, the row stays 'N' and is sent again on the next run.
+                    If eRscMaster.Count = vErrCountBefore Then
                         Dim cmdCommand As New SqlClient.SqlCommand()
                         cmdCommand.CommandType = CommandType.Text
                         cmdCommand.CommandText = "UPDATE SysLogCreditCardTerminal SET IsSync = 'Y' WHERE RecordID = @RecordID"
