@@ -51,12 +51,12 @@ Public Class SyncPOSLogCreditCard
                         Dim qCmd As New SmartCommand(TSQL.ToString())
                         ' Each row is sent on its own, so a failure part-way leaves earlier rows
                         ' uploaded and marked.
+                        Dim vErrCountBefore As Integer = eRscMaster.Count
                         qCmd.ExecuteNonQueryCommand(eRscMaster)
                         ' Marking only after a successful upload means a failed mark leaves the
-                        ' row at 'N', and it is sent again on the next run. Once any error is in
-                        ' the list, later rows are still uploaded but not marked, so they are also
-                        ' sent again.
-                        If eRscMaster.Count = 0 Then
+                        ' row at 'N', and it is sent again on the next run. A row is marked only
+                        ' when its own upload added no error to the list.
+                        If eRscMaster.Count = vErrCountBefore Then
                             Using CmdUdate As New SqlCommand With {.CommandType = CommandType.Text, .CommandText = "UPDATE SysLogCreditCardTerminal SET IsSync = 'Y' WHERE RecordID = @RecordID"}
                                 With CmdUdate
                                     ' BigInt matches the Int64 used for the upload parameter.
