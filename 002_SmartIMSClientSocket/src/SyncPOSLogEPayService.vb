@@ -70,12 +70,12 @@ Public Class SyncPOSLogEPayService
                 Dim eReturn As New SmartAccErrMsgList
                 Try
                     Dim cmdScript As New SmartCommand(sbStringBuilder.ToString())
+                    Dim vErrCountBefore As Integer = eRscMaster.Count
                     cmdScript.ExecuteNonQueryCommand(eRscMaster)
 
-                    ' A row is marked only when eRscMaster holds no error from any earlier step in
-                    ' this call, including the initial select. A row left 'N' is sent again on the
-                    ' next run.
-                    If eRscMaster.Count = 0 Then
+                    ' A row is marked only when its own upload added no error to eRscMaster. A
+                    ' row left 'N' is sent again on the next run.
+                    If eRscMaster.Count = vErrCountBefore Then
                         Dim cmdCommand As New SqlClient.SqlCommand()
                         cmdCommand.CommandType = CommandType.Text
                         cmdCommand.CommandText = "UPDATE SysLogEPayTerminal SET IsSync = 'Y' WHERE RecordID = @RecordID"
@@ -185,9 +185,10 @@ Public Class SyncPOSLogEPayService
                 Dim eReturn As New SmartAccErrMsgList
                 Try
                     Dim cmdScript As New SmartCommand(sbStringBuilder.ToString())
+                    Dim vErrCountBefore As Integer = eRscMaster.Count
                     cmdScript.ExecuteNonQueryCommand(eRscMaster)
 
-                    If eRscMaster.Count = 0 Then
+                    If eRscMaster.Count = vErrCountBefore Then
                         Dim cmdCommand As New SqlClient.SqlCommand()
                         cmdCommand.CommandType = CommandType.Text
                         ' Rows here are keyed by DocumentNo, so this marks every local row with
