@@ -49,11 +49,11 @@ Public Class SyncPOSLogRazerRMS
                 Dim eScErrmsg As New SmartAccErrMsgList
                 Try
                     Dim cmd As New SmartCommand(sb1.ToString())
+                    Dim vErrCountBefore As Integer = eRscMaster.Count
                     cmd.ExecuteNonQueryCommand(eRscMaster)
-                    ' eRscMaster is cumulative. After the first failure, later rows are still
-                    ' sent, but none is marked 'Y'. They go out again next run, so the insert
-                    ' procedure receives repeats.
-                    If eRscMaster.Count = 0 Then
+                    ' A row is marked 'Y' only when its own upload added no error to the
+                    ' cumulative eRscMaster.
+                    If eRscMaster.Count = vErrCountBefore Then
                         Using sc As New System.Data.SqlClient.SqlCommand
                             sc.CommandType = CommandType.Text
                             ' If this update fails, the row stays 'N' even though it was already
@@ -157,8 +157,9 @@ Public Class SyncPOSLogRazerRMS
                 Dim eScErrmsg As New SmartAccErrMsgList
                 Try
                     Dim cmd As New SmartCommand(sb1.ToString())
+                    Dim vErrCountBefore As Integer = eRscMaster.Count
                     cmd.ExecuteNonQueryCommand(eRscMaster)
-                    If eRscMaster.Count = 0 Then
+                    If eRscMaster.Count = vErrCountBefore Then
                         Using sc As New System.Data.SqlClient.SqlCommand
                             sc.CommandType = CommandType.Text
                             ' Marks every local row with this DocumentNo, not only the row just
@@ -215,8 +216,9 @@ Public Class SyncPOSLogRazerRMS
                 Dim eScErrmsg As New SmartAccErrMsgList
                 Try
                     Dim cmd As New SmartCommand(sb1.ToString())
+                    Dim vErrCountBefore As Integer = eRscMaster.Count
                     cmd.ExecuteNonQueryCommand(eRscMaster)
-                    If eRscMaster.Count = 0 Then
+                    If eRscMaster.Count = vErrCountBefore Then
                         Using sc As New System.Data.SqlClient.SqlCommand
                             sc.CommandType = CommandType.Text
                             sc.CommandText = "UPDATE AcRazerRMSExceptionalTrxRecords SET IsSync = 'Y' WHERE RecordID = @RecordID"
