@@ -67,12 +67,12 @@ Public Class SyncPOSLogRazerRMS
                         ' The insert runs before the local row is marked. If the upload fails,
                         ' IsSync stays 'N' and the row is retried next time. If only the mark
                         ' fails, the row is sent again on the next run.
+                        Dim vErrCountBefore As Integer = eRscMaster.Count
                         SC.ExecuteNonQueryCommand(eRscMaster)
 
-                        ' A row is marked 'Y' only while eRscMaster holds no error. Once any error
-                        ' is added, later rows are still sent but stay 'N', and they are picked up
-                        ' again on the next run.
-                        If eRscMaster.Count = 0 Then
+                        ' A row is marked 'Y' only when its own upload added no error to
+                        ' eRscMaster. A row left 'N' is picked up again on the next run.
+                        If eRscMaster.Count = vErrCountBefore Then
 
                             Dim myCmd As New SqlCommand
                             myCmd.CommandType = CommandType.Text
@@ -197,9 +197,10 @@ Public Class SyncPOSLogRazerRMS
 
                 Try
                     Dim SC As New SmartCommand(sb.ToString)
+                    Dim vErrCountBefore As Integer = eRscMaster.Count
                     SC.ExecuteNonQueryCommand(eRscMaster)
 
-                    If eRscMaster.Count = 0 Then
+                    If eRscMaster.Count = vErrCountBefore Then
 
                         Dim myCmd As New SqlCommand
                         myCmd.CommandType = CommandType.Text
@@ -263,9 +264,10 @@ Public Class SyncPOSLogRazerRMS
 
                 Try
                     Dim SC As New SmartCommand(sb.ToString)
+                    Dim vErrCountBefore As Integer = eRscMaster.Count
                     SC.ExecuteNonQueryCommand(eRscMaster)
 
-                    If eRscMaster.Count = 0 Then
+                    If eRscMaster.Count = vErrCountBefore Then
 
                         Dim myCmd As New SqlCommand
                         myCmd.CommandType = CommandType.Text
