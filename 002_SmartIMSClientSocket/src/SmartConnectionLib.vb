@@ -570,21 +570,18 @@ Public Class SmartLib
     Public Shared Function Decompress(ByVal data As Byte()) As String
         Using mstream As New MemoryStream(data)
             Using gzstream As New GZipStream(mstream, CompressionMode.Decompress)
-                ' A Visual Basic upper bound of 4096000 gives 4,096,001 bytes. Output beyond that
-                ' is dropped, so 5,000,000 decompressed bytes would return only the first
-                ' 4,096,001.
                 Dim buffer As Byte() = New Byte(4096000) {}
-                Dim iTotalRead As Integer = 0
-                Dim iRead As Integer
-                Do
-                    ' A single Read may return fewer bytes than asked, so the loop keeps reading
-                    ' until the stream ends or the buffer is full.
-                    iRead = gzstream.Read(buffer, iTotalRead, buffer.Length - iTotalRead)
-                    iTotalRead += iRead
-                Loop While iRead > 0 AndAlso iTotalRead < buffer.Length
-                ' The bytes are taken as UTF-8. If the buffer filled, a multi-byte character may
-                ' be cut at the end.
-                Return Encoding.UTF8.GetString(buffer, 0, iTotalRead)
+                Using output As New MemoryStream()
+                    Dim iRead As Integer
+                    Do
+                        ' A single Read may return fewer bytes than asked, so the loop keeps
+                        ' reading until the stream ends.
+                        iRead = gzstream.Read(buffer, 0, buffer.Length)
+                        output.Write(buffer, 0, iRead)
+                    Loop While iRead > 0
+                    ' The bytes are taken as UTF-8.
+                    Return Encoding.UTF8.GetString(output.ToArray())
+                End Using
             End Using
         End Using
     End Function
