@@ -176,6 +176,13 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub DBInfo_TrailingSemicolon_PartsStillRead()
+        Dim vInfo As New SmartDBInfo("MSSQL.NET?Server=localhost;Database=TouchPOS;UserID=sa;Password=pw;")
+
+        Assert.Equal("Server=localhost;Database=TouchPOS;User Id=sa;Password=pw", vInfo.DotnetFrameworkConnectionString)
+    End Sub
+
+    <Fact>
     Public Sub Command_StringParameter_QuotedEscapedAndUnicodeOnlyForDatabase()
         Dim vCommand As New SmartCommand("Select AcLocationID From AcClientSocket WHERE AcClientSocketID = @AcClientSocketID#s")
         vCommand.SetParameter("AcClientSocketID", "O'Neil")
