@@ -204,6 +204,15 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub Command_NumberTextWithThousandsSeparator_OneBareNumber()
+        Dim vCommand As New SmartCommand("EXEC p @Qty#n, @Note#s")
+        vCommand.SetParameter("Qty", "1,234.50")
+        vCommand.SetParameter("Note", "x")
+
+        Assert.Equal("EXEC p 1234.50, 'x'", vCommand.GenerateScript())
+    End Sub
+
+    <Fact>
     Public Sub SyncCommandFolder_PerTask_SynFilesTakenOthersOnlyMoved()
         Dim vManager As New SmartSyncFileManager("TstartTask")
         Dim vFolder As String = Path.Combine(FAppDir, "SyncCommand", "TstartTask")
