@@ -213,6 +213,21 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub Command_RowDecimalOnCommaDecimalMachine_PointInSql()
+        Dim vCulture As Globalization.CultureInfo = Thread.CurrentThread.CurrentCulture
+        Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim vCommand As New SmartCommand("EXEC p @Qty#n, @Note#s")
+            vCommand.SetParameter("Qty", CObj(12.5D))
+            vCommand.SetParameter("Note", "x")
+
+            Assert.Equal("EXEC p 12.5, 'x'", vCommand.GenerateScript())
+        Finally
+            Thread.CurrentThread.CurrentCulture = vCulture
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SyncCommandFolder_PerTask_SynFilesTakenOthersOnlyMoved()
         Dim vManager As New SmartSyncFileManager("TstartTask")
         Dim vFolder As String = Path.Combine(FAppDir, "SyncCommand", "TstartTask")
