@@ -305,9 +305,10 @@ Public Class SyncPOSLogCreditCard
 
                 Try
                     Dim soTbl As SmartCommand = New SmartCommand(sSQLInsert.ToString)
+                    Dim vErrCountBefore As Integer = eRscMaster.Count
                     soTbl.ExecuteNonQueryCommand(eRscMaster)
 
-                    If eRscMaster.Count = 0 Then
+                    If eRscMaster.Count = vErrCountBefore Then
                         Dim cmd As New SqlCommand
                         cmd.CommandType = CommandType.Text
                         cmd.CommandText = "UPDATE SysLogCreditCardTerminal SET IsSync = 'Y' WHERE RecordID = @RecordID"
