@@ -968,11 +968,12 @@ Public Class SyncPOSConfiguration
                 ' Only the generated UPDATE text is executed here. Its errors go to eRscMaster,
                 ' which is checked next to decide whether the row is marked synced.
                 Dim cmdUpdateRow As New SmartCommand(sb.ToString)
+                Dim vErrCountBefore As Integer = eRscMaster.Count
                 cmdUpdateRow.ExecuteNonQueryCommand(eRscMaster)
 
-                ' eRscMaster collects errors from the select and from every earlier row. Once any
-                ' error has been recorded, no later row in this run is marked as synced.
-                If (eRscMaster.Count = 0) Then
+                ' The row is marked as synced only when its own update added no error to
+                ' eRscMaster.
+                If (eRscMaster.Count = vErrCountBefore) Then
                     'Update Sync data
                     Dim cmdUpdateSync As New SmartCommand("Exec pfSyncAcClientSocketPOSServerUpdateSync @AcClientSocketID#s")
                     cmdUpdateSync.SetParameter("AcClientSocketID", AcClientSocketID)
