@@ -1112,10 +1112,11 @@ Partial Public Class SyncPOSConfiguration
             Dim eResult As New SmartAccErrMsgList
             Try
                 Dim sm As New SmartCommand(eScript.ToString)
+                Dim vErrCountBefore As Integer = eRscMaster.Count
                 sm.ExecuteNonQueryCommand(eRscMaster)
-                ' eRscMaster holds errors from every earlier row and step. Once any error is
-                ' present, no later row is marked as synced, even if its own update succeeded.
-                If eRscMaster.Count = 0 Then
+                ' The row is marked as synced only when its own update added no error to
+                ' eRscMaster.
+                If eRscMaster.Count = vErrCountBefore Then
                     Dim Command3 As New SmartCommand("Exec pfSyncAcClientSocketPOSServerUpdateSync @AcClientSocketID#s")
                     Command3.SetParameter("AcClientSocketID", AcSocketID)
                     ' Result blocks this thread until the asynchronous call finishes. An exception
