@@ -74,10 +74,11 @@ Public Class SyncPOSLogUserActivity : Inherits SmartSync
                 Dim resultInner = New SmartAccErrMsgList
                 Try
                     Dim scUpdInner As New SmartCommand(sqlBuilder.ToString)
+                    Dim vErrCountBefore As Integer = eRscMaster.Count
                     scUpdInner.ExecuteNonQueryCommand(eRscMaster)
 
                     ' update processing date
-                    If (eRscMaster.Count = 0) Then
+                    If (eRscMaster.Count = vErrCountBefore) Then
                         Using sqlCmdLocal As New Data.SqlClient.SqlCommand With {
                                 .CommandType = Data.CommandType.Text,
                                 .CommandText = "UPDATE SysLogUserActivity SET IsSync = 'Y' WHERE RecordID = @RecordID"}
