@@ -233,6 +233,7 @@ Public Class SmartSyncControlBasePOSUpdate
                                     ' If writing the process log itself throws, ProcessLog is
                                     ' replaced by a list holding that exception. The status button
                                     ' can then show it when the status is Failed.
+                                    pErrMsg.Add(ex.ToString)
                                     If pErrMsg.Count > 0 Then
                                         SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {pErrMsg.Text}",
                                                                             $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})",
@@ -244,7 +245,6 @@ Public Class SmartSyncControlBasePOSUpdate
                                                                           SyncProcessBatchID,
                                                                           True)
                                     End If
-                                    pErrMsg.Add(ex.ToString)
                                     ProcessLog = pErrMsg
                                 End Try
                                 ProcessTriggerMethod = ProcessTriggerMethodEnum.Auto
