@@ -178,6 +178,7 @@ Public Class SmartSyncControlBasePOSUpdate
                                 ' ProcessNextRunTime is still set in the Finally blocks below, so
                                 ' a thrown step does not stop future runs.
                                 InvokeIfRequired_Label(lblNextProcessTime, "Process failed.")
+                                ProcessLog.Add(ex.ToString)
                                 ProcessLogDetail = $"Failed. {vbCrLf}{ex}"
 
                                 ProcessStatus = ProcessStatusEnum.Failed
