@@ -5,6 +5,7 @@ Public Class SmartSyncControlBasePOSUpdate
     ''' back to its defaults.
     ''' </summary>
     Public Shared dtSetting As DataTable
+    Private FLoadingSetting As Boolean = False
 
     Private tmrMaster As System.Timers.Timer
 
@@ -319,6 +320,7 @@ Public Class SmartSyncControlBasePOSUpdate
     Sub LoadSetting()
         Dim ErrMsg As New SmartAccErrMsgList
         Try
+            FLoadingSetting = True
             ProcessAutoRunEnabled = False
 
             If AcClientSocketSyncID = "Member" Or AcClientSocketSyncID = "Stock" Then
@@ -370,6 +372,7 @@ Public Class SmartSyncControlBasePOSUpdate
             ErrMsg.Add(ex.ToString)
             ProcessLog = ErrMsg
         Finally
+            FLoadingSetting = False
             ' First runs are staggered whatever happened above: CashSales after 1 minute, Member
             ' and Stock after 3, everything else after 5.
             If AcClientSocketSyncID = "CashSales" Then
@@ -477,7 +480,7 @@ Public Class SmartSyncControlBasePOSUpdate
     ''' force.
     ''' </summary>
     Private Sub txtSyncAutoRunInMinute_ValueChanged(sender As Object, e As EventArgs) Handles txtSyncAutoRunInMinute.ValueChanged
-        If txtSyncAutoRunInMinute.EditValue > 0 Then
+        If Not FLoadingSetting AndAlso txtSyncAutoRunInMinute.EditValue > 0 Then
             UpdateSynchronizeSettings()
         End If
     End Sub
