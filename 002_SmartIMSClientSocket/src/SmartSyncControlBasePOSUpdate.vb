@@ -434,7 +434,7 @@ Public Class SmartSyncControlBasePOSUpdate
             With lsUpdateSetting
                 .SetParameter("AcClientSocketID", SmartClientEmbeddedDB.Instance.AcClientSocketID)
                 .SetParameter("AcClientSocketSyncID", AcClientSocketSyncID)
-                .SetParameter("SyncAutoRunInMinute", txtSyncAutoRunInMinute.EditValue)
+                .SetParameter("SyncAutoRunInMinute", If(txtSyncAutoRunInMinute.EditValue > 0, txtSyncAutoRunInMinute.EditValue, ProcessAutoRunInMinute))
                 If Not chkSyncAutoRunEnabled.Checked Then
                     .SetParameter("SyncAutoRunEnabled", "Y")
                 Else
@@ -457,7 +457,7 @@ Public Class SmartSyncControlBasePOSUpdate
         End Try
 
         ProcessAutoRunEnabled = Not chkSyncAutoRunEnabled.Checked
-        ProcessAutoRunInMinute = CInt(txtSyncAutoRunInMinute.EditValue)
+        If txtSyncAutoRunInMinute.EditValue > 0 Then ProcessAutoRunInMinute = CInt(txtSyncAutoRunInMinute.EditValue)
     End Sub
 
 
