@@ -317,6 +317,17 @@ Public Class ScreenTests
             Assert.Equal({"CashSales", "Voucher"}, vPanels.Where(Function(p) p.ProcessAutoRunEnabled).Select(Function(p) p.AcClientSocketSyncID).OrderBy(Function(s) s))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub SyncPanel_LoadedWithoutSettingsTable_WritesNoSettingsToHeadOffice()
+        SetSyncSettings(Nothing)
+        Using vPanel As New cli90070SyncStock()
+            vPanel.LoadSetting()
+
+            Assert.Equal(5, CInt(Member(vPanel, "txtSyncAutoRunInMinute").EditValue))
+            Assert.Null(vPanel.ProcessLog)
+        End Using
+    End Sub
 #End Region
 
 #Region "Connections file"
