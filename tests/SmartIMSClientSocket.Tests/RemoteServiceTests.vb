@@ -77,6 +77,15 @@ Public Class RemoteServiceTests
     End Sub
 
     <Fact>
+    Public Sub GetFileList_BeforeAnyFileIsPrepared_ListsNothing()
+        Dim vSession As New LoggedInSession(FMessage.ClientID, "HQ", "POSDB")
+        Dim vFolder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DataSync")
+        If Directory.Exists(vFolder) Then Directory.Delete(vFolder, True)
+
+        Assert.Empty(FService.GetFileListAsync().Result)
+    End Sub
+
+    <Fact>
     Public Sub DownloadFile_ServesDataSyncFilesAndRefusesNamesOutsideIt()
         Dim vSession As New LoggedInSession(FMessage.ClientID, "HQ", "POSDB")
         Dim vFolder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DataSync")
