@@ -188,10 +188,8 @@ Public Class SmartSyncControlBase
 
                                 Catch ex As Exception
                                     ErrLog.Add(ex.ToString)
-                                    If ErrLog.Count > 0 Then
-                                        SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {Me.AcClientSocketSyncID} - {ErrLog.Text}", $"Task: {Me.AcClientSocketSyncID} ({Me.FSyncProcessBatchID})", "", "")
-                                        SmartDBLogger.Instance.WriteToLog($"Error Found {Me.AcClientSocketSyncID} - {ex.Message}", $"Task: {Me.AcClientSocketSyncID}", Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
-                                    End If
+                                    SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {Me.AcClientSocketSyncID} - {ErrLog.Text}", $"Task: {Me.AcClientSocketSyncID} ({Me.FSyncProcessBatchID})", "", "")
+                                    SmartDBLogger.Instance.WriteToLog($"Error Found {Me.AcClientSocketSyncID} - {ex.Message}", $"Task: {Me.AcClientSocketSyncID}", Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
 
                                     ' If saving the process log to the server fails, ProcessLog is
                                     ' replaced by this error. The log button then shows the save

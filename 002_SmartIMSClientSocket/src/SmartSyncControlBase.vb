@@ -179,10 +179,8 @@ Public Class SmartSyncControlBase
                                     End If
                                 Catch ex As Exception
                                     ErrorLog.Add(ex.ToString)
-                                    If ErrorLog.Count > 0 Then
-                                        SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1} - {2}", AcClientSocketSyncID, ErrorLog.Text, ex.Message), String.Format("Task: {0} ({1})", AcClientSocketSyncID, FSyncProcessBatchID), "", "")
-                                        SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1} - {2}", AcClientSocketSyncID, ErrorLog.Text, ex.Message), String.Format("Task: {0}", AcClientSocketSyncID), AcClientSocketSyncID, SyncProcessBatchID, True)
-                                    End If
+                                    SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1} - {2}", AcClientSocketSyncID, ErrorLog.Text, ex.Message), String.Format("Task: {0} ({1})", AcClientSocketSyncID, FSyncProcessBatchID), "", "")
+                                    SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1} - {2}", AcClientSocketSyncID, ErrorLog.Text, ex.Message), String.Format("Task: {0}", AcClientSocketSyncID), AcClientSocketSyncID, SyncProcessBatchID, True)
                                     ProcessLog = ErrorLog
                                 End Try
                                 ProcessTriggerMethod = ProcessTriggerMethodEnum.Auto

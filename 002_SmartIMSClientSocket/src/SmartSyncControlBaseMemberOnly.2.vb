@@ -200,10 +200,8 @@ Public Class SmartSyncControlBaseMemberOnly
                                     End If
                                 Catch ex As Exception
                                     AccErrMsgList.Add(ex.ToString)
-                                    If AccErrMsgList.Count > 0 Then
-                                        SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, AccErrMsgList.Text), String.Format("Task: {0} ({1})", AcClientSocketSyncID, FSyncProcessBatchID), "", "")
-                                        SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", AcClientSocketSyncID), AcClientSocketSyncID, FSyncProcessBatchID, True)
-                                    End If
+                                    SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, AccErrMsgList.Text), String.Format("Task: {0} ({1})", AcClientSocketSyncID, FSyncProcessBatchID), "", "")
+                                    SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", AcClientSocketSyncID), AcClientSocketSyncID, FSyncProcessBatchID, True)
                                     Me.ProcessLog = AccErrMsgList
                                 End Try
 

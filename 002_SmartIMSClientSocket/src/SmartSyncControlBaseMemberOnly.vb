@@ -184,10 +184,8 @@ Public Class SmartSyncControlBaseMemberOnly
                             End If
                         Catch ex As Exception
                             errMsgs.Add(ex.ToString)
-                            If errMsgs.Count > 0 Then
-                                SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, errMsgs.Text), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID))
-                                SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", Me.AcClientSocketSyncID), Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
-                            End If
+                            SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, errMsgs.Text), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID))
+                            SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", Me.AcClientSocketSyncID), Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
                             ' If the log write throws, ProcessLog is replaced, so the dialog shows
                             ' this error rather than the run's own log.
                             ProcessLog = errMsgs

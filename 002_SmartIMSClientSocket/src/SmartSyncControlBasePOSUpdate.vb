@@ -236,17 +236,15 @@ Public Class SmartSyncControlBasePOSUpdate
                                     ' replaced by a list holding that exception. The status button
                                     ' can then show it when the status is Failed.
                                     pErrMsg.Add(ex.ToString)
-                                    If pErrMsg.Count > 0 Then
-                                        SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {pErrMsg.Text}",
-                                                                            $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})",
-                                                                            "",
-                                                                            "")
-                                        SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}",
-                                                                          $"Task: {AcClientSocketSyncID}",
-                                                                          AcClientSocketSyncID,
-                                                                          SyncProcessBatchID,
-                                                                          True)
-                                    End If
+                                    SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {pErrMsg.Text}",
+                                                                        $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})",
+                                                                        "",
+                                                                        "")
+                                    SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}",
+                                                                      $"Task: {AcClientSocketSyncID}",
+                                                                      AcClientSocketSyncID,
+                                                                      SyncProcessBatchID,
+                                                                      True)
                                     ProcessLog = pErrMsg
                                 End Try
                                 ProcessTriggerMethod = ProcessTriggerMethodEnum.Auto

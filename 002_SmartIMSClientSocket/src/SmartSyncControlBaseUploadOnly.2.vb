@@ -196,10 +196,8 @@ Public Class SmartSyncControlBaseUploadOnly : Inherits SmartSyncControl
                                     End If
                                 Catch ex As Exception
                                     aSmartAccErrMsgList.Add(ex.ToString())
-                                    If aSmartAccErrMsgList.Count > 0 Then
-                                        SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, aSmartAccErrMsgList.Text), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID), "", "")
-                                        SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", Me.AcClientSocketSyncID), Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
-                                    End If
+                                    SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, aSmartAccErrMsgList.Text), String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, Me.FSyncProcessBatchID), "", "")
+                                    SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", Me.AcClientSocketSyncID), Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
                                     ' Only an exception from the logging command replaces the
                                     ' run's ProcessLog. That log then holds the logging error, not
                                     ' the run's errors.

@@ -265,12 +265,10 @@ Public Class SmartSyncControlBaseUploadOnly
 
                                     Catch ex As Exception
                                         ProcessLogSave.Add(ex.ToString)
-                                        If ProcessLogSave.Count > 0 Then
 
-                                            'V1.1
-                                            SmartFileLogger.Instance().WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ProcessLogSave.Text}", $"Task: {AcClientSocketSyncID} ({Me.FSyncProcessBatchID})")
-                                            SmartDBLogger.Instance().WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}", $"Task: {AcClientSocketSyncID}", Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
-                                        End If
+                                        'V1.1
+                                        SmartFileLogger.Instance().WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ProcessLogSave.Text}", $"Task: {AcClientSocketSyncID} ({Me.FSyncProcessBatchID})")
+                                        SmartDBLogger.Instance().WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}", $"Task: {AcClientSocketSyncID}", Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
                                         ' If saving the run log itself throws, ProcessLog is
                                         ' replaced by the save errors. The state button then shows
                                         ' those instead of the run's own entries.

@@ -220,13 +220,11 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
                   End If
                 Catch ex As Exception
                   FSetAcClientSocketSyncLog.Add(ex.ToString)
-                  If FSetAcClientSocketSyncLog.Count > 0 Then
-                    SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, FSetAcClientSocketSyncLog.Text),
-                        String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, FSyncProcessBatchID), "", "")
-                    SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message),
-                      String.Format("Task: {0}", Me.AcClientSocketSyncID),
-                      Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
-                  End If
+                  SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, FSetAcClientSocketSyncLog.Text),
+                      String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, FSyncProcessBatchID), "", "")
+                  SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, ex.Message),
+                    String.Format("Task: {0}", Me.AcClientSocketSyncID),
+                    Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
                   ' If the server log write itself fails, ProcessLog is replaced by this list. The
                   ' status button then shows this error rather than the run's own log.
                   Me.ProcessLog = FSetAcClientSocketSyncLog

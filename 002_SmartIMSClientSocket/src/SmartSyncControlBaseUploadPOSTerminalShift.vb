@@ -213,10 +213,8 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
                                     End If
                                 Catch ex As Exception
                                     xLogMain.Add(ex.ToString())
-                                    If xLogMain.Count > 0 Then
-                                        SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {xLogMain.Text}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})") '20022917
-                                        SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, True) '20022912
-                                    End If
+                                    SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {xLogMain.Text}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})") '20022917
+                                    SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, True) '20022912
                                     ProcessLog = xLogMain
                                 End Try
                                 ' The trigger goes back to Auto after every run, so a manual

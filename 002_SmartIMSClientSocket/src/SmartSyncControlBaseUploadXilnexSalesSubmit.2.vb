@@ -252,10 +252,8 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
 
                                 Catch ex As Exception
                                     FErrorMessage.Add(ex.ToString)
-                                    If FErrorMessage.Count > 0 Then
-                                        SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID}, {FErrorMessage.Text}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})", "", "")
-                                        SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, True)
-                                    End If
+                                    SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID}, {FErrorMessage.Text}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})", "", "")
+                                    SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, True)
 
                                     ProcessLog = FErrorMessage
                                 End Try

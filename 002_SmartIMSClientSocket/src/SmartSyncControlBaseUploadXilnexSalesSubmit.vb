@@ -191,10 +191,8 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
                                     End If
                                 Catch ex As Exception
                                     ErrMsg.Add(ex.ToString)
-                                    If ErrMsg.Count > 0 Then
-                                        SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, ErrMsg.Text), String.Format("Task: {0} ({1})", AcClientSocketSyncID, SyncProcessBatchID), "", "")
-                                        SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", AcClientSocketSyncID), AcClientSocketSyncID, SyncProcessBatchID, True)
-                                    End If
+                                    SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, ErrMsg.Text), String.Format("Task: {0} ({1})", AcClientSocketSyncID, SyncProcessBatchID), "", "")
+                                    SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", AcClientSocketSyncID, ex.Message), String.Format("Task: {0}", AcClientSocketSyncID), AcClientSocketSyncID, SyncProcessBatchID, True)
                                     ' If the logging command throws, ProcessLog is replaced by the
                                     ' logging error. The state button then shows that error
                                     ' instead of the run's own log.
