@@ -47,8 +47,8 @@ Partial Public Class SyncPOSDataBackup
                     ' what is backed up. Older servers get the full fixed list in the Else
                     ' branch.
                     If SmartUpdaterInfo.Instance.DynaModVersionWithHotfix >= "2024.3 Build 0002" Then
-                        ' Errors from the settings query collect in this local list, not in
-                        ' eRscMaster, so they do not reach the end-of-run log.
+                        ' Errors from the settings query collect in this local list first and
+                        ' are copied to eRscMaster when the query fails.
                         Dim eRsc As New SmartAccErrMsgList
                         Dim sbQry As New StringBuilder
 
@@ -56,6 +56,7 @@ Partial Public Class SyncPOSDataBackup
 
                         Dim cmd As New SmartCommand(sbQry.ToString)
                         Dim dtTaskSetting As DataTable = cmd.ExecuteDataTable(eRsc)
+                        If eRsc.Count = 0 AndAlso dtTaskSetting IsNot Nothing Then
 
                         ' Backups run in the row order the procedure returns. A TaskName with
                         ' no matching Case is ignored. A name that appears twice runs its
@@ -163,6 +164,9 @@ Partial Public Class SyncPOSDataBackup
                         ' The run is marked finished even if individual backups added errors
                         ' to eRscMaster.
                         SmartSQLClient.Instance.DoSetAcClientSocketBackupPOSSetProcessEnd(Me.AcClientSocketID, FAcCompanyID, FAcLocationID, FAcTerminalID, eRscMaster)
+                        Else
+                            eRscMaster.Add($"Failed to get backup task settings from DynaMod.{vbNewLine}{eRsc.Text}")
+                        End If
 
                     Else
                         ' This list must stay in step with the Case names above. A table added
