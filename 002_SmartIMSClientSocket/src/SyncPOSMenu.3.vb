@@ -110,7 +110,7 @@ Public Class SyncPOSMenu
                                                         "End " +
                                                         "Else " +
                                                         "Begin " +
-                                                        "Update AcPOSAddOnMenuM Set AcPOSAddOnMenuMDesc=@AcPOSAddOnMenuMDesc#s,AcCompanyID=@AcCompanyID#s,EffectiveFrom=@EffectiveFrom#d,EffectiveTo=@EffectiveTo#d,IsActive=@IsActive#s,CreateBy=@CreateBy#s,CreateDate=@CreateDate#d,EditBy=@EditBy#s,EditDate=@EditDate#d,Stamp=@Stamp#s Where AcPOSAddOnMenuMID=@AcPOSAddOnMenuMID#s " +
+                                                        "Update AcPOSAddOnMenuM Set AcPOSAddOnMenuMDesc=@AcPOSAddOnMenuMDesc#s,AcCompanyID=@AcCompanyID#s,EffectiveFrom=@EffectiveFrom#d,EffectiveTo=@EffectiveTo#d,IsActive=@IsActive#s,CreateBy=@CreateBy#s,CreateDate=@CreateDate#t,EditBy=@EditBy#s,EditDate=@EditDate#t,Stamp=@Stamp#s Where AcPOSAddOnMenuMID=@AcPOSAddOnMenuMID#s " +
                                                         "End")
 
                         For Each drMaster As DataRow In dtM.Rows
@@ -141,7 +141,10 @@ Public Class SyncPOSMenu
                         ' masters, template details, then template assignments. Each table is
                         ' pruned before it is upserted.
                         If IsFreshDownloadAll = True Then
-                            eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcPOSAddOnMenuD").Result
+                            elTmp = SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcPOSAddOnMenuD").Result
+                            If elTmp.Count > 0 Then
+                                eRscMaster.Add(elTmp.Text)
+                            End If
                         Else
                             oscClientSocket = New SmartSQLClientCommand("Select AcPOSAddOnMenuDID From AcPOSAddOnMenuD")
                             Dim dtClient As DataTable = oscClientSocket.ExecuteDataTable()
@@ -194,7 +197,10 @@ Public Class SyncPOSMenu
                         Next
 
                         If IsFreshDownloadAll = True Then
-                            eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcPOSAddOnMenuTemplateM").Result
+                            elTmp = SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcPOSAddOnMenuTemplateM").Result
+                            If elTmp.Count > 0 Then
+                                eRscMaster.Add(elTmp.Text)
+                            End If
                         Else
                             oscClientSocket = New SmartSQLClientCommand("Select AcPOSAddOnMenuTemplateMID From AcPOSAddOnMenuTemplateM")
                             Dim dtClient As DataTable = oscClientSocket.ExecuteDataTable()
@@ -234,7 +240,10 @@ Public Class SyncPOSMenu
                         Next
 
                         If IsFreshDownloadAll = True Then
-                            eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcPOSAddOnMenuTemplateD").Result
+                            elTmp = SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcPOSAddOnMenuTemplateD").Result
+                            If elTmp.Count > 0 Then
+                                eRscMaster.Add(elTmp.Text)
+                            End If
                         Else
                             oscClientSocket = New SmartSQLClientCommand("Select AcPOSAddOnMenuTemplateDID From AcPOSAddOnMenuTemplateD")
                             Dim dtClient As DataTable = oscClientSocket.ExecuteDataTable()
@@ -280,7 +289,10 @@ Public Class SyncPOSMenu
                         Next
 
                         If IsFreshDownloadAll = True Then
-                            eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcPOSAddOnMenuTemplateAs").Result
+                            elTmp = SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcPOSAddOnMenuTemplateAs").Result
+                            If elTmp.Count > 0 Then
+                                eRscMaster.Add(elTmp.Text)
+                            End If
                         Else
                             oscClientSocket = New SmartSQLClientCommand("Select AcPOSAddOnMenuTemplateAsID From AcPOSAddOnMenuTemplateAs")
                             Dim dtClient As DataTable = oscClientSocket.ExecuteDataTable()
