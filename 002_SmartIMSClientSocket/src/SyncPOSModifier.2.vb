@@ -298,7 +298,8 @@ Public Class SyncPOSModifier
                 If IsFreshDownloadAll And eRscMaster.Count = 0 Then
                     ' The truncate runs only after the server headers are in hand, so the table is
                     ' emptied only when replacement data is available.
-                    SmartSQLClient.Instance().ExecuteNonQuery("Truncate Table AcStockComboM")
+                    Dim eRscTr As SmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcStockComboM").Result
+                    If eRscTr.Count > 0 Then eRscMaster.Add(eRscTr.Text)
                 End If
 
 
@@ -373,7 +374,8 @@ Public Class SyncPOSModifier
                 InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtCM.Rows.Count)
 
                 If IsFreshDownloadAll And eRscMaster.Count = 0 Then
-                    SmartSQLClient.Instance().ExecuteNonQuery("Truncate Table AcStockComboD")
+                    Dim eRscTr As SmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcStockComboD").Result
+                    If eRscTr.Count > 0 Then eRscMaster.Add(eRscTr.Text)
                 End If
                 For Each drd As DataRow In dtCM.Rows
                     InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
