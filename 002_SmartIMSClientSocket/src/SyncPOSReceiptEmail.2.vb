@@ -64,11 +64,10 @@ Public Class SyncPOSReceiptEmail
                     sqlCmd.Parameters.Add("@CompanyEmailAddress", SqlDbType.NVarChar).Value = drData("CompanyEmailAddress").ToString
                     sqlCmd.Parameters.Add("@CompanyEmailName", SqlDbType.NVarChar).Value = drData("CompanyEmailName").ToString
                     sqlCmd.Parameters.Add("@OutgoingMailServerSMTP", SqlDbType.NVarChar).Value = drData("OutgoingMailServerSMTP").ToString
-                    ' Convert.ToInt32 and ToDateTime throw on DBNull, and nothing here catches
-                    ' that. One null port, timeout, date or stamp aborts the whole download. Null
+                    ' A null port, timeout, date or stamp is passed on as DBNull. Null
                     ' text columns become empty strings through ToString.
-                    sqlCmd.Parameters.Add("@OutgoingMailServerPort", SqlDbType.Int).Value = Convert.ToInt32(drData("OutgoingMailServerPort"))
-                    sqlCmd.Parameters.Add("@MailServerTimeout", SqlDbType.Int).Value = Convert.ToInt32(drData("MailServerTimeout"))
+                    sqlCmd.Parameters.Add("@OutgoingMailServerPort", SqlDbType.Int).Value = If(IsDBNull(drData("OutgoingMailServerPort")), CObj(DBNull.Value), Convert.ToInt32(drData("OutgoingMailServerPort")))
+                    sqlCmd.Parameters.Add("@MailServerTimeout", SqlDbType.Int).Value = If(IsDBNull(drData("MailServerTimeout")), CObj(DBNull.Value), Convert.ToInt32(drData("MailServerTimeout")))
                     sqlCmd.Parameters.Add("@IsEnableAuthentication", SqlDbType.NVarChar).Value = drData("IsEnableAuthentication")
                     sqlCmd.Parameters.Add("@LoginUserName", SqlDbType.NVarChar).Value = drData("LoginUserName").ToString
                     sqlCmd.Parameters.Add("@LoginPassword", SqlDbType.NVarChar).Value = drData("LoginPassword").ToString
@@ -76,10 +75,10 @@ Public Class SyncPOSReceiptEmail
                     sqlCmd.Parameters.Add("@IsEnableSSL", SqlDbType.NVarChar).Value = drData("IsEnableSSL").ToString
                     sqlCmd.Parameters.Add("@IsActive", SqlDbType.NVarChar).Value = drData("IsActive").ToString
                     sqlCmd.Parameters.Add("@CreateBy", SqlDbType.NVarChar).Value = drData("CreateBy").ToString
-                    sqlCmd.Parameters.Add("@CreateDate", SqlDbType.DateTime).Value = Convert.ToDateTime(drData("CreateDate"))
+                    sqlCmd.Parameters.Add("@CreateDate", SqlDbType.DateTime).Value = If(IsDBNull(drData("CreateDate")), CObj(DBNull.Value), Convert.ToDateTime(drData("CreateDate")))
                     sqlCmd.Parameters.Add("@EditBy", SqlDbType.NVarChar).Value = drData("EditBy").ToString
-                    sqlCmd.Parameters.Add("@EditDate", SqlDbType.DateTime).Value = Convert.ToDateTime(drData("EditDate"))
-                    sqlCmd.Parameters.Add("@Stamp", SqlDbType.Int).Value = Convert.ToInt32(drData("Stamp"))
+                    sqlCmd.Parameters.Add("@EditDate", SqlDbType.DateTime).Value = If(IsDBNull(drData("EditDate")), CObj(DBNull.Value), Convert.ToDateTime(drData("EditDate")))
+                    sqlCmd.Parameters.Add("@Stamp", SqlDbType.Int).Value = If(IsDBNull(drData("Stamp")), CObj(DBNull.Value), Convert.ToInt32(drData("Stamp")))
 
                     Dim eSyncMReturnData As New SmartAccErrMsgList
                     ' .Result blocks until the upsert finishes. An error is recorded and the next
@@ -170,10 +169,10 @@ Public Class SyncPOSReceiptEmail
                     sqlCmd.Parameters.Add("@Email_BCC", SqlDbType.NVarChar).Value = drData("Email_BCC").ToString
                     sqlCmd.Parameters.Add("@IsActive", SqlDbType.NVarChar).Value = drData("IsActive").ToString
                     sqlCmd.Parameters.Add("@CreateBy", SqlDbType.NVarChar).Value = drData("CreateBy").ToString
-                    sqlCmd.Parameters.Add("@CreateDate", SqlDbType.DateTime).Value = Convert.ToDateTime(drData("CreateDate"))
+                    sqlCmd.Parameters.Add("@CreateDate", SqlDbType.DateTime).Value = If(IsDBNull(drData("CreateDate")), CObj(DBNull.Value), Convert.ToDateTime(drData("CreateDate")))
                     sqlCmd.Parameters.Add("@EditBy", SqlDbType.NVarChar).Value = drData("EditBy").ToString
-                    sqlCmd.Parameters.Add("@EditDate", SqlDbType.DateTime).Value = Convert.ToDateTime(drData("EditDate"))
-                    sqlCmd.Parameters.Add("@Stamp", SqlDbType.Int).Value = Convert.ToInt32(drData("Stamp"))
+                    sqlCmd.Parameters.Add("@EditDate", SqlDbType.DateTime).Value = If(IsDBNull(drData("EditDate")), CObj(DBNull.Value), Convert.ToDateTime(drData("EditDate")))
+                    sqlCmd.Parameters.Add("@Stamp", SqlDbType.Int).Value = If(IsDBNull(drData("Stamp")), CObj(DBNull.Value), Convert.ToInt32(drData("Stamp")))
 
                     Dim eSyncMReturnData As New SmartAccErrMsgList
                     eSyncMReturnData = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd).Result
