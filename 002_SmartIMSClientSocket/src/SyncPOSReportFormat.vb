@@ -38,7 +38,7 @@ Public Class SyncPOSReportFormat : Inherits SmartSync
                         For Each sRoot As String In LoclDir
                             For Each sFile As String In arFile
                                 Dim di As New IO.DirectoryInfo(sRoot)
-                                Dim aryFi As IO.FileInfo() = di.GetFiles(sFile.Trim)
+                                Dim aryFi As IO.FileInfo() = If(di.Exists, di.GetFiles(sFile.Trim), New IO.FileInfo() {})
                                 Dim fi As IO.FileInfo
                                 For Each fi In aryFi
                                     Try
@@ -64,13 +64,16 @@ Public Class SyncPOSReportFormat : Inherits SmartSync
 
                         Catch ex As Exception
                             eRscMaster.Add("Failed to extract/copy file " & FileName & vbCrLf & ex.Message)
+                            errMsg.Add("Failed to extract/copy file " & FileName & vbCrLf & ex.Message)
                         End Try
                     Next
 
                     Dim mCommExist As New SmartCommand("Exec pfSyncAcClientSocketReportDUpdateExists @AcClientSocketReportDID#s, @LastExecuteLog#s")
                     mCommExist.SetParameter("AcClientSocketReportDID", dr("AcClientSocketReportDID").ToString)
                     mCommExist.SetParameter("LastExecuteLog", eLog.Text)
-                    mCommExist.ExecuteNonQueryCommand(eRscMaster)
+                    If errMsg.Count = 0 Then mCommExist.ExecuteNonQueryCommand(eRscMaster)
+                Else
+                    eRscMaster.Add(errMsg.Text)
                 End If
 
             Next
