@@ -57,11 +57,11 @@ Public Class SyncPOSSetting : Inherits SmartSync
                     .Parameters.Add("@CARLatitude", SqlDbType.NVarChar).Value = dr("CARLatitude").ToString
                     .Parameters.Add("@CARRegistrationNo", SqlDbType.NVarChar).Value = dr("CARRegistrationNo").ToString
                     .Parameters.Add("@CARPriceZone", SqlDbType.NVarChar).Value = dr("CARPriceZone").ToString
-                    .Parameters.Add("@CAROpeningDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dr("CAROpeningDate"))
-                    .Parameters.Add("@CARClosingDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dr("CARClosingDate"))
+                    .Parameters.Add("@CAROpeningDate", SqlDbType.DateTime).Value = If(IsDBNull(dr("CAROpeningDate")), DBNull.Value, CObj(Convert.ToDateTime(dr("CAROpeningDate"))))
+                    .Parameters.Add("@CARClosingDate", SqlDbType.DateTime).Value = If(IsDBNull(dr("CARClosingDate")), DBNull.Value, CObj(Convert.ToDateTime(dr("CARClosingDate"))))
                     .Parameters.Add("@CARBlockingReason", SqlDbType.NVarChar).Value = dr("CARBlockingReason").ToString
-                    .Parameters.Add("@CARBlockFromDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dr("CARBlockFromDate"))
-                    .Parameters.Add("@CARBlockToDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dr("CARBlockToDate"))
+                    .Parameters.Add("@CARBlockFromDate", SqlDbType.DateTime).Value = If(IsDBNull(dr("CARBlockFromDate")), DBNull.Value, CObj(Convert.ToDateTime(dr("CARBlockFromDate"))))
+                    .Parameters.Add("@CARBlockToDate", SqlDbType.DateTime).Value = If(IsDBNull(dr("CARBlockToDate")), DBNull.Value, CObj(Convert.ToDateTime(dr("CARBlockToDate"))))
                     .Parameters.Add("@CARRegionDescription", SqlDbType.NVarChar).Value = dr("CARRegionDescription").ToString
                     .Parameters.Add("@CARSearchTerm1", SqlDbType.NVarChar).Value = dr("CARSearchTerm1").ToString
                     .Parameters.Add("@CARStreet4", SqlDbType.NVarChar).Value = dr("CARStreet4").ToString
