@@ -747,7 +747,12 @@ Public Class SyncPOSUser
 
                         Try
                             Dim cmdBatchSubmit02 As New SmartCommand(sb.ToString)
-                            cmdBatchSubmit02.ExecuteNonQueryCommand(erscMaster)
+                            Dim erscBatch As New SmartAccErrMsgList
+                            cmdBatchSubmit02.ExecuteNonQueryCommand(erscBatch)
+                            If erscBatch.Count > 0 Then
+                                erscTemp.Add(erscBatch.Text)
+                                erscMaster.Add(erscBatch.Text)
+                            End If
 
                         Catch ex As Exception
                             erscTemp.Add(ex.ToString)
@@ -755,8 +760,8 @@ Public Class SyncPOSUser
 
                         End Try
 
-                        ' A row is marked only while erscTemp is empty. After the first exception
-                        ' caught above, no later row is marked as synced during this run.
+                        ' A row is marked only while erscTemp is empty. After the first error
+                        ' recorded above, no later row is marked as synced during this run.
                         If erscTemp.Count = 0 Then
                             ' Setting IsSync to 'Y' records on the SmartSQLClientCommand side that
                             ' this finger has been sent.
