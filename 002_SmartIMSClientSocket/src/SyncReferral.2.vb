@@ -319,19 +319,17 @@ Public Class SyncReferral
         'delete
         Dim DelAcReferralLocationAs As New System.Text.StringBuilder
 
-        ' Matching is by AcLocationID, not AcReferralLocationAsID. Local rows for other locations
-        ' are removed, while rows for this location are never deleted by this pass.
-        Dim sCmdTarget As New SmartSQLClientCommand("SELECT AcLocationID FROM AcReferralLocationAs")
+        ' Matching is by AcReferralLocationAsID.
+        Dim sCmdTarget As New SmartSQLClientCommand("SELECT AcReferralLocationAsID FROM AcReferralLocationAs")
         Dim dtTarget As DataTable = sCmdTarget.ExecuteDataTable(erscMaster)
         If erscMaster.Count = 0 Then
             For Each drTarget As DataRow In dtTarget.Rows
-                Dim sCmd1 As New SmartCommand("AcLocationID = @AcLocationID#s")
-                sCmd1.SetParameter("AcLocationID", drTarget.Item("AcLocationID").ToString)
+                Dim sCmd1 As New SmartCommand("AcReferralLocationAsID = @AcReferralLocationAsID#s")
+                sCmd1.SetParameter("AcReferralLocationAsID", drTarget.Item("AcReferralLocationAsID").ToString)
                 If dt.Select(sCmd1.GenerateScript(False)).Length = 0 Then
-                    ' One DELETE is queued per matching local row. A location ID on three local
-                    ' rows adds the same statement three times.
-                    Dim sCmd2 As New SmartCommand("DELETE FROM AcReferralLocationAs WHERE AcLocationID = @AcLocationID#s")
-                    sCmd2.SetParameter("AcLocationID", drTarget.Item("AcLocationID").ToString)
+                    ' One DELETE is queued per local row missing from dt.
+                    Dim sCmd2 As New SmartCommand("DELETE FROM AcReferralLocationAs WHERE AcReferralLocationAsID = @AcReferralLocationAsID#s")
+                    sCmd2.SetParameter("AcReferralLocationAsID", drTarget.Item("AcReferralLocationAsID").ToString)
                     DelAcReferralLocationAs.AppendLine(sCmd2.GenerateScript(sCmd2.SQL, False))
                 End If
             Next
