@@ -328,19 +328,19 @@ Public Class SyncReferral : Inherits SmartSync
         Dim strDeleteStr As New System.Text.StringBuilder
 
         ' Local rows are read for every location, and the check below matches them against the
-        ' download by AcLocationID.
-        Dim cmmCurrentPOSData As New SmartSQLClientCommand("SELECT AcLocationID FROM AcReferralLocationAs")
+        ' download by AcReferralLocationAsID.
+        Dim cmmCurrentPOSData As New SmartSQLClientCommand("SELECT AcReferralLocationAsID FROM AcReferralLocationAs")
         Dim dtbCurrentPOSData As DataTable = cmmCurrentPOSData.ExecuteDataTable(erscMaster)
 
         ' Deletion is skipped when any error has been recorded so far.
         If erscMaster.Count = 0 Then
             For Each drRow As DataRow In dtbCurrentPOSData.Rows
-                Dim cmmCheckData As New SmartCommand("AcLocationID = @AcLocationID#s")
-                cmmCheckData.SetParameter("AcLocationID", drRow.Item("AcLocationID").ToString)
+                Dim cmmCheckData As New SmartCommand("AcReferralLocationAsID = @AcReferralLocationAsID#s")
+                cmmCheckData.SetParameter("AcReferralLocationAsID", drRow.Item("AcReferralLocationAsID").ToString)
                 Dim drCheckData() As DataRow = dtbPOSDataDownload.Select(cmmCheckData.GenerateScript(False))
                 If drCheckData.Length = 0 Then
-                    Dim cmmDeleteData As New SmartCommand("DELETE FROM AcReferralLocationAs WHERE AcLocationID = @AcLocationID#s")
-                    cmmDeleteData.SetParameter("AcLocationID", drRow.Item("AcLocationID").ToString)
+                    Dim cmmDeleteData As New SmartCommand("DELETE FROM AcReferralLocationAs WHERE AcReferralLocationAsID = @AcReferralLocationAsID#s")
+                    cmmDeleteData.SetParameter("AcReferralLocationAsID", drRow.Item("AcReferralLocationAsID").ToString)
                     strDeleteStr.AppendLine(cmmDeleteData.GenerateScript(cmmDeleteData.SQL, False))
                 End If
             Next
