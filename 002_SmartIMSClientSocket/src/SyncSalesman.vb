@@ -88,6 +88,9 @@ Public Class SyncSalesman
                     Dim cmdUpdate = New SmartSQLClientCommand("Update AcSm Set IsNew = 'N' Where Code = @Code#s")
                     cmdUpdate.SetParameter("Code", dr("Code").ToString)
                     cmdUpdate.ExecuteNonQueryCommandAsync(eMsg)
+                    If eMsg.Count > 0 Then
+                        eRscMaster.Add(eMsg.Text)
+                    End If
                 End If
             Catch ex As Exception
                 eMsg.Add(ex.ToString)
