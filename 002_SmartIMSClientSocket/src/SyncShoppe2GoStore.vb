@@ -217,13 +217,13 @@ Public Class SyncShoppe2GoStore
                 cmd.Parameters.Add("@AcStockIDShipping", SqlDbType.NVarChar).Value = dr("AcStockIDShipping").ToString
                 cmd.Parameters.Add("@AcStockUOMIDShipping", SqlDbType.NVarChar).Value = dr("AcStockUOMIDShipping").ToString
                 cmd.Parameters.Add("@CreateBy", SqlDbType.NVarChar).Value = dr("CreateBy").ToString
-                ' Convert.ToDateTime and Convert.ToInt32 throw on a DBNull value, so a null date
-                ' or Stamp aborts the whole run. The ToString calls turn nulls into empty strings
+                ' A null date or Stamp is passed through as a database null. The ToString calls
+                ' turn nulls into empty strings
                 ' instead.
-                cmd.Parameters.Add("@CreateDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dr("CreateDate"))
+                cmd.Parameters.Add("@CreateDate", SqlDbType.DateTime).Value = dr("CreateDate")
                 cmd.Parameters.Add("@EditBy", SqlDbType.NVarChar).Value = dr("EditBy").ToString
-                cmd.Parameters.Add("@EditDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dr("EditDate"))
-                cmd.Parameters.Add("@Stamp", SqlDbType.Int).Value = Convert.ToInt32(dr("Stamp"))
+                cmd.Parameters.Add("@EditDate", SqlDbType.DateTime).Value = dr("EditDate")
+                cmd.Parameters.Add("@Stamp", SqlDbType.Int).Value = dr("Stamp")
 
                 ' Each row gets its own error list, which is appended to erscMaster. A failing row
                 ' does not stop the loop, but it does stop the stale-row pass below.
@@ -301,9 +301,9 @@ Public Class SyncShoppe2GoStore
                 cmd.Parameters.Add("@StoreZip", SqlDbType.NVarChar).Value = dr("StoreZip").ToString
                 cmd.Parameters.Add("@StoreAddress", SqlDbType.NVarChar).Value = dr("StoreAddress").ToString
                 cmd.Parameters.Add("@StoreStatus", SqlDbType.NVarChar).Value = dr("StoreStatus").ToString
-                cmd.Parameters.Add("@StoreLatitude", SqlDbType.Decimal).Value = Convert.ToDecimal(dr("StoreLatitude"))
-                cmd.Parameters.Add("@StoreLongitude", SqlDbType.Decimal).Value = Convert.ToDecimal(dr("StoreLongitude"))
-                cmd.Parameters.Add("@StorePosition", SqlDbType.Int).Value = Convert.ToInt32(dr("StorePosition"))
+                cmd.Parameters.Add("@StoreLatitude", SqlDbType.Decimal).Value = dr("StoreLatitude")
+                cmd.Parameters.Add("@StoreLongitude", SqlDbType.Decimal).Value = dr("StoreLongitude")
+                cmd.Parameters.Add("@StorePosition", SqlDbType.Int).Value = dr("StorePosition")
                 cmd.Parameters.Add("@StoreDescription", SqlDbType.NVarChar).Value = dr("StoreDescription").ToString
                 cmd.Parameters.Add("@StorePhone", SqlDbType.NVarChar).Value = dr("StorePhone").ToString
                 cmd.Parameters.Add("@StoreEmail", SqlDbType.NVarChar).Value = dr("StoreEmail").ToString
@@ -312,14 +312,14 @@ Public Class SyncShoppe2GoStore
                 cmd.Parameters.Add("@IsProcessError", SqlDbType.NVarChar).Value = dr("IsProcessError").ToString
                 cmd.Parameters.Add("@ProcessLog", SqlDbType.NVarChar).Value = dr("ProcessLog").ToString
                 cmd.Parameters.Add("@ProcessBy", SqlDbType.NVarChar).Value = dr("ProcessBy").ToString
-                ' A null ProcessDate, latitude, longitude, position or Stamp throws here, for the
-                ' same reason as in the store loop.
-                cmd.Parameters.Add("@ProcessDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dr("ProcessDate"))
+                ' A null ProcessDate, latitude, longitude, position or Stamp is passed through as
+                ' a database null, as in the store loop.
+                cmd.Parameters.Add("@ProcessDate", SqlDbType.DateTime).Value = dr("ProcessDate")
                 cmd.Parameters.Add("@CreateBy", SqlDbType.NVarChar).Value = dr("CreateBy").ToString
-                cmd.Parameters.Add("@CreateDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dr("CreateDate"))
+                cmd.Parameters.Add("@CreateDate", SqlDbType.DateTime).Value = dr("CreateDate")
                 cmd.Parameters.Add("@EditBy", SqlDbType.NVarChar).Value = dr("EditBy").ToString
-                cmd.Parameters.Add("@EditDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dr("EditDate"))
-                cmd.Parameters.Add("@Stamp", SqlDbType.Int).Value = Convert.ToInt32(dr("Stamp"))
+                cmd.Parameters.Add("@EditDate", SqlDbType.DateTime).Value = dr("EditDate")
+                cmd.Parameters.Add("@Stamp", SqlDbType.Int).Value = dr("Stamp")
                 cmd.Parameters.Add("@StoreLocationID", SqlDbType.NVarChar).Value = dr("StoreLocationID").ToString
                 cmd.Parameters.Add("@POSApiUrl", SqlDbType.NVarChar).Value = dr("POSApiUrl").ToString
                 cmd.Parameters.Add("@StoreURLKey", SqlDbType.NVarChar).Value = dr("StoreURLKey").ToString
