@@ -229,13 +229,16 @@ Partial Public Class SyncStockPromotion
                 oCom.SetParameter("AcPromotionPlanID", drow("AcPromotionPlanID").ToString)
 
                 myLink = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
+                If myLink.Count > 0 Then
+                    erscMaster.Add(myLink.Text)
+                End If
 
                 oCom = New SmartSQLClientCommand("Delete From AcPromotionPlan Where AcPromotionPlanID=@AcPromotionPlanID#s")
                 oCom.SetParameter("AcPromotionPlanID", drow("AcPromotionPlanID").ToString)
 
                 myLink = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
-                ' This checks the message list from the plan delete, which replaced the one from
-                ' the location delete.
+                ' This checks the message list from the plan delete. The location delete's list
+                ' was reported above.
                 If myLink.Count > 0 Then
                     erscMaster.Add(myLink.Text)
                 End If
@@ -359,6 +362,9 @@ Partial Public Class SyncStockPromotion
                 oCom.SetParameter("AcPromotionBuyAndFreePlanID", drow("AcPromotionBuyAndFreePlanID").ToString)
 
                 myLink = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
+                If myLink.Count > 0 Then
+                    erscMaster.Add(myLink.Text)
+                End If
 
                 oCom = New SmartSQLClientCommand("Delete From AcPromotionBuyAndFreePlan Where AcPromotionBuyAndFreePlanID=@AcPromotionBuyAndFreePlanID#s")
                 oCom.SetParameter("AcPromotionBuyAndFreePlanID", drow("AcPromotionBuyAndFreePlanID").ToString)
