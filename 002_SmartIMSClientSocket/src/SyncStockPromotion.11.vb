@@ -143,9 +143,12 @@ Partial Public Class SyncStockPromotion
                 Dim asDelCmd = New SmartSQLClientCommand("Delete From AcPromotionCashRebatePlanLocationAs Where AcPromotionCashRebatePlanID=@AcPromotionCashRebatePlanID#s")
                 asDelCmd.SetParameter("AcPromotionCashRebatePlanID", drMaintain.Item("AcPromotionCashRebatePlanID").ToString)
                 erscLine = SmartSQLClient.Instance.ExecuteNonQueryAsync(asDelCmd.GenerateScript(asDelCmd.SQL)).Result
+                If erscLine.Count > 0 Then
+                    erscMaster.Add(erscLine.Text)
+                End If
 
-                ' erscLine is reassigned here, so only the result of this plan delete reaches the
-                ' check below.
+                ' erscLine is reassigned here. The location delete's result was reported above,
+                ' so the check below sees only this plan delete.
                 asDelCmd = New SmartSQLClientCommand("Delete From AcPromotionCashRebatePlan Where AcPromotionCashRebatePlanID=@AcPromotionCashRebatePlanID#s")
                 asDelCmd.SetParameter("AcPromotionCashRebatePlanID", drMaintain.Item("AcPromotionCashRebatePlanID").ToString)
                 erscLine = SmartSQLClient.Instance.ExecuteNonQueryAsync(asDelCmd.GenerateScript(asDelCmd.SQL)).Result
@@ -270,6 +273,9 @@ Partial Public Class SyncStockPromotion
                 Dim asDelCmd = New SmartSQLClientCommand("Delete From AcPromotionAddOnPlanLocationAs Where AcPromotionAddOnPlanID=@AcPromotionAddOnPlanID#s")
                 asDelCmd.SetParameter("AcPromotionAddOnPlanID", drMaintain.Item("AcPromotionAddOnPlanID").ToString)
                 erscLine = SmartSQLClient.Instance.ExecuteNonQueryAsync(asDelCmd.GenerateScript(asDelCmd.SQL)).Result
+                If erscLine.Count > 0 Then
+                    erscMaster.Add(erscLine.Text)
+                End If
 
                 asDelCmd = New SmartSQLClientCommand("Delete From AcPromotionAddOnPlan Where AcPromotionAddOnPlanID=@AcPromotionAddOnPlanID#s")
                 asDelCmd.SetParameter("AcPromotionAddOnPlanID", drMaintain.Item("AcPromotionAddOnPlanID").ToString)
