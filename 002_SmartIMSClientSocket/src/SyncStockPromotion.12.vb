@@ -153,10 +153,12 @@ Partial Public Class SyncStockPromotion
                 CommandLoc.SetParameter("AcPromotionMixMatchPlanID", drPlan("AcPromotionMixMatchPlanID").ToString)
                 er = SmartSQLClient.Instance.ExecuteNonQueryAsync(CommandLoc.GenerateScript(CommandLoc.SQL)).Result
 
-                'Plan
-                Dim CommandPlan As New SmartSQLClientCommand("Delete From AcPromotionMixMatchPlan Where AcPromotionMixMatchPlanID=@AcPromotionMixMatchPlanID#s")
-                CommandPlan.SetParameter("AcPromotionMixMatchPlanID", drPlan("AcPromotionMixMatchPlanID").ToString)
-                er = SmartSQLClient.Instance.ExecuteNonQueryAsync(CommandPlan.GenerateScript(CommandPlan.SQL)).Result
+                If er.Count = 0 Then
+                    'Plan
+                    Dim CommandPlan As New SmartSQLClientCommand("Delete From AcPromotionMixMatchPlan Where AcPromotionMixMatchPlanID=@AcPromotionMixMatchPlanID#s")
+                    CommandPlan.SetParameter("AcPromotionMixMatchPlanID", drPlan("AcPromotionMixMatchPlanID").ToString)
+                    er = SmartSQLClient.Instance.ExecuteNonQueryAsync(CommandPlan.GenerateScript(CommandPlan.SQL)).Result
+                End If
 
                 If er.Count > 0 Then
                     erscMaster.Add(er.Text)
@@ -406,10 +408,12 @@ Partial Public Class SyncStockPromotion
                 CommandLoc.SetParameter("AcPromotionPWPPlanID", drPlan("AcPromotionPWPPlanID").ToString)
                 er = SmartSQLClient.Instance.ExecuteNonQueryAsync(CommandLoc.GenerateScript(CommandLoc.SQL)).Result
 
-                'Plan
-                Dim CommandPlan As New SmartSQLClientCommand("Delete From AcPromotionPWPPlan Where AcPromotionPWPPlanID=@AcPromotionPWPPlanID#s")
-                CommandPlan.SetParameter("AcPromotionPWPPlanID", drPlan("AcPromotionPWPPlanID").ToString)
-                er = SmartSQLClient.Instance.ExecuteNonQueryAsync(CommandPlan.GenerateScript(CommandPlan.SQL)).Result
+                If er.Count = 0 Then
+                    'Plan
+                    Dim CommandPlan As New SmartSQLClientCommand("Delete From AcPromotionPWPPlan Where AcPromotionPWPPlanID=@AcPromotionPWPPlanID#s")
+                    CommandPlan.SetParameter("AcPromotionPWPPlanID", drPlan("AcPromotionPWPPlanID").ToString)
+                    er = SmartSQLClient.Instance.ExecuteNonQueryAsync(CommandPlan.GenerateScript(CommandPlan.SQL)).Result
+                End If
 
                 ' Errors go to erscMaster and the loop continues with the next plan.
                 If er.Count > 0 Then
