@@ -138,6 +138,9 @@ Partial Public Class SyncStockPromotion
                 Dim cslLocation As SmartSQLClientCommand = New SmartSQLClientCommand("Delete From AcPromotionRangeDiscPlanLocationAs Where AcPromotionRangeDiscPlanID=@AcPromotionRangeDiscPlanID#s")
                 cslLocation.SetParameter("AcPromotionRangeDiscPlanID", dr6("AcPromotionRangeDiscPlanID").ToString)
                 cer = SmartSQLClient.Instance().ExecuteNonQueryAsync(cslLocation.GenerateScript(cslLocation.SQL)).Result
+                If cer.Count > 0 Then
+                    erscMaster.Add(cer.Text)
+                End If
 
                 Dim csl1 As SmartSQLClientCommand = New SmartSQLClientCommand("Delete From AcPromotionRangeDiscPlan Where AcPromotionRangeDiscPlanID=@AcPromotionRangeDiscPlanID#s")
                 csl1.SetParameter("AcPromotionRangeDiscPlanID", dr6("AcPromotionRangeDiscPlanID").ToString)
