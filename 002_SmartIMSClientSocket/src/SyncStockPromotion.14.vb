@@ -372,6 +372,9 @@ Partial Public Class SyncStockPromotion
                 Dim sqlCmd1 As New SmartSQLClientCommand("Delete From AcPromotionMemberGroupPlanLocationAs Where AcPromotionMemberGroupPlanID=@AcPromotionMemberGroupPlanID#s")
                 sqlCmd1.SetParameter("AcPromotionMemberGroupPlanID", CType(drow("AcPromotionMemberGroupPlanID").ToString, String))
                 eRscMsg = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd1.GenerateScript(sqlCmd1.SQL)).Result
+                If eRscMsg.Count > 0 Then
+                    erscMaster.Add(eRscMsg.Text)
+                End If
 
                 'Step 2.3
                 Dim sqlCmd2 As New SmartSQLClientCommand("Delete From AcPromotionMemberGroupPlan Where AcPromotionMemberGroupPlanID=@AcPromotionMemberGroupPlanID#s")
