@@ -138,6 +138,7 @@ Partial Public Class SyncStockPromotion
         Dim vMsg As String = String.Format("{0}: Downloading chunk#{1} has been started...", vDownloadBeginTime.ToString("HH:mm:ss:ffff"), vDownloadThreadState.ChunkNo)
         ' Invoke blocks this pool thread until the UI thread has handled the call.
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), vMsg, False, False)
+        Try
         vFileChunk = SmartConnectionLib.Instance.SmartDynamicSQL.DownloadFilePart(vDownloadThreadState.FileName, vDownloadThreadState.ChunkNo, vDownloadThreadState.ChunkSize)
         ' The buffer takes the size of the chunk actually returned, so a shorter last chunk writes
         ' only its own bytes.
@@ -152,6 +153,9 @@ Partial Public Class SyncStockPromotion
         Dim vDownloadTime As TimeSpan = vDownloadDoneTime - vDownloadBeginTime
         Dim vMsg_DoneDownload As String = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", vDownloadDoneTime.ToString("HH:mm:ss:ffff"), vDownloadThreadState.ChunkNo, CLng(vDownloadTime.TotalMilliseconds).ToString)
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), vMsg_DoneDownload, True, False)
+        Catch ex As Exception
+            FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), String.Format("Chunk #{0} failed: {1}", vDownloadThreadState.ChunkNo, ex.Message), False, False)
+        End Try
         ' Only the thread that brings the shared counter to zero signals the event and closes the
         ' stream. The counter is set as a side effect of reading ChunkCount, so it must be read
         ' before any work item is queued.
