@@ -231,8 +231,8 @@ Partial Public Class SyncStockPromotion
                     cmd.Parameters.Add("@MixMatchIsEnableLimitedQty", SqlDbType.NVarChar).Value = dr.Item("MixMatchIsEnableLimitedQty").ToString
                     cmd.Parameters.Add("@MixMatchLimitedQtyForMemberOnly", SqlDbType.NVarChar).Value = dr.Item("MixMatchLimitedQtyForMemberOnly").ToString
                     cmd.Parameters.Add("@MixMatchLimitedQtyForPromotionPeriodOnly", SqlDbType.NVarChar).Value = dr.Item("MixMatchLimitedQtyForPromotionPeriodOnly").ToString
-                    ' Convert.ToInt32 throws on DBNull, unlike the ToString reads above.
-                    cmd.Parameters.Add("@MixMatchLimitedQty", SqlDbType.Int).Value = Convert.ToInt32(dr.Item("MixMatchLimitedQty"))
+                    ' A DBNull quantity is passed as SQL NULL, unlike the ToString reads above.
+                    cmd.Parameters.Add("@MixMatchLimitedQty", SqlDbType.Int).Value = If(IsDBNull(dr.Item("MixMatchLimitedQty")), CObj(DBNull.Value), CObj(Convert.ToInt32(dr.Item("MixMatchLimitedQty"))))
                 End If
 
                 'This is for Member Monthly Bring Free
