@@ -404,25 +404,22 @@ Public Class SyncSurvey
         Next
 
         Dim sbCleanCampaignLocationAs As Text.StringBuilder = New Text.StringBuilder
-        ' Only AcLocationID is read, so one row comes back per local link, with the same location
-        ' repeated.
-        Dim oDatCampaignLocationAs2 As New SmartSQLClientCommand("SELECT AcLocationID FROM AcSurveyCampaignLocationAs")
+        ' Only AcSurveyCampaignLocationAsID is read, so one row comes back per local link.
+        Dim oDatCampaignLocationAs2 As New SmartSQLClientCommand("SELECT AcSurveyCampaignLocationAsID FROM AcSurveyCampaignLocationAs")
         Dim dtbCampaignLocationAs2 As DataTable = oDatCampaignLocationAs2.ExecuteDataTable(erscMaster)
         ' Skipped if any earlier step recorded an error.
         If erscMaster.Count = 0 Then
             Dim iCampaignLocationAs2 As DataRow
             For Each iCampaignLocationAs2 In dtbCampaignLocationAs2.Rows
-                Dim oDatCampaignLocationAs3 As SmartCommand = New SmartCommand("AcLocationID = @AcLocationID#s")
-                oDatCampaignLocationAs3.SetParameter("AcLocationID", iCampaignLocationAs2.Item("AcLocationID").ToString)
-                ' Matching is by location, not by link ID. Every local link whose AcLocationID was
-                ' not read is removed, and all links of this location stay as long as at least one
-                ' row came back for it. If none came back, every local link is deleted.
+                Dim oDatCampaignLocationAs3 As SmartCommand = New SmartCommand("AcSurveyCampaignLocationAsID = @AcSurveyCampaignLocationAsID#s")
+                oDatCampaignLocationAs3.SetParameter("AcSurveyCampaignLocationAsID", iCampaignLocationAs2.Item("AcSurveyCampaignLocationAsID").ToString)
+                ' Matching is by link ID. Every local link whose AcSurveyCampaignLocationAsID was
+                ' not read is removed. If none came back, every local link is deleted.
                 Dim drCampaignLocationAs As DataRow() = dtbSurveyCampaignLocationAs.Select(oDatCampaignLocationAs3.GenerateScript(False))
                 If drCampaignLocationAs.Length = 0 Then
-                    ' Deletes all links of that location at once. Duplicate location values
-                    ' produce repeated identical statements in the batch.
-                    Dim oCmdCampaignLocationAs As SmartCommand = New SmartCommand("DELETE FROM AcSurveyCampaignLocationAs WHERE AcLocationID = @AcLocationID#s")
-                    oCmdCampaignLocationAs.SetParameter("AcLocationID", iCampaignLocationAs2.Item("AcLocationID").ToString)
+                    ' Deletes that one link.
+                    Dim oCmdCampaignLocationAs As SmartCommand = New SmartCommand("DELETE FROM AcSurveyCampaignLocationAs WHERE AcSurveyCampaignLocationAsID = @AcSurveyCampaignLocationAsID#s")
+                    oCmdCampaignLocationAs.SetParameter("AcSurveyCampaignLocationAsID", iCampaignLocationAs2.Item("AcSurveyCampaignLocationAsID").ToString)
                     sbCleanCampaignLocationAs.AppendLine(oCmdCampaignLocationAs.GenerateScript(oCmdCampaignLocationAs.SQL, False))
                 End If
             Next
