@@ -54,8 +54,8 @@ Public Class SyncPOSReportFormat
 
                 dtClientData = LSQLCmdFSel.ExecuteDataTable(eRscDetail)
 
-                ' If the file select fails, this row is skipped. Its errors stay in eRscDetail
-                ' and never reach eRscMaster or the end log.
+                ' If the file select fails, this row is skipped. Its errors are copied into
+                ' eRscMaster so they reach the end log.
                 If eRscDetail.Count = 0 Then
                     ' Deletion runs before the writes below, so a new file whose name matches
                     ' a delete pattern survives.
@@ -126,6 +126,8 @@ Public Class SyncPOSReportFormat
                     LSQLCmdDupdate.SetParameter("AcClientSocketReportDID", LRowData("AcClientSocketReportDID").ToString)
                     LSQLCmdDupdate.SetParameter("LastExecuteLog", eRscExecuteLog.Text)
                     LSQLCmdDupdate.ExecuteNonQueryCommand(eRscMaster)
+                Else
+                    eRscMaster.Add(eRscDetail.Text)
                 End If
             Next
         End If
@@ -213,11 +215,10 @@ Public Class SyncPOSSetting
                 lSQLCmd.Parameters.Add("@POSReceiptText03", SqlDbType.NVarChar).Value = LRowData("POSReceiptText03").ToString
                 lSQLCmd.Parameters.Add("@AreaManager", SqlDbType.NVarChar).Value = LRowData("AreaManager").ToString
                 lSQLCmd.Parameters.Add("@BranchManager", SqlDbType.NVarChar).Value = LRowData("BranchManager").ToString
-                ' Convert.ToDecimal throws on DBNull and the exception is not caught here, so
-                ' it ends the whole loop. Text columns use ToString instead, which turns
-                ' DBNull into an empty string.
-                lSQLCmd.Parameters.Add("@Latitude", SqlDbType.Decimal).Value = Convert.ToDecimal(LRowData("Latitude"))
-                lSQLCmd.Parameters.Add("@Longitude", SqlDbType.Decimal).Value = Convert.ToDecimal(LRowData("Longitude"))
+                ' Convert.ToDecimal throws on DBNull, so a missing value is sent as DBNull
+                ' instead. Text columns use ToString, which turns DBNull into an empty string.
+                lSQLCmd.Parameters.Add("@Latitude", SqlDbType.Decimal).Value = If(IsDBNull(LRowData("Latitude")), DBNull.Value, CObj(Convert.ToDecimal(LRowData("Latitude"))))
+                lSQLCmd.Parameters.Add("@Longitude", SqlDbType.Decimal).Value = If(IsDBNull(LRowData("Longitude")), DBNull.Value, CObj(Convert.ToDecimal(LRowData("Longitude"))))
                 lSQLCmd.Parameters.Add("@LocationGPSUrl", SqlDbType.NVarChar).Value = LRowData("LocationGPSUrl").ToString
                 lSQLCmd.Parameters.Add("@EInvoiceRegName", SqlDbType.NVarChar).Value = LRowData("EInvoiceRegName").ToString
                 lSQLCmd.Parameters.Add("@EInvoiceRegTIN", SqlDbType.NVarChar).Value = LRowData("EInvoiceRegTIN").ToString
