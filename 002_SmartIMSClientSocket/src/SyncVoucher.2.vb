@@ -278,6 +278,8 @@ Public Class SyncVoucher
                 Dim vSmartCommand As New SmartCommand("Select * From AcVoucherD Where EditDate>=@LastSyncDate#t")
                 vSmartCommand.SetParameter("LastSyncDate", vDtLastSyncDate.Rows(0).Item(0).ToString)
                 _SmartCommand.SQL = vSmartCommand.GenerateScript(vSmartCommand.SQL)
+            Else
+                _SmartCommand.SQL = "Exec pfSyncAcVoucherDSelect "
             End If
         End If
 
@@ -337,6 +339,7 @@ Public Class SyncVoucher
                     Try
                         FSQLBCPBarangH.WriteToServer(vDsClient.Tables(0))
                     Catch ex As Exception
+                        eRscMaster.Add(ex.ToString)
                     End Try
                 End Using
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
