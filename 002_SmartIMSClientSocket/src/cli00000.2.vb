@@ -642,6 +642,11 @@ Public Class cli00000
                         sqlupdateclientsocketisregister.SetParameter("UpCounter", AcLocationID)
                         Dim Errors01 As New SmartAccErrMsgList
                         sqlupdateclientsocketisregister.ExecuteNonQueryCommandAsync(Errors01)
+                        If Errors01.Count > 0 Then
+                            bAllowSyncData = True
+                            MessageBox.Show(String.Format("Error Updating POS Database Setting{0}{0}{1}", vbCrLf, Errors01.Text), "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            Return False
+                        End If
 
                         SmartClientEmbeddedDB.Instance.WritePropertyClientSocketRegistrationDetail(Me.txtAcClientSocketID.Text, Me.txtAcClientSocketID.Text, Me.txtTerminalID.Text, AcLocationID, Me.txtClientSocketPort.Text, False)
                         bAllowSyncData = True
