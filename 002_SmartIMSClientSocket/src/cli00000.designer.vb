@@ -6,6 +6,7 @@ Partial Class cli00000
     Protected Overrides Sub Dispose(ByVal isDisposing As Boolean)
         If isDisposing Then
             nfiMain.Dispose()
+            If components IsNot Nothing Then components.Dispose()
         End If
         MyBase.Dispose(isDisposing)
     End Sub
