@@ -541,7 +541,7 @@ Public Class cli00000
         Else
             txtTest03_ClientSocketConnection.SelectedIndex = 1
         End If
-        FTestConnectionIntervalCounter = 180
+        System.Threading.Interlocked.Exchange(FTestConnectionIntervalCounter, 180)
         tmrMaster.Enabled = True
     End Sub
 
@@ -590,6 +590,11 @@ Public Class cli00000
                         cmd.SetParameter("UpCounter", strAcLocationIDCode)
                         errList = New SmartAccErrMsgList
                         cmd.ExecuteNonQueryCommandAsync(errList)
+                        If errList.Count > 0 Then
+                            bAllowSyncData = True
+                            MessageBox.Show(String.Format("Error Updating POS Database Setting{0}{0}{1}", vbCrLf, errList.Text), "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            Return False
+                        End If
 
                         SmartClientEmbeddedDB.Instance.WritePropertyClientSocketRegistrationDetail(txtAcClientSocketID.Text, txtAcClientSocketID.Text, txtTerminalID.Text, strAcLocationIDCode, txtClientSocketPort.Text, False)
                         bAllowSyncData = True
@@ -824,11 +829,11 @@ Public Class cli00000
 
     Private Sub timer_Elapsed(sender As Object, e As EventArgs)
         If (Not Me.DesignMode) Then
-            InvokeIfRequired_Label(lblRetryLogin, String.Format("Test connection in {0} secs...", FTestConnectionIntervalCounter.ToString))
-            FTestConnectionIntervalCounter -= 1
-            If FTestConnectionIntervalCounter <= 0 Then
+            Dim nCounter As Integer = System.Threading.Interlocked.Decrement(FTestConnectionIntervalCounter)
+            InvokeIfRequired_Label(lblRetryLogin, String.Format("Test connection in {0} secs...", (nCounter + 1).ToString))
+            If nCounter <= 0 Then
                 tmrMaster.Enabled = False
-                FTestConnectionIntervalCounter = 180
+                System.Threading.Interlocked.Exchange(FTestConnectionIntervalCounter, 180)
             End If
         End If
     End Sub
