@@ -359,7 +359,7 @@ Public Class cli20030SetupConnection
     End Sub
 
     Private Sub RegisterClientSocket()
-        If Trim(Me.txtAcClientSocketDesc.Text) = String.Empty Then
+        If Trim(Me.txtAcClientSocketID.Text) = String.Empty Then
             MessageBox.Show("Please input for description of Client Socket ID.", "Register", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Me.txtAcClientSocketID.Focus()
             Exit Sub
@@ -425,11 +425,19 @@ Public Class cli20030SetupConnection
 
                     ' This reuses the same command with new SQL after the insert, so the
                     ' AcClientSocket row already exists when the procedure runs.
-                    .SQL = "Exec pfGenAcClientSocketSyncAs @AcClientSocketID#s"
-                    .SetParameter("AcClientSocketID", txtAcClientSocketID.EditValue.ToString)
-                    .ExecuteNonQueryCommand(lErr)
+                    If lErr.Count = 0 Then
+                        .SQL = "Exec pfGenAcClientSocketSyncAs @AcClientSocketID#s"
+                        .SetParameter("AcClientSocketID", txtAcClientSocketID.EditValue.ToString)
+                        .ExecuteNonQueryCommand(lErr)
+                    End If
 
                 End With
+
+                If lErr.Count > 0 Then
+                    RefreshLabelStatus($"Register Client Socket ID: {txtAcClientSocketID.EditValue} failed. Please retry.", False)
+                    MessageBox.Show($"Register Client Socket ID: {txtAcClientSocketID.EditValue} failed.{vbNewLine}{vbNewLine}" + lErr.Text, "Register", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    Exit Sub
+                End If
 
 
                 ' The local copy is written only after both server commands. Only the location ID
