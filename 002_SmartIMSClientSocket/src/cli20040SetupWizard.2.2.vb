@@ -24,15 +24,22 @@ Partial Public Class cli20040SetupWizard
                                             DatabaseInstanceName,
                                             DatabaseName)
         Else
-            ' With SQL authentication the user ID and password are placed in the string as typed.
+            ' With SQL authentication a user ID or password holding ; = or quotes is placed in the string quoted.
             strConnectionString = String.Format("Data Source={0};Initial Catalog={1};Persist Security Info=True;User ID={2};Password={3};Asynchronous Processing = True",
                                             DatabaseInstanceName,
                                             DatabaseName,
-                                            UserName,
-                                            Password)
+                                            quoteConnectionValue(UserName),
+                                            quoteConnectionValue(Password))
         End If
 
         Return strConnectionString
+    End Function
+
+    Private Function quoteConnectionValue(value As String) As String
+        If String.IsNullOrEmpty(value) OrElse (value.IndexOfAny(New Char() {";"c, "="c, "'"c, """"c}) < 0 AndAlso value.Trim() = value) Then
+            Return value
+        End If
+        Return """" & value.Replace("""", """""") & """"
     End Function
 
     Private Function getYNFromBoolean(value As Boolean) As String
@@ -179,7 +186,10 @@ Partial Public Class cli20040SetupWizard
             Return
         End If
 
-        PerformLogin()
+        If Not PerformLogin() Then
+            Me.RefreshLabelStatus("Failed to login. Please try again.", False)
+            Return
+        End If
 
         Dim _ErrList As New SmartAccErrMsgList
         Try
@@ -195,6 +205,7 @@ Partial Public Class cli20040SetupWizard
         Catch _ex As Exception
             _ErrList.Add(_ex.ToString)
             MessageBox.Show(_ErrList.Text, "Check Client Socket ID Is Exists", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return
         End Try
 
         ' This compares against the lookup's prompt text to detect that no location was chosen.
@@ -235,12 +246,14 @@ Partial Public Class cli20040SetupWizard
                 _MyCmd.SetParameter("CreateBy", SmartConnectionLib.Instance.SmartUserInfo.UserID)
                 _MyCmd.SetParameter("EditBy", SmartConnectionLib.Instance.SmartUserInfo.UserID)
                 _MyCmd.ExecuteNonQueryCommand(_ErrList2)
+                If _ErrList2.Count > 0 Then Throw New Exception("Insert into AcClientSocket failed.")
 
                 ' The same command object is reused: its SQL is replaced and the parameter set
                 ' again before the procedure runs for the socket just inserted.
                 _MyCmd.SQL = "Exec pfGenAcClientSocketSyncAs @AcClientSocketID#s"
                 _MyCmd.SetParameter("AcClientSocketID", txtAcClientSocketID.EditValue.ToString)
                 _MyCmd.ExecuteNonQueryCommand(_ErrList2)
+                If _ErrList2.Count > 0 Then Throw New Exception("pfGenAcClientSocketSyncAs failed.")
 
                 ' The final argument is False here and True in the restore path; the other values
                 ' come from the form and the selected location.
@@ -493,6 +506,8 @@ Partial Public Class cli20040SetupWizard
                     End While
                     Me.cboDatabaseName.Properties.Items.AddRange(items)
                 End Using
+            Catch ex As Exception
+                MessageBox.Show("Unable to retrieve database list: " & ex.Message, "Retrieve Database", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Finally
                 ' As with the server list, the stored database name replaces the placeholder text
                 ' whether or not the listing succeeded.
