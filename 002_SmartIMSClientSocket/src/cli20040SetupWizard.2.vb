@@ -169,7 +169,9 @@ Partial Public Class cli20040SetupWizard
 
             UpdatePOSSetting()
 
-            RefreshLabelStatus("DynaMod database connection information saved.", True)
+            If lblConnectStatus.Appearance.ForeColor <> Color.Red Then
+                RefreshLabelStatus("DynaMod database connection information saved.", True)
+            End If
         End If
 
     End Sub
@@ -227,10 +229,17 @@ Partial Public Class cli20040SetupWizard
         If IsIntegratedSecurity Then
             strConnectionString = String.Format("Data Source={0};Initial Catalog={1};Integrated Security=True;Asynchronous Processing = True", DatabaseInstanceName, DatabaseName)
         Else
-            strConnectionString = String.Format("Data Source={0};Initial Catalog={1};Persist Security Info=True;User ID={2};Password={3};Asynchronous Processing = True", DatabaseInstanceName, DatabaseName, UserName, Password)
+            strConnectionString = String.Format("Data Source={0};Initial Catalog={1};Persist Security Info=True;User ID={2};Password={3};Asynchronous Processing = True", DatabaseInstanceName, DatabaseName, quoteConnectionValue(UserName), quoteConnectionValue(Password))
         End If
 
         Return strConnectionString
+    End Function
+
+    Private Function quoteConnectionValue(ByVal value As String) As String
+        If String.IsNullOrEmpty(value) OrElse (value.IndexOfAny(New Char() {";"c, "="c, "'"c, """"c}) < 0 AndAlso value.Trim() = value) Then
+            Return value
+        End If
+        Return """" & value.Replace("""", """""") & """"
     End Function
 
     Private Function getYNFromBoolean(ByVal value As Boolean) As String
@@ -295,7 +304,9 @@ Partial Public Class cli20040SetupWizard
 
                 UpdatePOSSetting()
 
-                RefreshLabelStatus("POS database connection information saved.", True)
+                If lblConnectStatus.Appearance.ForeColor <> Color.Red Then
+                    RefreshLabelStatus("POS database connection information saved.", True)
+                End If
             Else
                 RefreshLabelStatus("Unable to save POS database connection. Failed to connect to POS database: " & DatabaseName, False)
             End If
