@@ -65,12 +65,19 @@ Partial Public Class cli20040SetupWizard
             txtTerminalID.Focus()
             Exit Sub
         End If
-        PerformLogin()
+        If Not PerformLogin() Then
+            RefreshLabelStatus("Failed to login. Please try again.", False)
+            Exit Sub
+        End If
         Dim m_SQLMsg As New SmartAccLibrary.SmartAccErrMsgList
         Try
             Dim sc As New SmartCommand("Select 1 As Record From AcClientSocket Where AcClientSocketID = @AcClientSocketID#s")
             sc.SetParameter("AcClientSocketID", txtAcClientSocketID.EditValue.ToString)
             Dim dt As DataTable = sc.ExecuteDataTable(m_SQLMsg)
+            If m_SQLMsg.Count > 0 Then
+                MessageBox.Show(m_SQLMsg.Text, "Check Client Socket ID Is Exists", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Sub
+            End If
             ' Any row returned means the ID is already taken on the server, so nothing is
             ' inserted.
             If dt.Rows.Count > 0 Then
@@ -80,6 +87,7 @@ Partial Public Class cli20040SetupWizard
         Catch ex As Exception
             m_SQLMsg.Add(ex.ToString)
             MessageBox.Show(m_SQLMsg.Text, "Check Client Socket ID Is Exists", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
         End Try
 
         ' This is an exact match on the prompt text. If the prompt wording changes, this check
@@ -125,8 +133,13 @@ Partial Public Class cli20040SetupWizard
                     .SetParameter("AcClientSocketID", txtAcClientSocketID.EditValue.ToString)
                     .ExecuteNonQueryCommand(m_SQLMsgServer)
                 End With
+                If m_SQLMsgServer.Count > 0 Then
+                    RefreshLabelStatus(String.Format("Register Client Socket ID: {0} failed. Please retry.", txtAcClientSocketID.EditValue), False)
+                    MessageBox.Show(String.Format("Register Client Socket ID: {0} failed." & vbCrLf & vbCrLf & m_SQLMsgServer.Text, txtAcClientSocketID.EditValue), "Register", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    Exit Sub
+                End If
                 'Insert to embedded database
-                SmartClientEmbeddedDB.Instance().WritePropertyClientSocketRegistrationDetail(txtAcClientSocketID.Text, txtAcClientSocketID.Text, txtTerminalID.Text, dv("AcLocationID").ToString(), "18099", False)
+                SmartClientEmbeddedDB.Instance().WritePropertyClientSocketRegistrationDetail(txtAcClientSocketID.Text, txtAcClientSocketID.Text, txtTerminalID.Text, dv("AcLocationID").ToString(), SmartClientEmbeddedDB.Instance().ClientSocketPort.ToString(), False)
                 SmartClientEmbeddedDB.Instance().RefreshProperty()
                 UpdatePOSSetting()
                 RefreshLabelStatus(String.Format("Register Client Socket ID: {0} succeed.", txtAcClientSocketID.EditValue), True)
@@ -368,6 +381,8 @@ Partial Public Class cli20040SetupWizard
                     End While
                     cboDatabaseName.Properties.Items.AddRange(_databaseList)
                 End Using
+            Catch ex As Exception
+                MessageBox.Show(ex.Message, "Retrieve Database", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Finally
                 cboDatabaseName.EditValue = SmartClientEmbeddedDB.Instance.POSDatabaseName
             End Try
