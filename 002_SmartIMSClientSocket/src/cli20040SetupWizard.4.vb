@@ -174,8 +174,8 @@ Partial Public Class cli20040SetupWizard
             SmartClientEmbeddedDB.Instance().WritePropertyServerRegisterDetail(STR_AcServerConnectionName, txtAcServerProtocol.Text, txtAcServerIPHost.Text, txtAcServerPort.Text)
             SmartClientEmbeddedDB.Instance().WritePropertyServerConnectionDetail(STR_AcServerConnectionName, cbDatabase.Text, tbUserName.Text, tbPassword.Text, txtEnableLogActivity.EditValue.ToString, txtSyncManagerName.EditValue.ToString)
             SmartClientEmbeddedDB.Instance().RefreshProperty()
-            UpdatePOSSetting()
             RefreshLabelStatus("DynaMod database connection information saved.", True)
+            UpdatePOSSetting()
         End If
     End Sub
     Private Sub btnRetrieveDatabaseListing_Click(sender As System.Object, e As System.EventArgs) Handles btnRetrieveDatabaseListing.Click
