@@ -81,11 +81,12 @@ Public Class cli20050ServerSocketConnection
                     SmartDaConnection.CreateXML(dsMaster)
                     SmartClientEmbeddedDB.Instance.WritePropertyClientSocketRegistrationDetail(Me.txtPort.Text)
                     ' Runs only after both writes succeed. If either throws, the changes stay
-                    ' pending and the form closes without saving.
+                    ' pending and the form stays open.
                     dsMaster.AcceptChanges()
                     MessageBox.Show("Setting successfully saved. You need to restart application in order to refresh the connection.", "Reminder", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, "Save Connection Settings", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    e.Cancel = True
                 End Try
 
             End If
