@@ -9,6 +9,8 @@ Imports SmartXMLProvider
 Imports SmartXMLProviderDB
 Public Class cli20050ServerSocketConnection
 
+    Private loadedPort As String
+
     Private Sub LoadData()
         ' The file sits beside the executable and is named after the assembly, with the
         ' .daConnections extension.
@@ -29,6 +31,7 @@ Public Class cli20050ServerSocketConnection
 
 
         txtPort.Text = SmartClientEmbeddedDB.Instance.ClientSocketPort
+        loadedPort = txtPort.Text
 
     End Sub
 
@@ -73,6 +76,7 @@ Public Class cli20050ServerSocketConnection
                 ' AcceptChanges runs only after both writes succeed; if either throws, HasChanges
                 ' stays true and closing asks again.
                 dsMaster.AcceptChanges()
+                loadedPort = txtPort.Text
                 MessageBox.Show("Setting successfully saved. You need to restart application in order to refresh the connection.", "Reminder", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Save Connection Settings", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -84,9 +88,8 @@ Public Class cli20050ServerSocketConnection
         ' Validate pushes any pending edit in the focused bound editor into dsMaster, so
         ' HasChanges sees it.
         Me.Validate()
-        ' txtPort is not bound to dsMaster, so a change to the port alone does not make HasChanges
-        ' true.
-        If dsMaster.HasChanges() Then
+        ' txtPort is not bound to dsMaster, so the port is compared with the one loaded.
+        If dsMaster.HasChanges() OrElse txtPort.Text <> loadedPort Then
             If MessageBox.Show("Do you want to save your setting before close this form?", "Save Change", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                 Try
                     SmartDaConnection.CreateXML(Me.dsMaster)
@@ -94,8 +97,9 @@ Public Class cli20050ServerSocketConnection
                     dsMaster.AcceptChanges()
                     MessageBox.Show("Setting successfully saved. You need to restart application in order to refresh the connection.", "Reminder", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Catch ex As Exception
-                    ' The error is only shown; closing is not cancelled, so the form still closes.
+                    ' The error is shown and closing is cancelled, so the form stays open with its edits.
                     MessageBox.Show(ex.Message, "Save Connection Settings", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    e.Cancel = True
                 End Try
             End If
         End If
