@@ -33,6 +33,7 @@ Public Class cli20060RestoreWizard
 
     Dim FdsRestorable As DataSet = Nothing
     Dim FIsValidToRestore As Boolean = False
+    Dim FRowProcessLast As DataRow = Nothing
 
     Public Sub New()
 
@@ -192,6 +193,9 @@ Public Class cli20060RestoreWizard
         If FIsValidToRestore = True Then
             btnRestorePOSDataSelected.Enabled = True
             btnRestorePOSDataAll.Enabled = True
+        Else
+            btnRestorePOSDataSelected.Enabled = False
+            btnRestorePOSDataAll.Enabled = False
         End If
 
     End Sub
@@ -293,6 +297,9 @@ Public Class cli20060RestoreWizard
             lcTruncSQL = String.Format("DELETE FROM [{0}]", lcTargetTableName.Replace("]", "]]"))
         End If
 
+        'Get Stored Proc Parameters
+        Dim lcDMSParamList As DataTable = GetPOSStoredProcParameters(lcStoredProcName)
+
         Dim lcCmdTrunc As SmartSQLClientCommand = New SmartSQLClientCommand(lcTruncSQL)
         lcCmdTrunc.ExecuteNonQueryCommand()
 
@@ -321,9 +328,6 @@ Public Class cli20060RestoreWizard
             lblStatus.Text = String.Format("Status: Restoring [{0}]...[{1}/{2}]", lcTargetTableName, lcIndex.ToString(), lcRecordCount.ToString())
             oRowProcess("RecordLog") = lblStatus.Text
             Application.DoEvents()
-
-            'Get Stored Proc Parameters
-            Dim lcDMSParamList As DataTable = GetPOSStoredProcParameters(lcStoredProcName)
 
             'Generate Sql Script
             Dim lcSQLScript As StringBuilder = New StringBuilder
@@ -388,7 +392,9 @@ Public Class cli20060RestoreWizard
 
                 Catch ex As Exception
                     lcErrList.Add(ex.ToString)
+                    oRowProcess("RecordRejected") = Convert.ToInt32(oRowProcess("RecordRejected")) + 1
                     oRowProcess("RecordLog") = lcErrList.Text
+                    lcRecordsIsError = lcRecordsIsError + 1
                 End Try
 
             End With
@@ -414,6 +420,7 @@ Public Class cli20060RestoreWizard
         dsMaster.Tables(FTableAcRestoreProcessD).AcceptChanges()
         DoUpdate_AcRestoreProcessD(oRowProcess)
 
+        FRowProcessLast = oRowProcess
         DoUpdate_AcRestoreProcessM()
 
     End Sub
@@ -459,9 +466,8 @@ Public Class cli20060RestoreWizard
     ''' </summary>
     Private Sub DoUpdate_AcRestoreProcessM()
 
-        ' The header values come from the focused detail row. During DoRestoreAll that is the same
-        ' row for every table.
-        Dim lcRowProcess As DataRow = CType(bsAcRestoreProcessD.Current, DataRowView).Row()
+        ' The header values come from the detail row restored last.
+        Dim lcRowProcess As DataRow = FRowProcessLast
 
         Dim lcErrList As SmartAccErrMsgList = New SmartAccErrMsgList
 
@@ -499,7 +505,12 @@ Public Class cli20060RestoreWizard
         Dim command As SmartSQLClientCommand = New SmartSQLClientCommand("EXEC pfUtilGetStoredProcParameters @StoredProcName#s")
         command.SetParameter("StoredProcName", paramStoredProcName)
 
-        Return command.ExecuteDataTable(errList)
+        Dim lcDtResult As DataTable = command.ExecuteDataTable(errList)
+        If errList.Count() > 0 Then
+            Throw New Exception(errList.Text)
+        End If
+
+        Return lcDtResult
 
     End Function
 
@@ -518,6 +529,9 @@ Public Class cli20060RestoreWizard
             lcCmd.ExecuteNonQueryCommand()
 
             DoInitData()
+            FIsValidToRestore = False
+            btnRestorePOSDataSelected.Enabled = False
+            btnRestorePOSDataAll.Enabled = False
             ' The data is reloaded first so the next page shows the new task's rows.
             wzMain.SetNextPage()
 
