@@ -21,6 +21,7 @@ Public Class cli20060RestoreWizard
     Private FAcTerminalID As String = String.Empty
     Private FdsRestorable As DataSet = Nothing
     Private FIsValidToRestore As Boolean = False
+    Private FRowProcessLast As DataRow = Nothing
 #End Region
 
     Public Sub New()
@@ -199,6 +200,9 @@ Public Class cli20060RestoreWizard
         If FIsValidToRestore Then
             btnRestorePOSDataSelected.Enabled = True
             btnRestorePOSDataAll.Enabled = True
+        Else
+            btnRestorePOSDataSelected.Enabled = False
+            btnRestorePOSDataAll.Enabled = False
         End If
 
     End Sub
@@ -265,8 +269,8 @@ Public Class cli20060RestoreWizard
 
     ''' <summary>
     ''' Empties the local table, then calls the restore procedure once per fetched record. Analysis
-    ''' must already have added a table of this name to FdsRestorable, otherwise the lookup below
-    ''' returns Nothing. That lookup happens after the delete.
+    ''' must already have added a table of this name to FdsRestorable, otherwise the local table
+    ''' is left untouched.
     ''' </summary>
     Private Sub DoRestore_Table(oRowProcess As DataRow)
         Dim TableName As String = oRowProcess.Item("TargetTableName").ToString
@@ -277,6 +281,10 @@ Public Class cli20060RestoreWizard
         ' The comparison ignores case. This one table is emptied with DELETE instead of TRUNCATE.
         If TableName.ToUpper.Equals("ACCSM") Then
             strDeleteSQL = String.Format("DELETE FROM [{0}]", TableName.Replace("]", "]]"))
+        End If
+        If Not FdsRestorable.Tables.Contains(TableName) Then
+            lblStatus.Text = String.Format("Status: No analysed data for [{0}]", TableName)
+            Exit Sub
         End If
         Dim oCmdDelete As New SmartSQLClientCommand(strDeleteSQL)
         oCmdDelete.ExecuteNonQueryCommand()
@@ -359,10 +367,11 @@ Public Class cli20060RestoreWizard
                 End If
 
             Catch ex As Exception
-                ' An exception only updates RecordLog. Neither the processed nor the rejected
-                ' count changes.
+                ' An exception counts the record as rejected and updates RecordLog.
                 oAcc.Add(ex.ToString)
+                oRowProcess.Item("RecordRejected") = Convert.ToInt32(oRowProcess.Item("RecordRejected")) + 1
                 oRowProcess.Item("RecordLog") = oAcc.Text
+                iCountRejected = iCountRejected + 1
             End Try
         Next
 
@@ -386,6 +395,7 @@ Public Class cli20060RestoreWizard
         'Update to server
         DoUpdate_AcRestoreProcessD(oRowProcess)
         'Update Last Process
+        FRowProcessLast = oRowProcess
         DoUpdate_AcRestoreProcessM()
     End Sub
 
@@ -419,9 +429,8 @@ Public Class cli20060RestoreWizard
     End Sub
 
     Private Sub DoUpdate_AcRestoreProcessM()
-        ' Header values come from the grid's current detail row. During DoRestoreAll that need not
-        ' be the row just restored.
-        Dim oRowProcess = DirectCast(bsAcRestoreProcessD.Current, DataRowView).Row
+        ' Header values come from the detail row just restored.
+        Dim oRowProcess = FRowProcessLast
         Dim oAcc As New SmartAccErrMsgList
         Dim oCmd As New SqlClient.SqlCommand
         oCmd.CommandType = CommandType.Text
