@@ -250,7 +250,7 @@ Partial Class cli40040DownloadUpload
         '
         'myCli90430SyncRazerRMS
         '
-        Me.myCli90430SyncRazerRMS.AcClientSocketSyncID = "POSEReceipt"
+        Me.myCli90430SyncRazerRMS.AcClientSocketSyncID = "RazerRMS"
         Me.myCli90430SyncRazerRMS.EnabledSyncThreadToken = True
         Me.myCli90430SyncRazerRMS.Location = New System.Drawing.Point(755, 1126)
         Me.myCli90430SyncRazerRMS.Name = "myCli90430SyncRazerRMS"
@@ -310,7 +310,7 @@ Partial Class cli40040DownloadUpload
         '
         'myCli90380SyncPOSLogCreditCard
         '
-        Me.myCli90380SyncPOSLogCreditCard.AcClientSocketSyncID = "CashCount"
+        Me.myCli90380SyncPOSLogCreditCard.AcClientSocketSyncID = "POSLogCreditCard"
         Me.myCli90380SyncPOSLogCreditCard.EnabledSyncThreadToken = True
         Me.myCli90380SyncPOSLogCreditCard.Location = New System.Drawing.Point(568, 939)
         Me.myCli90380SyncPOSLogCreditCard.Name = "myCli90380SyncPOSLogCreditCard"
