@@ -186,7 +186,7 @@ Public Class cli40050UploadOnly
             If lblStatus.Visible = False Then
                 InitSynchronize()
 
-                ProcessAllUploadsNow()
+                If IsFormOpened Then ProcessAllUploadsNow()
             End If
 
         End If
@@ -231,6 +231,7 @@ Public Class cli40050UploadOnly
 
                         SmartConnectionLib.Instance.SmartLoginService.Logout()
 
+                        lblStatus.Visible = True
                         Exit Sub
                     ElseIf "2024.2 Build 0000" > SmartUpdaterInfo.Instance.POSVersion Then
 
@@ -238,6 +239,7 @@ Public Class cli40050UploadOnly
 
                         SmartConnectionLib.Instance.SmartLoginService.Logout()
 
+                        lblStatus.Visible = True
                         Exit Sub
                     End If
 
@@ -250,6 +252,7 @@ Public Class cli40050UploadOnly
 
                         SmartConnectionLib.Instance.SmartLoginService.Logout()
 
+                        lblStatus.Visible = True
                         Exit Sub
                     ElseIf "2024.2 Build 0000" > SmartUpdaterInfo.Instance.iCenterVersion Then
 
@@ -257,6 +260,7 @@ Public Class cli40050UploadOnly
 
                         SmartConnectionLib.Instance.SmartLoginService.Logout()
 
+                        lblStatus.Visible = True
                         Exit Sub
                     End If
 
@@ -264,11 +268,13 @@ Public Class cli40050UploadOnly
                     Dim ers As New SmartAccErrMsgList
                     smartCmd.SetParameter("AcClientSocketID", SmartClientEmbeddedDB.Instance.AcClientSocketID)
                     Dim dt As DataTable = smartCmd.ExecuteDataTable(ers)
+                    If ers.Count > 0 Then Throw New ApplicationException(String.Format("Exception Occured: {0}", ers.Text))
 
                     ' No row means this client socket ID is not registered on the server.
                     If dt.Rows.Count < 1 Then
 
                         SmartConnectionLib.Instance.SmartLoginService.Logout()
+                        lblStatus.Visible = True
                         Exit Sub
                     End If
 
