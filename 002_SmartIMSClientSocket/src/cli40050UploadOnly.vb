@@ -20,6 +20,7 @@ Public Class cli40050UploadOnly
         End Set
     End Property
     Dim FIsFormOpened As Boolean
+    Dim FSettingsLoaded As Boolean
     Const STR_SmartIMSService As String = "SmartIMSService"
 
 
@@ -93,9 +94,10 @@ Public Class cli40050UploadOnly
             End With
             myCli90220SyncPOSConfiguration.LoadSetting()
             myCli90230SyncSalesman.LoadSetting()
+            FSettingsLoaded = True
 
         Catch ex As Exception
-            ' On failure the form closes, but the caller in Shown still goes on to
+            ' On failure the form closes, and the caller in Shown skips
             ' ProcessAllUploadsNow.
             MessageBox.Show(String.Format("Unable to load setting for synchronization process.{0}{1}",
                                           vbCrLf,
@@ -176,12 +178,14 @@ Public Class cli40050UploadOnly
             lblStatus.Visible = False
             Application.DoEvents()
             PerformLoginByRemoteCall()
-            ' lblStatus doubles as the failure flag. Only a refused login or an exception in
+            ' lblStatus doubles as the failure flag. Any failed or aborted login in
             ' PerformLoginByRemoteCall makes it visible, and only then are settings loading and
             ' the uploads skipped.
             If Not lblStatus.Visible Then
                 InitSynchronize()
-                ProcessAllUploadsNow()
+                If FSettingsLoaded Then
+                    ProcessAllUploadsNow()
+                End If
             End If
         End If
         ' The form is raised again after the blocking login and uploads, since message boxes or
@@ -215,16 +219,18 @@ Public Class cli40050UploadOnly
 
                     ' Versions are compared as strings, so the order only holds while both sides
                     ' keep the "yyyy.n Build nnnn" form with fixed-width numbers. These exits log
-                    ' out without showing lblStatus.
+                    ' out and show lblStatus.
                     If SmartUpdaterInfo.Instance.POSSocketCompatibleVersion > "2024.3 Build 0008" Then
                         SmartLib.CloseAllMDI(Me)
                         SmartConnectionLib.Instance.SmartLoginService.Logout()
+                        lblStatus.Visible = True
                         Exit Sub
 
                     End If
                     If SmartUpdaterInfo.Instance.POSVersion < "2024.3 Build 0000" Then
                         SmartLib.CloseAllMDI(Me)
                         SmartConnectionLib.Instance.SmartLoginService.Logout()
+                        lblStatus.Visible = True
                         Exit Sub
 
                     End If
@@ -234,12 +240,14 @@ Public Class cli40050UploadOnly
                     If SmartUpdaterInfo.Instance.iCenterSocketCompatibleVersion > "2024.3 Build 0008" Then
                         SmartLib.CloseAllMDI(Me)
                         SmartConnectionLib.Instance.SmartLoginService.Logout()
+                        lblStatus.Visible = True
                         Exit Sub
 
                     End If
                     If SmartUpdaterInfo.Instance.iCenterVersion < "2024.3 Build 0000" Then
                         SmartLib.CloseAllMDI(Me)
                         SmartConnectionLib.Instance.SmartLoginService.Logout()
+                        lblStatus.Visible = True
                         Exit Sub
 
                     End If
@@ -253,6 +261,7 @@ Public Class cli40050UploadOnly
                     ' session is logged out here.
                     If dt1.Rows.Count < 1 Then
                         SmartConnectionLib.Instance.SmartLoginService.Logout()
+                        lblStatus.Visible = True
                         Exit Sub
                     End If
 
