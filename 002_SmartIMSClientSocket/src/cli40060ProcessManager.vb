@@ -153,7 +153,11 @@ Public Class cli40060ProcessManager
                 ' base. This sort only sets the row order in the table; run order comes from
                 ' TaskNextRunDateTime in the timer.
                 For Each oTaskRow As DataRow In dtAcClientSocketSyncAs.Select("", "SyncAutoRunEnabled, SyncAutoRunInMinute, AcClientSocketSyncID")
-                    DoAddTask(oTaskRow, dtLocalTime)
+                    Try
+                        DoAddTask(oTaskRow, dtLocalTime)
+                    Catch oExcpRow As Exception
+                        SmartFileLogger.Instance.WriteToLog(String.Format("Error: {0}{1}{1}{2}", oTaskRow.Item("AcClientSocketSyncID").ToString, vbNewLine, oExcpRow.Message), "DoInitTask")
+                    End Try
                 Next
 
                 ' "Ready" is what lets the timer guard pass on the first tick. If the loop throws,
@@ -184,8 +188,8 @@ Public Class cli40060ProcessManager
         rowTaskManager("TaskClassName") = GetTaskClassNameByTaskID(sTaskID)
 
         ' Convert.ToInt32 and CStr both throw on DBNull, so each settings row needs
-        ' SyncAutoRunInMinute and SyncAutoRunEnabled filled. An exception here leaves the loop in
-        ' DoInitTask, and the rows after it are not added.
+        ' SyncAutoRunInMinute and SyncAutoRunEnabled filled. An exception here is logged by
+        ' DoInitTask, and this row is not added.
         Dim nTaskAutoRunInMinute As Integer = Convert.ToInt32(paramTaskRow.Item("SyncAutoRunInMinute"))
         Dim sTaskAutoRunEnabled As String = CStr(paramTaskRow.Item("SyncAutoRunEnabled"))
 
@@ -365,7 +369,12 @@ Public Class cli40060ProcessManager
             If bsMaster.Count > 0 Then
                 Me.tmrTaskExecutor.Enabled = False
 
-                DoCleanUpControlAndHandler()
+                ' A control whose run has not finalized stays subscribed, so its row is still updated.
+                If Me.FMySyncTask.TaskIsRunning Then
+                    Me.gcRunningTask.Controls.Clear()
+                Else
+                    DoCleanUpControlAndHandler()
+                End If
 
                 Dim newSyncCtrl As Object = Nothing
                 ' An ID with no branch here leaves newSyncCtrl as Nothing, and the AddHandler line
@@ -473,9 +482,9 @@ Public Class cli40060ProcessManager
                     End If
                 End With
 
-                ' FMySyncTask takes the new task's ID only here. An exception before this point is
-                ' logged, and DoSetTask_TaskException records it under the ID FMySyncTask held
-                ' before.
+                ' FMySyncTask takes the new task's ID here. On an exception before this point the
+                ' Catch block sets the ID, logs it, and DoSetTask_TaskException records it under
+                ' that task's ID.
                 With Me.FMySyncTask
                     .TaskID = newSyncCtrl.AcClientSocketSyncID
                     .TaskName = newSyncCtrl.AcClientSocketSyncID
@@ -508,6 +517,7 @@ Public Class cli40060ProcessManager
                 Me.gcRunningTask.Controls.Add(newSyncCtrl)
             End If
         Catch ex As Exception
+            Me.FMySyncTask.TaskID = sTaskID
             SmartFileLogger.Instance.WriteToLog(String.Format("Error: {0}{1}{1}{2}", Me.FMySyncTask.TaskID, vbNewLine, ex.Message), "DoExecuteTask")
 
             ' The timer was turned off above, and on this path this is the only line that turns it
@@ -519,7 +529,16 @@ Public Class cli40060ProcessManager
     End Sub
     Private Sub DoCleanUpControlAndHandler()
         ' This removes the previous sync control from the group, so only one is shown at a time.
+        Dim oOldCtrls(Me.gcRunningTask.Controls.Count - 1) As Control
+        Me.gcRunningTask.Controls.CopyTo(oOldCtrls, 0)
         Me.gcRunningTask.Controls.Clear()
+        For Each oOldCtrl As Control In oOldCtrls
+            Dim oOldSyncCtrl As SmartSyncControlBase = TryCast(oOldCtrl, SmartSyncControlBase)
+            If oOldSyncCtrl IsNot Nothing Then
+                RemoveHandler oOldSyncCtrl.ProcessFinalizedEvent, AddressOf DoProcessFinalized
+            End If
+            oOldCtrl.Dispose()
+        Next
     End Sub
     Private Sub btnExecuteTaskManual_Click(sender As Object, e As EventArgs) Handles btnExecuteTaskManual.Click
         ' Negative row handles are not data rows, so the focused handle must be zero or more. No
@@ -697,9 +716,9 @@ Public Class cli40060ProcessManager
                 sRowTaskManager.Item("TaskLog") = paramErrorLog
                 sRowTaskManager.Item("TaskStartTime") = Me.FMySyncTask.TaskStartTime
                 ' A failed start gets Now as its end time and is marked executed and not running.
-                ' TaskNextRunDateTime is not changed, so a task that failed while due is due again
-                ' at once.
+                ' TaskNextRunDateTime moves on by the row's TaskAutoRunInMinute.
                 sRowTaskManager.Item("TaskEndTime") = Now
+                sRowTaskManager.Item("TaskNextRunDateTime") = Now.AddMinutes(Convert.ToInt32(sRowTaskManager.Item("TaskAutoRunInMinute")))
                 sRowTaskManager.Item("TaskTriggerMethod") = Me.FMySyncTask.TaskTriggerMethod
                 sRowTaskManager.Item("TaskIsExecuted") = "Y"
                 sRowTaskManager.Item("TaskIsRunning") = "N"
