@@ -168,7 +168,11 @@ Public Class cli40070ProcessManagerVisual
                 ' TaskNextRunDateTime.
                 Dim dRows() As DataRow = dtSyncDetail.Select("", "SyncAutoRunEnabled, SyncAutoRunInMinute, AcClientSocketSyncID")
                 For Each dRow As DataRow In dRows
-                    DoAddTask(dRow, TaskNextRunDateTime_BaseTime)
+                    Try
+                        DoAddTask(dRow, TaskNextRunDateTime_BaseTime)
+                    Catch exRow As Exception
+                        SmartFileLogger.Instance.WriteToLog(String.Format("{0}", exRow.Message), "DoInitTask")
+                    End Try
                 Next
                 'Add Fresh Start for FMySyncTask
                 FMySyncTask.TaskID = "Ready"
@@ -386,7 +390,12 @@ Public Class cli40070ProcessManagerVisual
                 ' The timer is turned off first so that a tick cannot start a second task while
                 ' this one is being set up.
                 Me.tmrTaskExecutor.Enabled = False
-                Me.DoCleanUpControlAndHandler()
+                ' A control whose run has not finalized stays subscribed, so its row is still updated.
+                If FMySyncTask.TaskIsRunning Then
+                    Me.gcRunningTask.Controls.Clear()
+                Else
+                    Me.DoCleanUpControlAndHandler()
+                End If
 
                 Dim mySyncControl As Object = Nothing
                 If (_pTaskID = "POSDiscountType") Then
@@ -529,6 +538,7 @@ Public Class cli40070ProcessManagerVisual
                 Me.gcRunningTask.Controls.Add(mySyncControl)
             End If
         Catch ex As Exception
+            FMySyncTask.TaskID = _pTaskID
             SmartFileLogger.Instance.WriteToLog(String.Format("Error: {0}{1}{1}{2}", FMySyncTask.TaskID, vbCrLf, ex.Message), "DoExecuteTask")
             ' The timer is turned back on here because DoProcessFinalized will not run for a task
             ' that failed to start.
@@ -540,6 +550,13 @@ Public Class cli40070ProcessManagerVisual
     Private Sub DoCleanUpControlAndHandler()
         ' Only the previous task's control is removed, so at most one sync control is docked in
         ' the panel.
+        For i As Integer = Me.gcRunningTask.Controls.Count - 1 To 0 Step -1
+            Dim oCtrl As Control = Me.gcRunningTask.Controls(i)
+            If (TypeOf oCtrl Is SmartSyncControlBase) Then
+                RemoveHandler CType(oCtrl, SmartSyncControlBase).ProcessFinalizedEvent, AddressOf DoProcessFinalized
+            End If
+            oCtrl.Dispose()
+        Next
         Me.gcRunningTask.Controls.Clear()
     End Sub
 #End Region
@@ -711,6 +728,7 @@ Public Class cli40070ProcessManagerVisual
                 drCurrent.Item("TaskLog") = paramErrorLog
                 drCurrent.Item("TaskStartTime") = FMySyncTask.TaskStartTime
                 drCurrent.Item("TaskEndTime") = Now()
+                drCurrent.Item("TaskNextRunDateTime") = Now().AddMinutes(Convert.ToInt32(drCurrent.Item("TaskAutoRunInMinute")))
                 drCurrent.Item("TaskTriggerMethod") = FMySyncTask.TaskTriggerMethod
                 ' "Y" with TaskIsRunning "N" keeps the row eligible for the timer's Select.
                 drCurrent.Item("TaskIsExecuted") = "Y"
