@@ -64,14 +64,14 @@ Public Class cli90070SyncStock
             cmd.SetParameter("SyncStartTime", MyProcessStartTime)
             cmd.SetParameter("SyncEndTime", Now)
 
-            If ProcessLog.Text = String.Empty Then
+            If lErrMsgLst.Text = String.Empty Then
                 cmd.SetParameter("SyncStatus", SmartSyncControl.ProcessStatusEnum.Success.ToString)
             Else
                 cmd.SetParameter("SyncStatus", SmartSyncControl.ProcessStatusEnum.Failed.ToString)
             End If
 
             cmd.SetParameter("SyncTriggerMethod", Me.ProcessTriggerMethod.ToString)
-            cmd.SetParameter("SyncLog", ProcessLog.Text)
+            cmd.SetParameter("SyncLog", lErrMsgLst.Text)
 
             cmd.ExecuteNonQueryCommand(lErrMsgLst)
             cmd = Nothing
@@ -107,7 +107,7 @@ Public Class cli90070SyncStock
                     .EnableRaisingEvents = True
                 End With
             Catch ex As Exception
-
+                SmartFileLogger.Instance.WriteToLog(String.Format("Failed to start batch command watcher. Task: {0}{1}{2}", Me.AcClientSocketSyncID, vbCrLf, ex.Message), "cli90070SyncStock_Load", "", "")
             End Try
 
             ' Ticks every 1000 ms. System.Timers.Timer raises Elapsed on a thread-pool thread, not
