@@ -45,15 +45,15 @@ Public Class cli90090SyncPromotion
             Me.FEnabledSyncThreadToken = True
 
             Try
-                ' If this setup throws, the watcher stays off, but the timer below is still
-                ' created.
+                ' If this setup throws, the error is logged and the watcher stays off, but the
+                ' timer below is still created.
                 Me.FMySmartSyncFileManager = New SmartSyncFileManager("Promotion")
                 With Me.fsWatcherBatchCommand
                     .Path = Me.FMySmartSyncFileManager.TargetSyncCommandDirectory
                     .EnableRaisingEvents = True
                 End With
             Catch ex As System.Exception
-
+                SmartFileLogger.Instance.WriteToLog(String.Format("Failed to start batch command watcher. Task: {0}{1}{2}", Me.AcClientSocketSyncID, vbCrLf, ex.Message), "cli90090SyncPromotion_Load", "", "")
             End Try
 
             ' Ticks every 1000 ms on a thread-pool thread, not the UI thread.
