@@ -31,7 +31,7 @@ Partial Public Class SyncPOSDataBackup
         strStatus = String.Format("Backup AcLalamoveDODocumentNo...")
         InvokeIfRequired_lblProgressStatus(lblProgressStatus, strStatus)
 
-        ' Gets a fresh list for the select, so its messages stay apart from erscMaster.
+        ' Gets a fresh list for the select. Its messages are copied into erscMaster below.
         seterrormsg = New SmartClientSocket.SmartAccountingClientSocket.SmartAccErrMsgList
         Dim oSelectData = New SmartSQLClientCommand("EXEC pfSyncBackupAcLalamoveDODocumentNoSelect ")
         dtbSelect = oSelectData.ExecuteDataTable(seterrormsg)
