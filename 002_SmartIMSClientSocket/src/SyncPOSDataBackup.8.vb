@@ -30,7 +30,8 @@ Partial Public Class SyncPOSDataBackup
 
             ' Fetched once per run, not per row, because the procedure signature does not change
             ' inside the loop.
-            Dim dtSrv As DataTable = GetServerStoredProcParameters("pfSyncPOS_SysSettingAddNewUpdateExists")
+            Dim dtSrv As DataTable = GetServerStoredProcParameters("pfSyncPOS_SysSettingAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
 
             For Each rowSrc As DataRow In dt.Rows
                 iCounterLoop += 1
@@ -147,7 +148,8 @@ Partial Public Class SyncPOSDataBackup
 
             ' Fetched once per run, not per row, because the procedure signature does not change
             ' inside the loop.
-            Dim dtSrv As DataTable = GetServerStoredProcParameters("pfSyncPOS_SysLogUserActivityAddNewUpdateExists")
+            Dim dtSrv As DataTable = GetServerStoredProcParameters("pfSyncPOS_SysLogUserActivityAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
 
             For Each rowSrc As DataRow In dt.Rows
                 iCounterLoop += 1
@@ -242,6 +244,15 @@ Partial Public Class SyncPOSDataBackup
         Dim dt As DataTable = soTbl.ExecuteDataTable(ers)
 
         Return dt
+    End Function
+
+    ''' <summary>
+    ''' Same as above, but lookup errors are added to ers.
+    ''' </summary>
+    Private Function GetServerStoredProcParameters(paramStoredProcName As String, ByRef ers As SmartAccErrMsgList) As DataTable
+        Dim soTbl As New SmartCommand("EXEC pfUtilGetStoredProcParameters @StoredProcName#s")
+        soTbl.SetParameter("StoredProcName", paramStoredProcName)
+        Return soTbl.ExecuteDataTable(ers)
     End Function
 End Class
 
