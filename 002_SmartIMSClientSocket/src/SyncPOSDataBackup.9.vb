@@ -29,7 +29,8 @@ Partial Public Class SyncPOSDataBackup
             If iMax <> 0 Then
                 Dim dtSProcPar As DataTable
                 ' Fetched once per table, and only when there are rows to send.
-                dtSProcPar = GetServerStoredProcParameters("pfSyncPOS_SysTerminalSettingAddNewUpdateExists") ' Execute StoredProc At Server
+                dtSProcPar = GetServerStoredProcParameters("pfSyncPOS_SysTerminalSettingAddNewUpdateExists", erscMaster) ' Execute StoredProc At Server
+                If erscMaster.Count > 0 Then Exit Sub
                 For Each drMaster As DataRow In dt.Rows
 
                     i = i + 1 'increase counter
@@ -143,7 +144,8 @@ Partial Public Class SyncPOSDataBackup
 
             If iMax <> 0 Then
                 Dim dtSProcPar As DataTable
-                dtSProcPar = GetServerStoredProcParameters("pfSyncPOS_SysSettingAddNewUpdateExists") ' Execute StoredProc At Server
+                dtSProcPar = GetServerStoredProcParameters("pfSyncPOS_SysSettingAddNewUpdateExists", erscMaster) ' Execute StoredProc At Server
+                If erscMaster.Count > 0 Then Exit Sub
                 For Each drMaster As DataRow In dt.Rows
 
                     i = i + 1 'increase counter
@@ -224,6 +226,15 @@ Partial Public Class SyncPOSDataBackup
     ''' </summary>
     Private Function GetServerStoredProcParameters(paramStoredProcName As String) As DataTable
         Dim eRsc As New SmartAccErrMsgList
+        Dim sqlCommand As New SmartCommand("EXEC pfUtilGetStoredProcParameters @StoredProcName#s")
+        sqlCommand.SetParameter("StoredProcName", paramStoredProcName)
+        Return sqlCommand.ExecuteDataTable(eRsc)
+    End Function
+
+    ''' <summary>
+    ''' Same as above, but lookup errors are added to eRsc.
+    ''' </summary>
+    Private Function GetServerStoredProcParameters(paramStoredProcName As String, ByRef eRsc As SmartAccErrMsgList) As DataTable
         Dim sqlCommand As New SmartCommand("EXEC pfUtilGetStoredProcParameters @StoredProcName#s")
         sqlCommand.SetParameter("StoredProcName", paramStoredProcName)
         Return sqlCommand.ExecuteDataTable(eRsc)
