@@ -45,22 +45,23 @@ Partial Public Class SyncPOSDataBackup
             ' Parameter lists for the server procedures are fetched once per run and reused for
             ' every document and child row.
             Dim dtCSMAddNewUpdateExists As DataTable
-            dtCSMAddNewUpdateExists = GetServerStoredProcParameters("pfSyncPOS_AcCSMAddNewUpdateExists")
+            dtCSMAddNewUpdateExists = GetServerStoredProcParameters("pfSyncPOS_AcCSMAddNewUpdateExists", erscMaster)
 
             Dim dtCSMPaymentAddNewUpdateExists As DataTable
-            dtCSMPaymentAddNewUpdateExists = GetServerStoredProcParameters("pfSyncPOS_AcCSMPaymentAddNewUpdateExists")
+            dtCSMPaymentAddNewUpdateExists = GetServerStoredProcParameters("pfSyncPOS_AcCSMPaymentAddNewUpdateExists", erscMaster)
 
             Dim dtCSDAddNewUpdateExists As DataTable
-            dtCSDAddNewUpdateExists = GetServerStoredProcParameters("pfSyncPOS_AcCSDAddNewUpdateExists")
+            dtCSDAddNewUpdateExists = GetServerStoredProcParameters("pfSyncPOS_AcCSDAddNewUpdateExists", erscMaster)
 
             Dim dtCSDItemBonusPointPlanAddNewUpdateExists As DataTable
-            dtCSDItemBonusPointPlanAddNewUpdateExists = GetServerStoredProcParameters("pfSyncPOS_AcCSDItemBonusPointPlanAddNewUpdateExists")
+            dtCSDItemBonusPointPlanAddNewUpdateExists = GetServerStoredProcParameters("pfSyncPOS_AcCSDItemBonusPointPlanAddNewUpdateExists", erscMaster)
 
             Dim dtPromotionTypeAddNewUpdateExists As DataTable
-            dtPromotionTypeAddNewUpdateExists = GetServerStoredProcParameters("pfSyncPOS_AcCSDPromotionTypeAddNewUpdateExists")
+            dtPromotionTypeAddNewUpdateExists = GetServerStoredProcParameters("pfSyncPOS_AcCSDPromotionTypeAddNewUpdateExists", erscMaster)
 
             Dim dtStockRemarkAddNewUpdateExists As DataTable
-            dtStockRemarkAddNewUpdateExists = GetServerStoredProcParameters("pfSyncPOS_AcCSDStockRemarkAddNewUpdateExists")
+            dtStockRemarkAddNewUpdateExists = GetServerStoredProcParameters("pfSyncPOS_AcCSDStockRemarkAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
 
             ' Each document is sent and marked on its own, so one failed document does not stop
             ' the marking of later ones.
@@ -473,7 +474,11 @@ Partial Public Class SyncPOSDataBackup
 
         ' The parameter list is fetched once and reused for every deleted quotation.
         Dim dtPOSCSMDelete As DataTable
-        dtPOSCSMDelete = GetServerStoredProcParameters("pfSyncPOS_AcCSMDelete")
+        dtPOSCSMDelete = GetServerStoredProcParameters("pfSyncPOS_AcCSMDelete", e)
+        If e.Count > 0 Then
+            erscMaster.Add(e.Text)
+            Exit Sub
+        End If
 
         For Each dr As DataRow In dtSource.Rows
 
@@ -578,7 +583,8 @@ Partial Public Class SyncPOSDataBackup
 
             ' Fetched once per run and reused for every audit row.
             Dim dtAuditTrackAddNewUpdateExists As DataTable
-            dtAuditTrackAddNewUpdateExists = GetServerStoredProcParameters("pfSyncPOS_AcAuditTrackAddNewUpdateExists")
+            dtAuditTrackAddNewUpdateExists = GetServerStoredProcParameters("pfSyncPOS_AcAuditTrackAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
 
             For Each dr As DataRow In dtSource.Rows
 
