@@ -42,7 +42,8 @@ Partial Public Class SyncPOSDataBackup
 
         ' Read once per table and reused for every row. The call text is built from this list, so
         ' it follows the server procedure's current parameters.
-        Dim ldtParam As DataTable = GetServerStoredProcParameters($"pfSyncPOS_AcAuditTrailDAddNewUpdateExists")
+        Dim ldtParam As DataTable = GetServerStoredProcParameters($"pfSyncPOS_AcAuditTrailDAddNewUpdateExists", erscMaster)
+        If erscMaster.Count > 0 Then Exit Sub
 
         For Each ldrTemp As DataRow In ldtTemp.Rows
 
@@ -166,7 +167,8 @@ Partial Public Class SyncPOSDataBackup
 
         If lintCnt = 0 Then Exit Sub
 
-        Dim ldtParam As DataTable = GetServerStoredProcParameters($"pfSyncPOS_AcAuditTrailMAddNewUpdateExists")
+        Dim ldtParam As DataTable = GetServerStoredProcParameters($"pfSyncPOS_AcAuditTrailMAddNewUpdateExists", erscMaster)
+        If erscMaster.Count > 0 Then Exit Sub
 
         For Each ldrTemp As DataRow In ldtTemp.Rows
 
@@ -267,7 +269,8 @@ Partial Public Class SyncPOSDataBackup
 
         If lintCnt = 0 Then Exit Sub
 
-        Dim ldtParam As DataTable = GetServerStoredProcParameters($"pfSyncPOS_AcCshCntAddNewUpdateExists")
+        Dim ldtParam As DataTable = GetServerStoredProcParameters($"pfSyncPOS_AcCshCntAddNewUpdateExists", erscMaster)
+        If erscMaster.Count > 0 Then Exit Sub
 
         For Each ldrTemp As DataRow In ldtTemp.Rows
 
@@ -371,7 +374,8 @@ Partial Public Class SyncPOSDataBackup
 
         If lintCnt = 0 Then Exit Sub
 
-        Dim ldtParam As DataTable = GetServerStoredProcParameters($"pfSyncPOS_AcCshCntDAddNewUpdateExists")
+        Dim ldtParam As DataTable = GetServerStoredProcParameters($"pfSyncPOS_AcCshCntDAddNewUpdateExists", erscMaster)
+        If erscMaster.Count > 0 Then Exit Sub
 
         For Each ldrTemp As DataRow In ldtTemp.Rows
 
@@ -477,7 +481,8 @@ Partial Public Class SyncPOSDataBackup
 
         If lintCnt = 0 Then Exit Sub
 
-        Dim ldtParam As DataTable = GetServerStoredProcParameters($"pfSyncPOS_AcCshInOutAddNewUpdateExists")
+        Dim ldtParam As DataTable = GetServerStoredProcParameters($"pfSyncPOS_AcCshInOutAddNewUpdateExists", erscMaster)
+        If erscMaster.Count > 0 Then Exit Sub
 
         For Each ldrTemp As DataRow In ldtTemp.Rows
 
