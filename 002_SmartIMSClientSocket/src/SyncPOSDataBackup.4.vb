@@ -60,7 +60,8 @@ Partial Public Class SyncPOSDataBackup
         End If
 
         'Retrieve Server table schema.
-        zServerDt = GetServerStoredProcParameters("pfSyncPOS_AcCSMCouponAwardAddNewUpdateExists")
+        zServerDt = GetServerStoredProcParameters("pfSyncPOS_AcCSMCouponAwardAddNewUpdateExists", erscMaster)
+        If erscMaster.Count > 0 Then Exit Sub
 
         For Each zRow As DataRow In M_BCU_TBL.Rows
             zRPos = zRPos + 1
@@ -197,7 +198,8 @@ Partial Public Class SyncPOSDataBackup
         End If
 
         'Retrieve Server table schema.
-        zServerDt = GetServerStoredProcParameters("pfSyncPOS_AcCSMFullTaxInvAddNewUpdateExists")
+        zServerDt = GetServerStoredProcParameters("pfSyncPOS_AcCSMFullTaxInvAddNewUpdateExists", erscMaster)
+        If erscMaster.Count > 0 Then Exit Sub
 
         For Each zRow As DataRow In M_BCU_TBL.Rows
             zRPos = zRPos + 1
@@ -309,7 +311,8 @@ Partial Public Class SyncPOSDataBackup
         End If
 
         'Retrieve Server table schema.
-        zServerDt = GetServerStoredProcParameters("pfSyncPOS_AcCSMInCardPrePaidTrxAddNewUpdateExists")
+        zServerDt = GetServerStoredProcParameters("pfSyncPOS_AcCSMInCardPrePaidTrxAddNewUpdateExists", erscMaster)
+        If erscMaster.Count > 0 Then Exit Sub
 
         For Each zRow As DataRow In M_BCU_TBL.Rows
             zRPos = zRPos + 1
@@ -421,7 +424,8 @@ Partial Public Class SyncPOSDataBackup
         End If
 
         'Retrieve Server table schema.
-        zServerDt = GetServerStoredProcParameters("pfSyncPOS_AcCSMInCardStampTrxAddNewUpdateExists")
+        zServerDt = GetServerStoredProcParameters("pfSyncPOS_AcCSMInCardStampTrxAddNewUpdateExists", erscMaster)
+        If erscMaster.Count > 0 Then Exit Sub
 
         For Each zRow As DataRow In M_BCU_TBL.Rows
             zRPos = zRPos + 1
@@ -536,7 +540,8 @@ Partial Public Class SyncPOSDataBackup
         End If
 
         'Retrieve Server table schema.
-        zServerDt = GetServerStoredProcParameters("pfSyncPOS_AcCSMPaymentSettleAddNewUpdateExists")
+        zServerDt = GetServerStoredProcParameters("pfSyncPOS_AcCSMPaymentSettleAddNewUpdateExists", erscMaster)
+        If erscMaster.Count > 0 Then Exit Sub
 
         For Each zRow As DataRow In M_BCU_TBL.Rows
             zRPos = zRPos + 1
