@@ -55,7 +55,8 @@ Partial Public Class SyncPOSDataBackup
                 Exit Sub
             End If
             ' Fetched once per table, not per row. Every row reuses the same parameter list.
-            dt = GetServerStoredProcParameters("pfSyncPOS_AcHomeDeliveryServiceOrderMAddNewUpdateExists")
+            dt = GetServerStoredProcParameters("pfSyncPOS_AcHomeDeliveryServiceOrderMAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each r As System.Data.DataRow In AcHomeDeliveryServiceOrderM.Rows
                 I += 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -179,7 +180,8 @@ Partial Public Class SyncPOSDataBackup
                 Exit Sub
             End If
             ' Fetched once and only when rows are pending.
-            dt = GetServerStoredProcParameters("pfSyncPOS_AcInCardRenewAddNewUpdateExists")
+            dt = GetServerStoredProcParameters("pfSyncPOS_AcInCardRenewAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each r As System.Data.DataRow In AcInCardRenew.Rows
                 I += 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -283,7 +285,8 @@ Partial Public Class SyncPOSDataBackup
             End If
 
             ' Fetched once and only when rows are pending.
-            dt = GetServerStoredProcParameters("pfSyncPOS_AcLalamoveDeliveryOrderDAddNewUpdateExists")
+            dt = GetServerStoredProcParameters("pfSyncPOS_AcLalamoveDeliveryOrderDAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each r As System.Data.DataRow In AcLalamoveDeliveryOrderD.Rows
                 I += 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -388,7 +391,8 @@ Partial Public Class SyncPOSDataBackup
                 Exit Sub
             End If
             ' Fetched once and only when rows are pending.
-            dt = GetServerStoredProcParameters("pfSyncPOS_AcLalamoveDeliveryOrderMAddNewUpdateExists")
+            dt = GetServerStoredProcParameters("pfSyncPOS_AcLalamoveDeliveryOrderMAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each r As System.Data.DataRow In AcLalamoveDeliveryOrderM.Rows
                 I += 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -489,7 +493,8 @@ Partial Public Class SyncPOSDataBackup
             End If
 
             ' Fetched once and only when rows are pending.
-            dt = GetServerStoredProcParameters("pfSyncPOS_AcLalamoveDODocumentNoAddNewUpdateExists")
+            dt = GetServerStoredProcParameters("pfSyncPOS_AcLalamoveDODocumentNoAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each r As System.Data.DataRow In AcLalamoveDODocumentNo.Rows
                 I += 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
