@@ -26,7 +26,8 @@ Partial Public Class SyncPOSDataBackup
             If intTot = 0 Then Exit Sub
             ' The server procedure's parameter list is fetched once per table and reused for every
             ' row.
-            Dim dt As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcLalamoveDoQuotationAddNewUpdateExists")
+            Dim dt As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcLalamoveDoQuotationAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
 
             For Each drw As DataRow In dtData.Rows
                 intCount += 1
@@ -147,7 +148,8 @@ Partial Public Class SyncPOSDataBackup
             Dim intCount As Integer = 0
             Dim intTot As Integer = dtData.Rows.Count
             If intTot = 0 Then Exit Sub
-            Dim dt As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcLalamoveDriverAddNewUpdateExists")
+            Dim dt As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcLalamoveDriverAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
 
             For Each drw As DataRow In dtData.Rows
                 intCount += 1
@@ -250,7 +252,8 @@ Partial Public Class SyncPOSDataBackup
             Dim intCount As Integer = 0
             Dim intTot As Integer = dtData.Rows.Count
             If intTot = 0 Then Exit Sub
-            Dim dt As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcMagentoOrderVoucherAddNewUpdateExists")
+            Dim dt As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcMagentoOrderVoucherAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
 
             For Each drw As DataRow In dtData.Rows
                 intCount += 1
@@ -347,7 +350,8 @@ Partial Public Class SyncPOSDataBackup
             Dim intCount As Integer = 0
             Dim intTot As Integer = dtData.Rows.Count
             If intTot = 0 Then Exit Sub
-            Dim dt As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcMagentoOrderDAddNewUpdateExists")
+            Dim dt As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcMagentoOrderDAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
 
             For Each drw As DataRow In dtData.Rows
                 intCount += 1
@@ -445,7 +449,8 @@ Partial Public Class SyncPOSDataBackup
             Dim intCount As Integer = 0
             Dim intTot As Integer = dtData.Rows.Count
             If intTot = 0 Then Exit Sub
-            Dim dt As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcMagentoOrderMAddNewUpdateExists")
+            Dim dt As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcMagentoOrderMAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
 
             For Each drw As DataRow In dtData.Rows
                 intCount += 1
