@@ -37,7 +37,8 @@ Partial Public Class SyncPOSDataBackup
             Else
                 ' The parameter list is fetched once per table, before the loop, and reused for
                 ' every row. It drives both the argument list and the values set below.
-                Dim dtb As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcRazerRMSExceptionalTrxRecordsAddNewUpdateExists")
+                Dim dtb As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcRazerRMSExceptionalTrxRecordsAddNewUpdateExists", erscMaster)
+                If erscMaster.Count > 0 Then Exit Sub
                 For Each rowMaster As DataRow In dtbMaster.Rows
                     IntFRunNo = IntFRunNo + 1
                     InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -156,7 +157,8 @@ Partial Public Class SyncPOSDataBackup
             If IntFRunCount = 0 Then
 
             Else
-                Dim dtb As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcRazerRMSUploadTNGTrxRecordsAddNewUpdateExists")
+                Dim dtb As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcRazerRMSUploadTNGTrxRecordsAddNewUpdateExists", erscMaster)
+                If erscMaster.Count > 0 Then Exit Sub
                 For Each rowMaster As DataRow In dtbMaster.Rows
                     IntFRunNo = IntFRunNo + 1
                     InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -247,7 +249,8 @@ Partial Public Class SyncPOSDataBackup
             If IntFRunCount = 0 Then
 
             Else
-                Dim dtb As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_SysDocNoAddNewUpdateExists")
+                Dim dtb As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_SysDocNoAddNewUpdateExists", erscMaster)
+                If erscMaster.Count > 0 Then Exit Sub
                 For Each rowMaster As DataRow In dtbMaster.Rows
                     IntFRunNo = IntFRunNo + 1
                     InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -338,7 +341,8 @@ Partial Public Class SyncPOSDataBackup
             If IntFRunCount = 0 Then
 
             Else
-                Dim dtb As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_SysLogAPITrxRowAddNewUpdateExists")
+                Dim dtb As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_SysLogAPITrxRowAddNewUpdateExists", erscMaster)
+                If erscMaster.Count > 0 Then Exit Sub
                 For Each rowMaster As DataRow In dtbMaster.Rows
                     IntFRunNo = IntFRunNo + 1
                     InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -425,7 +429,8 @@ Partial Public Class SyncPOSDataBackup
             If IntFRunCount = 0 Then
 
             Else
-                Dim dtb As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_SysLogCreditCardTerminalAddNewUpdateExists")
+                Dim dtb As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_SysLogCreditCardTerminalAddNewUpdateExists", erscMaster)
+                If erscMaster.Count > 0 Then Exit Sub
                 For Each rowMaster As DataRow In dtbMaster.Rows
                     IntFRunNo = IntFRunNo + 1
                     InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
