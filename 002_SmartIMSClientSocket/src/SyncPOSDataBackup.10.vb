@@ -152,12 +152,13 @@ Partial Public Class SyncPOSDataBackup
             If y <> 0 Then
                 ' Parameter metadata for each upload procedure is read once here and reused for
                 ' every document and child row.
-                Dim dtbl_AcCSMAddNewUpdateExists_Parameters As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSMAddNewUpdateExists")
-                Dim dtbl_AcCSMPaymentAddNewUpdateExists_Parameters As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSMPaymentAddNewUpdateExists")
-                Dim dtbl_AcCSDAddNewUpdateExists_Parameters As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSDAddNewUpdateExists")
-                Dim dtbl_AcCSDItemBonusPointPlanAddNewUpdateExists_Parameters As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSDItemBonusPointPlanAddNewUpdateExists")
-                Dim dtbl_ACCSDPromotionTypeAddNewUpdateExists_Parameters As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSDPromotionTypeAddNewUpdateExists")
-                Dim dtbl_AcCSDStockRemarkAddNewUpdateExists_Parameters As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSDStockRemarkAddNewUpdateExists")
+                Dim dtbl_AcCSMAddNewUpdateExists_Parameters As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSMAddNewUpdateExists", erscMaster)
+                Dim dtbl_AcCSMPaymentAddNewUpdateExists_Parameters As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSMPaymentAddNewUpdateExists", erscMaster)
+                Dim dtbl_AcCSDAddNewUpdateExists_Parameters As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSDAddNewUpdateExists", erscMaster)
+                Dim dtbl_AcCSDItemBonusPointPlanAddNewUpdateExists_Parameters As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSDItemBonusPointPlanAddNewUpdateExists", erscMaster)
+                Dim dtbl_ACCSDPromotionTypeAddNewUpdateExists_Parameters As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSDPromotionTypeAddNewUpdateExists", erscMaster)
+                Dim dtbl_AcCSDStockRemarkAddNewUpdateExists_Parameters As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSDStockRemarkAddNewUpdateExists", erscMaster)
+                If erscMaster.Count > 0 Then Exit Sub
 
                 ' Each pass builds the scripts for one document, runs them, and then marks that
                 ' document.
