@@ -34,7 +34,8 @@ Partial Public Class SyncPOSDataBackup
         ' fetched.
         If iCount2 = 0 Then Exit Sub
         ' The parameter list is read once per table and reused for every row.
-        Dim dtColParams As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcAuditTrackAddNewUpdateExists")
+        Dim dtColParams As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcAuditTrackAddNewUpdateExists", erscMaster)
+        If erscMaster.Count > 0 Then Exit Sub
         For Each dr As DataRow In dt.Rows
             iCount = iCount + 1
 
@@ -146,7 +147,8 @@ Partial Public Class SyncPOSDataBackup
         Dim iCount As Integer = 0
         Dim iCount2 As Integer = dt.Rows.Count
         If iCount2 = 0 Then Exit Sub
-        Dim dtColParams As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcAuditTrailDAddNewUpdateExists")
+        Dim dtColParams As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcAuditTrailDAddNewUpdateExists", erscMaster)
+        If erscMaster.Count > 0 Then Exit Sub
         For Each dr As DataRow In dt.Rows
             iCount = iCount + 1
 
@@ -236,7 +238,8 @@ Partial Public Class SyncPOSDataBackup
         Dim iCount As Integer = 0
         Dim iCount2 As Integer = dt.Rows.Count
         If iCount2 = 0 Then Exit Sub
-        Dim dtColParams As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcAuditTrailMAddNewUpdateExists")
+        Dim dtColParams As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcAuditTrailMAddNewUpdateExists", erscMaster)
+        If erscMaster.Count > 0 Then Exit Sub
         For Each dr As DataRow In dt.Rows
             iCount = iCount + 1
 
@@ -327,7 +330,8 @@ Partial Public Class SyncPOSDataBackup
         Dim iCount As Integer = 0
         Dim iCount2 As Integer = dt.Rows.Count
         If iCount2 = 0 Then Exit Sub
-        Dim dtColParams As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcCshCntAddNewUpdateExists")
+        Dim dtColParams As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcCshCntAddNewUpdateExists", erscMaster)
+        If erscMaster.Count > 0 Then Exit Sub
         For Each dr As DataRow In dt.Rows
             iCount = iCount + 1
 
@@ -419,7 +423,8 @@ Partial Public Class SyncPOSDataBackup
         Dim iCount As Integer = 0
         Dim iCount2 As Integer = dt.Rows.Count
         If iCount2 = 0 Then Exit Sub
-        Dim dtColParams As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcCshCntDAddNewUpdateExists")
+        Dim dtColParams As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcCshCntDAddNewUpdateExists", erscMaster)
+        If erscMaster.Count > 0 Then Exit Sub
         For Each dr As DataRow In dt.Rows
             iCount = iCount + 1
 
