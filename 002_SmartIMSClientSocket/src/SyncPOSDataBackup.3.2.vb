@@ -39,7 +39,8 @@ Partial Public Class SyncPOSDataBackup
             End If
 
             ' Parameter metadata is read once per table and reused for every row.
-            Dim dtCallStoredProc As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCshInOutAddNewUpdateExists")
+            Dim dtCallStoredProc As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCshInOutAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each drMaster As DataRow In dtSelectMaster1.Rows
                 nRec = nRec + 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -155,7 +156,8 @@ Partial Public Class SyncPOSDataBackup
             End If
 
             ' Read once before the loop and shared by all coupon rows.
-            Dim dtCallStoredProc As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSMCouponAwardAddNewUpdateExists")
+            Dim dtCallStoredProc As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSMCouponAwardAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each drMaster As DataRow In dtSelectMaster1.Rows
                 nRec = nRec + 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -256,7 +258,8 @@ Partial Public Class SyncPOSDataBackup
             End If
 
             ' Read once before the loop and shared by all invoice rows.
-            Dim dtCallStoredProc As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSMFullTaxInvAddNewUpdateExists")
+            Dim dtCallStoredProc As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSMFullTaxInvAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each drMaster As DataRow In dtSelectMaster1.Rows
                 nRec = nRec + 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -354,7 +357,8 @@ Partial Public Class SyncPOSDataBackup
             End If
 
             ' Read once before the loop and shared by all prepaid rows.
-            Dim dtCallStoredProc As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSMInCardPrePaidTrxAddNewUpdateExists")
+            Dim dtCallStoredProc As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSMInCardPrePaidTrxAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each drMaster As DataRow In dtSelectMaster1.Rows
                 nRec = nRec + 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -451,7 +455,8 @@ Partial Public Class SyncPOSDataBackup
             End If
 
             ' Read once before the loop and shared by all stamp rows.
-            Dim dtCallStoredProc As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSMInCardStampTrxAddNewUpdateExists")
+            Dim dtCallStoredProc As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSMInCardStampTrxAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each drMaster As DataRow In dtSelectMaster1.Rows
                 nRec = nRec + 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
