@@ -52,7 +52,8 @@ Partial Public Class SyncPOSDataBackup
             ' SmartCommandParam column gives the placeholder text for the EXEC list,
             ' PARAMETER_NAME_ONLY is matched against row columns, and ORDINAL_POSITION gives the
             ' order.
-            Dim dtParam As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcCSMPaymentSettleAddNewUpdateExists")
+            Dim dtParam As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcCSMPaymentSettleAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each rowMaster As DataRow In dtBackup.Rows
                 iLoopCtr = iLoopCtr + 1
                 ' Position steps by one per row, so while the third of ten rows is sent the bar
@@ -179,7 +180,8 @@ Partial Public Class SyncPOSDataBackup
             If iLoopCount = 0 Then Exit Sub
 
 
-            Dim dtParam As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcCSMRazerDirectPaymentLinkAddNewUpdateExists")
+            Dim dtParam As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcCSMRazerDirectPaymentLinkAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each rowMaster As DataRow In dtBackup.Rows
                 iLoopCtr = iLoopCtr + 1
                 Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -275,7 +277,8 @@ Partial Public Class SyncPOSDataBackup
             If iLoopCount = 0 Then Exit Sub
 
 
-            Dim dtParam As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcCSMRazerMerchantServicesAddNewUpdateExists")
+            Dim dtParam As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcCSMRazerMerchantServicesAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each rowMaster As DataRow In dtBackup.Rows
                 iLoopCtr = iLoopCtr + 1
                 Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -369,7 +372,8 @@ Partial Public Class SyncPOSDataBackup
             If iLoopCount = 0 Then Exit Sub
 
 
-            Dim dtParam As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcCSMSurveyResultAddNewUpdateExists")
+            Dim dtParam As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcCSMSurveyResultAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each rowMaster As DataRow In dtBackup.Rows
                 iLoopCtr = iLoopCtr + 1
                 Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -467,7 +471,8 @@ Partial Public Class SyncPOSDataBackup
             If iLoopCount = 0 Then Exit Sub
 
 
-            Dim dtParam As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcDeliveryOrderStatusHistoryAddNewUpdateExists")
+            Dim dtParam As DataTable = Me.GetServerStoredProcParameters("pfSyncPOS_AcDeliveryOrderStatusHistoryAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each rowMaster As DataRow In dtBackup.Rows
                 iLoopCtr = iLoopCtr + 1
                 Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
