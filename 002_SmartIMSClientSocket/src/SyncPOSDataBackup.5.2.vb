@@ -40,7 +40,8 @@ Partial Public Class SyncPOSDataBackup
 
             ' Fetched once per table, not per row. The ORDINAL_POSITION, SmartCommandParam and
             ' PARAMETER_NAME_ONLY columns drive both the EXEC text and the values bound below.
-            Dim rspo As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcHomeDeliveryServiceDocNoAddNewUpdateExists")
+            Dim rspo As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcHomeDeliveryServiceDocNoAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each dr As DataRow In rsBackup.Rows
                 i = i + 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -160,7 +161,8 @@ Partial Public Class SyncPOSDataBackup
 
             ' The parameter list comes from the header procedure. Its column names must match the
             ' selected row's columns for values to be bound.
-            Dim rspo As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcHomeDeliveryServiceOrderMAddNewUpdateExists")
+            Dim rspo As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcHomeDeliveryServiceOrderMAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each dr As DataRow In rsBackup.Rows
                 i = i + 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -259,7 +261,8 @@ Partial Public Class SyncPOSDataBackup
             If istotal = 0 Then Exit Sub
 
             ' The parameter list comes from the card-renewal procedure.
-            Dim rspo As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcInCardRenewAddNewUpdateExists")
+            Dim rspo As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcInCardRenewAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each dr As DataRow In rsBackup.Rows
                 i = i + 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -363,7 +366,8 @@ Partial Public Class SyncPOSDataBackup
             If istotal = 0 Then Exit Sub
 
             ' The parameter list comes from the detail procedure.
-            Dim rspo As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcLalamoveDeliveryOrderDAddNewUpdateExists")
+            Dim rspo As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcLalamoveDeliveryOrderDAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each dr As DataRow In rsBackup.Rows
                 i = i + 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -466,7 +470,8 @@ Partial Public Class SyncPOSDataBackup
             If istotal = 0 Then Exit Sub
 
             ' The parameter list comes from the header procedure.
-            Dim rspo As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcLalamoveDeliveryOrderMAddNewUpdateExists")
+            Dim rspo As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcLalamoveDeliveryOrderMAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each dr As DataRow In rsBackup.Rows
                 i = i + 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
