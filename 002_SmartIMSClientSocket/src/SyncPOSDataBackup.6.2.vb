@@ -49,7 +49,8 @@ Partial Public Class SyncPOSDataBackup
             If intcount <> 0 Then
                 ' Fetched once per table and only when there are rows, so an empty table costs no
                 ' call to the server.
-                dtbParams = GetServerStoredProcParameters("pfSyncPOS_AcLalamoveDODocumentNoAddNewUpdateExists")
+                dtbParams = GetServerStoredProcParameters("pfSyncPOS_AcLalamoveDODocumentNoAddNewUpdateExists", erscMaster)
+                If erscMaster.Count > 0 Then Exit Sub
                 For Each dtbRow As DataRow In dtbSelect.Rows
                     i = i + 1
                     ' Moves one step past the current position instead of setting i, so it relies
@@ -188,7 +189,8 @@ Partial Public Class SyncPOSDataBackup
             If intcount <> 0 Then
                 ' Parameter list for this table's procedure, read only when there is at least one
                 ' row to send.
-                dtbParams = GetServerStoredProcParameters("pfSyncPOS_AcLalamoveDoQuotationAddNewUpdateExists")
+                dtbParams = GetServerStoredProcParameters("pfSyncPOS_AcLalamoveDoQuotationAddNewUpdateExists", erscMaster)
+                If erscMaster.Count > 0 Then Exit Sub
                 For Each dtbRow As DataRow In dtbSelect.Rows
                     i = i + 1
                     InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -302,7 +304,8 @@ Partial Public Class SyncPOSDataBackup
             If intcount <> 0 Then
                 ' Read only when there are rows, so an empty driver table makes no call for
                 ' parameters.
-                dtbParams = GetServerStoredProcParameters("pfSyncPOS_AcLalamoveDriverAddNewUpdateExists")
+                dtbParams = GetServerStoredProcParameters("pfSyncPOS_AcLalamoveDriverAddNewUpdateExists", erscMaster)
+                If erscMaster.Count > 0 Then Exit Sub
                 For Each dtbRow As DataRow In dtbSelect.Rows
                     i = i + 1
                     InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -415,7 +418,8 @@ Partial Public Class SyncPOSDataBackup
             intcount = dtbSelect.Rows.Count
             If intcount <> 0 Then
                 ' Parameter list for the voucher procedure, read once for all rows of this table.
-                dtbParams = GetServerStoredProcParameters("pfSyncPOS_AcMagentoOrderVoucherAddNewUpdateExists")
+                dtbParams = GetServerStoredProcParameters("pfSyncPOS_AcMagentoOrderVoucherAddNewUpdateExists", erscMaster)
+                If erscMaster.Count > 0 Then Exit Sub
                 For Each dtbRow As DataRow In dtbSelect.Rows
                     i = i + 1
                     InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -526,7 +530,8 @@ Partial Public Class SyncPOSDataBackup
             intcount = dtbSelect.Rows.Count
             If intcount <> 0 Then
                 ' Parameter list for the AcMagentoOrderD procedure, read only when rows exist.
-                dtbParams = GetServerStoredProcParameters("pfSyncPOS_AcMagentoOrderDAddNewUpdateExists")
+                dtbParams = GetServerStoredProcParameters("pfSyncPOS_AcMagentoOrderDAddNewUpdateExists", erscMaster)
+                If erscMaster.Count > 0 Then Exit Sub
                 For Each dtbRow As DataRow In dtbSelect.Rows
                     i = i + 1
                     InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
