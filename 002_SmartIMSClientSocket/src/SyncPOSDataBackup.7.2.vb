@@ -40,7 +40,8 @@ Partial Public Class SyncPOSDataBackup
                 ' The server procedure's parameter list is read once per table and reused for
                 ' every row. PARAMETER_NAME_ONLY, SmartCommandParam and ORDINAL_POSITION are
                 ' columns of this lookup.
-                Dim dtObjectFields As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcMagentoOrderMAddNewUpdateExists")
+                Dim dtObjectFields As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcMagentoOrderMAddNewUpdateExists", erscMaster)
+                If erscMaster.Count > 0 Then Exit Sub
 
                 For Each row As DataRow In dtAcMagentoOrderM.Rows
                     lCount += 1
@@ -162,7 +163,8 @@ Partial Public Class SyncPOSDataBackup
             Dim iMax As Integer = dt.Rows.Count
             If iMax <> 0 Then
                 ' Read once per table, and only when there are rows to send.
-                Dim dtObjectFields As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcRazerRMSExceptionalTrxRecordsAddNewUpdateExists")
+                Dim dtObjectFields As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcRazerRMSExceptionalTrxRecordsAddNewUpdateExists", erscMaster)
+                If erscMaster.Count > 0 Then Exit Sub
 
                 For Each row As DataRow In dt.Rows
                     lCount += 1
@@ -270,7 +272,8 @@ Partial Public Class SyncPOSDataBackup
             Dim iMax As Integer = dt.Rows.Count
             If iMax <> 0 Then
                 ' Read once per table, and only when there are rows to send.
-                Dim dtObjectFields As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcRazerRMSUploadTNGTrxRecordsAddNewUpdateExists")
+                Dim dtObjectFields As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcRazerRMSUploadTNGTrxRecordsAddNewUpdateExists", erscMaster)
+                If erscMaster.Count > 0 Then Exit Sub
 
                 For Each row As DataRow In dt.Rows
                     lCount += 1
@@ -379,7 +382,8 @@ Partial Public Class SyncPOSDataBackup
             Dim iMax As Integer = dtSysDocNo.Rows.Count
             If iMax <> 0 Then
                 ' Read once per table, and only when there are rows to send.
-                Dim dtObjectFields As DataTable = GetServerStoredProcParameters("pfSyncPOS_SysDocNoAddNewUpdateExists")
+                Dim dtObjectFields As DataTable = GetServerStoredProcParameters("pfSyncPOS_SysDocNoAddNewUpdateExists", erscMaster)
+                If erscMaster.Count > 0 Then Exit Sub
 
                 For Each row As DataRow In dtSysDocNo.Rows
                     lCount += 1
@@ -490,7 +494,8 @@ Partial Public Class SyncPOSDataBackup
             Dim iMax As Integer = dt.Rows.Count
             If iMax <> 0 Then
                 ' Read once per table, and only when there are rows to send.
-                Dim dtObjectFields As DataTable = GetServerStoredProcParameters("pfSyncPOS_SysLogAPITrxRowAddNewUpdateExists")
+                Dim dtObjectFields As DataTable = GetServerStoredProcParameters("pfSyncPOS_SysLogAPITrxRowAddNewUpdateExists", erscMaster)
+                If erscMaster.Count > 0 Then Exit Sub
 
                 For Each row As DataRow In dt.Rows
                     lCount += 1
