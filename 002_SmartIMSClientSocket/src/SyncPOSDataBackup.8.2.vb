@@ -41,7 +41,8 @@ Partial Public Class SyncPOSDataBackup
 
             ' The parameter list is fetched once per table and reused for every row. A change to
             ' the server procedure's signature during the loop is not seen.
-            dtSPParameters = GetServerStoredProcParameters("pfSyncPOS_SysTerminalCounterHistAddNewUpdateExists")
+            dtSPParameters = GetServerStoredProcParameters("pfSyncPOS_SysTerminalCounterHistAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each drData As DataRow In dtSysTerminalCounterHist.Rows
                 iCounter = iCounter + 1
                 ' The maximum was set to the row count and the position starts at 0, so one step
@@ -166,7 +167,8 @@ Partial Public Class SyncPOSDataBackup
 
 
             ' Fetched once and reused for every row of this table.
-            dtSPParameters = GetServerStoredProcParameters("pfSyncPOS_SysTerminalCounterShiftHistAddNewUpdateExists")
+            dtSPParameters = GetServerStoredProcParameters("pfSyncPOS_SysTerminalCounterShiftHistAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each drData As DataRow In dtSysTerminalCounterShiftHist.Rows
                 iCounter = iCounter + 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -266,7 +268,8 @@ Partial Public Class SyncPOSDataBackup
 
 
             ' Fetched once and reused for every row of this table.
-            dtSPParameters = GetServerStoredProcParameters("pfSyncPOS_SysLogUserLoginAddNewUpdateExists")
+            dtSPParameters = GetServerStoredProcParameters("pfSyncPOS_SysLogUserLoginAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each drData As DataRow In dtSysLogUserLogin.Rows
                 iCounter = iCounter + 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -362,7 +365,8 @@ Partial Public Class SyncPOSDataBackup
 
 
             ' Fetched once and reused for every row of this table.
-            dtSPParameters = GetServerStoredProcParameters("pfSyncPOS_SysLogCreditCardTerminalAddNewUpdateExists")
+            dtSPParameters = GetServerStoredProcParameters("pfSyncPOS_SysLogCreditCardTerminalAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each drData As DataRow In dtSysLogCreditCardTerminal.Rows
                 iCounter = iCounter + 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -458,7 +462,8 @@ Partial Public Class SyncPOSDataBackup
 
 
             ' Fetched once and reused for every row of this table.
-            dtSPParameters = GetServerStoredProcParameters("pfSyncPOS_SysLogRMSTNGTerminalAddNewUpdateExists")
+            dtSPParameters = GetServerStoredProcParameters("pfSyncPOS_SysLogRMSTNGTerminalAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each drData As DataRow In dtSysLogRMSTNGTerminal.Rows
                 iCounter = iCounter + 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
