@@ -96,9 +96,8 @@ Public Class SyncPOSLogEPayService
             Next
         End If
 
-        ' This runs even after errors above. Because eRscMaster is shared, any earlier error makes
-        ' its own check skip every service transaction in this run. It also resets the progress
-        ' bar for this second pass.
+        ' This runs even after errors above; only errors from its own select skip the service
+        ' transactions. It also resets the progress bar for this second pass.
         Call DoSyncAcCSMEPayServices(pbarMaster, eRscMaster)
 
         If eRscMaster.Count > 0 Then
@@ -120,9 +119,10 @@ Public Class SyncPOSLogEPayService
         Dim drwHead As DataRow
 
         cmdHead = New SmartSQLClientCommand("SELECT * FROM AcCSMEPayServices WHERE IsSync = 'N' ORDER BY DocumentNo ")
+        Dim vErrCountBeforeSelect As Integer = eRscMaster.Count
         dtbHead = cmdHead.ExecuteDataTable(eRscMaster)
 
-        If eRscMaster.Count = 0 Then
+        If eRscMaster.Count = vErrCountBeforeSelect Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
             InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtbHead.Rows.Count)
 
