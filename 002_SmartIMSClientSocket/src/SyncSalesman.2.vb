@@ -75,9 +75,7 @@ Public Class SyncSalesman : Inherits SmartSync
             CmdAddUpdate.SetParameter("Stamp", 0)
             CmdAddUpdate.SetParameter("Active", "Y")
             CmdAddUpdate.SetParameter("CommissionPercentage", Convert.ToDouble(commissionPercentage))
-            ' IMSScript is never cleared, so each pass executes the statements of every earlier
-            ' row again along with the current one; with 3 new salesmen the last pass runs 3
-            ' procedure calls.
+            IMSScript.Clear()
             IMSScript.AppendLine(CmdAddUpdate.GenerateScript(cmdAddUpdate.SQL, False))
 
             Dim errCommand As New SmartAccErrMsgList
