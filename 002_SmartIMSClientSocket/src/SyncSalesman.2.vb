@@ -90,6 +90,7 @@ Public Class SyncSalesman : Inherits SmartSync
                     Dim cmdUpdate As New SmartSQLClientCommand("Update AcSm Set IsNew = 'N' Where Code = @Code#s")
                     cmdUpdate.SetParameter("Code", dr("Code").ToString)
                     cmdUpdate.ExecuteNonQueryCommandAsync(errCommand)
+                    If errCommand.Count > 0 Then eRscMaster.Add(errCommand.Text)
                 End If
             Catch ex As Exception
                 errCommand.Add(ex.ToString)
