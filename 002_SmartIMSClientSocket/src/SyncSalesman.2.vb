@@ -233,7 +233,7 @@ Public Class SyncSalesman : Inherits SmartSync
             CmdAddUpdate.SetParameter("EditBy", dr("EditBy").ToString)
             CmdAddUpdate.SetParameter("EditDate", dr("EditDate").ToString)
             CmdAddUpdate.SetParameter("Stamp", 0)
-            ' Same accumulation as for salesmen: each pass reruns every earlier statement.
+            IMSScript.Clear()
             IMSScript.AppendLine(CmdAddUpdate.GenerateScript(cmdAddUpdate.SQL, False))
 
             Dim errCommand As New SmartAccErrMsgList
@@ -246,6 +246,7 @@ Public Class SyncSalesman : Inherits SmartSync
                     Dim cmdUpdate As New SmartSQLClientCommand("Update AcSalesmanCustomerStockAsAll Set IsNew = 'N' Where AcSalesmanCustomerStockAsID = @AcSalesmanCustomerStockAsID#s")
                     cmdUpdate.SetParameter("AcSalesmanCustomerStockAsID", dr("AcSalesmanCustomerStockAsID").ToString)
                     cmdUpdate.ExecuteNonQueryCommandAsync(errCommand)
+                    If errCommand.Count > 0 Then eRscMaster.Add(errCommand.Text)
                 End If
             Catch ex As Exception
                 errCommand.Add(ex.ToString)
