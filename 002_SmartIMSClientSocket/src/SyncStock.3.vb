@@ -1048,8 +1048,8 @@ GetStockCategory:
 
         Me.InvokeIfRequired_lblProgressStatus(lblProgressStatus, String.Format("Get stock barcodes..."))
         Application.DoEvents()
-        SmartFileLogger.Instance.WriteToLog("Start (" + dtServerData.Rows.Count.ToString + " records)", "StockBarcode Download", "", "")
         Dim dtServerDataBarcode As DataTable = CmdGetBarcode.ExecuteDataTable(eRscMaster)
+        SmartFileLogger.Instance.WriteToLog("Start (" + dtServerDataBarcode.Rows.Count.ToString + " records)", "StockBarcode Download", "", "")
         Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
         Me.InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtServerDataBarcode.Rows.Count)
         Me.InvokeIfRequired_lblProgressStatus(lblProgressStatus, String.Format("Applying stock barcodes..."))
