@@ -1321,10 +1321,11 @@ GetPriceBookHol:            'PriceBookHol
                 CmdTransPB.SetParameter("IsActive", xRowTemp("IsActive").ToString)
                 CmdTransPB.SetParameter("IsPriceExclusive", xRowTemp("IsPriceExclusive").ToString)
                 CmdTransPB.ExecuteNonQueryCommandAsync(eParamPriceBookHas)
-                ' Errors accumulate in this list across rows and are added to eRscMaster each
-                ' time it is non-empty.
+                ' Errors in this list are added to eRscMaster and then cleared, so each is
+                ' reported once.
                 If eParamPriceBookHas.Count > 0 Then
                     eRscMaster.Add(eParamPriceBookHas.Text)
+                    eParamPriceBookHas.Clear()
                 End If
             Next
 
@@ -1346,6 +1347,9 @@ GetPriceBookHol:            'PriceBookHol
                         xCmdSwapPB.ExecuteNonQueryCommandAsync(eParamPriceBookHas)
                     End If
                 Next
+            End If
+            If eParamPriceBookHas.Count > 0 Then
+                eRscMaster.Add(eParamPriceBookHas.Text)
             End If
         Else
             eRscMaster.Add(eParamPriceBookHol.Text)
