@@ -1298,7 +1298,10 @@ Public Class SyncStock
                 cmdPBM.SetParameter("IsActive", ObjectStockPriceBookM("IsActive").ToString)
                 cmdPBM.SetParameter("IsPriceExclusive", ObjectStockPriceBookM("IsPriceExclusive").ToString)
                 cmdPBM.ExecuteNonQueryCommandAsync(errListHLMI)
-                If errListHLMI.Count > 0 Then eRscMaster.Add(errListHLMI.Text)
+                If errListHLMI.Count > 0 Then
+                    eRscMaster.Add(errListHLMI.Text)
+                    errListHLMI.Clear()
+                End If
             Next
 
             'Delete inactive pricebook from AcStockPriceBookM
