@@ -1331,6 +1331,7 @@ Public Class SyncStock
                     End If
                 Next
             End If
+            If errListHLMI.Count > 0 Then eRscMaster.Add(errListHLMI.Text)
         Else
             eRscMaster.Add(errListULMI.Text)
         End If
