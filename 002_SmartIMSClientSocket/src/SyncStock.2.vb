@@ -1603,7 +1603,9 @@ Public Class SyncStock
             ' they depend on this truncate having emptied the tables first.
             Dim ClearML As New SmartSQLClientCommand("Truncate Table AcStockPoisonPrescriptionFrequency; " &
                                                           "Truncate Table AcStockPoisonPrescriptionIndication")
-            ClearML.ExecuteNonQueryCommandAsync(errListHLMI)
+            Dim errListClearML As New SmartAccErrMsgList
+            ClearML.ExecuteNonQueryCommandAsync(errListClearML)
+            If errListClearML.Count > 0 Then eRscMaster.Add(errListClearML.Text)
 
             'Frequency
             InvokeIfRequired_lblProgressStatus(lblProgressStatus, String.Format("Get stock poison prescription frequency..."))
@@ -1617,6 +1619,7 @@ Public Class SyncStock
             InvokeIfRequired_lblProgressStatus(lblProgressStatus, String.Format("Apply stock poison prescription frequency.."))
             Application.DoEvents()
             For Each dr As DataRow In dt.Rows
+                If errListClearML.Count > 0 Then Exit For
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
                 Application.DoEvents()
                 Dim sqlAddUpdate As New SmartSQLClientCommand(
@@ -1646,6 +1649,7 @@ Public Class SyncStock
             InvokeIfRequired_lblProgressStatus(lblProgressStatus, String.Format("Apply stock poison prescription indication.."))
             Application.DoEvents()
             For Each dr2 As DataRow In dt2.Rows
+                If errListClearML.Count > 0 Then Exit For
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
                 Application.DoEvents()
                 Dim sqlAddUpdate As New SmartSQLClientCommand(
