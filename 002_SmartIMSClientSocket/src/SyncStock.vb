@@ -1111,8 +1111,8 @@ Inherits SmartSync
             InvokeIfRequired_lblProgressStatus(lblProgressStatus, String.Format("Get stock barcodes..."))
             Application.DoEvents()
 
-            SmartFileLogger.Instance.WriteToLog("Start (" & Me.dtServerData.Rows.Count.ToString & " records)", "StockBarcode Download", "", "")
             Dim dtMultiBarcode As DataTable = CmdMultibarcode.ExecuteDataTable(eRscMaster)
+            SmartFileLogger.Instance.WriteToLog("Start (" & dtMultiBarcode.Rows.Count.ToString & " records)", "StockBarcode Download", "", "")
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
             InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtMultiBarcode.Rows.Count)
             InvokeIfRequired_lblProgressStatus(lblProgressStatus, String.Format("Applying stock barcodes..."))
@@ -1381,6 +1381,7 @@ Inherits SmartSync
                 CmdWriteAcStockPriceBookM.ExecuteNonQueryCommandAsync(dtSPBDetailCmdErr)
                 If dtSPBDetailCmdErr.Count > 0 Then
                     eRscMaster.Add(dtSPBDetailCmdErr.Text)
+                    dtSPBDetailCmdErr.Clear()
                 End If
             Next
 
@@ -1400,6 +1401,9 @@ Inherits SmartSync
                         cmda.ExecuteNonQueryCommandAsync(dtSPBDetailCmdErr)
                     End If
                 Next
+            End If
+            If dtSPBDetailCmdErr.Count > 0 Then
+                eRscMaster.Add(dtSPBDetailCmdErr.Text)
             End If
 
         Else
