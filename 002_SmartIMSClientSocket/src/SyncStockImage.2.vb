@@ -297,7 +297,7 @@ Public Class SyncStockImage : Inherits SmartSync
                         sbSQL.Length = 0
                         sbSQL.Append("Select b.StockBarcode,a.ImageDisplay,a.CreateBy,a.CreateDate,a.EditBy,a.EditDate,a.Stamp From AcStockPOSImage a Join AcStockCompany b On a.AcCompanyID=b.AcCompanyID And a.AcStockID=b.AcStockID And a.AcStockUOMID=b.AcStockUOMID Where b.StockBarcode In (")
                         For Each dr As DataRow In rowsStockImage
-                            If iCheckCount > iDownloadSize Then
+                            If iCheckCount >= iDownloadSize Then
                                 Exit For
                             End If
                             Dim rscSQLScript As New SmartSQL.SmartCommand("@StockBarcode#s")
@@ -372,7 +372,7 @@ Public Class SyncStockImage : Inherits SmartSync
                         sbSQL.Length = 0
                         sbSQL.Append("SELECT a.StockBarcode,img.ImageDisplay,img.CreateBy,img.CreateDate,img.EditBy,img.EditDate,img.Stamp FROM AcStockCompany a JOIN AcStockLocation b ON b.AcCompanyID=a.AcCompanyID AND b.AcStockID=a.AcStockID AND b.AcStockUOMID=a.AcStockUOMID JOIN AcStockPOSImage img ON img.AcCompanyID=a.AcCompanyID AND img.AcStockID=a.AcStockID AND img.AcStockUOMID=a.AcStockUOMID WHERE b.StockIsActiveAtPOS='Y' AND a.StockIsActive='Y' AND a.StockBarcode In(")
                         For Each dr As DataRow In rowsStockImage
-                            If iCheckCount > iUpdateSize Then
+                            If iCheckCount >= iUpdateSize Then
                                 Exit For
                             End If
                             Dim rscSQLScript As New SmartSQL.SmartCommand("@StockBarcode#s")
