@@ -277,9 +277,9 @@ Public Class SyncStockImage
                                       "From AcStockPOSImage a Join AcStockCompany b On a.AcCompanyID=b.AcCompanyID And a.AcStockID=b.AcStockID And a.AcStockUOMID=b.AcStockUOMID " &
                                       "Where b.StockBarcode In (")
                         For Each iStockBarcodeRow As DataRow In iStockBarcodeRows
-                            ' The loop exits only after the counter passes the batch size, so one
-                            ' pass can take up to batch size + 1 barcodes.
-                            If iStockBarcodeCounter > iLastRowVerBatchDownload Then
+                            ' The loop exits once the counter reaches the batch size, so one pass
+                            ' takes at most batch size barcodes.
+                            If iStockBarcodeCounter >= iLastRowVerBatchDownload Then
                                 Exit For
                             Else
                                 Dim iCmd As New SmartCommand("@StockBarcode#s")
@@ -356,7 +356,7 @@ Public Class SyncStockImage
                             "WHERE a.StockIsActive='Y' " &
                             "AND a.StockBarcode In(")
                         For Each iStockBarcodeRow As DataRow In iStockBarcodeRows
-                            If iStockBarcodeCounter > iLastRowVerBatchUpdate Then
+                            If iStockBarcodeCounter >= iLastRowVerBatchUpdate Then
                                 Exit For
                             Else
                                 Dim iCmd As New SmartCommand("@StockBarcode#s")
