@@ -283,7 +283,7 @@ Public Class SyncVoucher
 
             Dim ldtTable As DataTable = lvCommandLastSyncDate.ExecuteDataTable(eRscMaster)
 
-            If ldtTable IsNot Nothing Or ldtTable.Rows.Count > 0 Then
+            If ldtTable IsNot Nothing AndAlso ldtTable.Rows.Count > 0 Then
                 ' Rows edited exactly at the last sync date are fetched again on the next run, so
                 ' applying a detail row must tolerate repeats.
                 Dim lvCommand2 As SmartCommand = New SmartCommand("Select * From AcVoucherD Where EditDate>=@LastSyncDate#t")
@@ -291,6 +291,8 @@ Public Class SyncVoucher
                 ' The parameter value is written into the SQL text because lvCommand runs the
                 ' statement without parameters.
                 lvCommand.SQL = lvCommand2.GenerateScript(lvCommand2.SQL, False)
+            Else
+                lvCommand.SQL = "Exec pfSyncAcVoucherDSelect "
             End If
         End If
 
