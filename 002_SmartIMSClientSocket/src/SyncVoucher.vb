@@ -374,6 +374,7 @@ Public Class SyncVoucher
                     Try
                         loSQLBulkCopyICenterAcVoucherD.WriteToServer(loDataSet.Tables(0))
                     Catch
+                        Throw
                     End Try
                 End Using
 
