@@ -145,6 +145,7 @@ Public Class SyncVoucher
         Dim lsStartInfo As String = String.Format("{0}: Downloading chunk#{1} has been started...", loStartDate.ToString("HH:mm:ss:ffff"), lDownloadThreadState.ChunkNo)
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), lsStartInfo, False, False)
 
+        Try
         lData = SmartConnectionLib.Instance.SmartDynamicSQL.DownloadFilePart(lDownloadThreadState.FileName, lDownloadThreadState.ChunkNo, lDownloadThreadState.ChunkSize)
         ' A VB array bound is the last index, so this array holds exactly lData.Length bytes.
         Dim lbytes(CType(lData.Length - 1, Integer)) As Byte
@@ -162,6 +163,9 @@ Public Class SyncVoucher
         Dim loExecutionTime As TimeSpan = loEndDate - loStartDate
         Dim lsEndInfo As String = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", loEndDate.ToString("HH:mm:ss:ffff"), lDownloadThreadState.ChunkNo, CLng(loExecutionTime.TotalMilliseconds).ToString)
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), lsEndInfo, True, False)
+        Catch ex As Exception
+            FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), String.Format("Chunk #{0} failed: {1}", lDownloadThreadState.ChunkNo, ex.Message), False, False)
+        End Try
 
         ' Decrement returns the new count, and only the thread that brings it to zero signals
         ' completion and closes the stream.
