@@ -144,6 +144,7 @@ Public Class SyncVoucher
         Dim vMsg As String = $"{vStartTime.ToString("HH:mm:ss:ffff")}: Downloading chunk#{vState.ChunkNo} has been started..."
         ' Controls belong to the UI thread, so updates from the pool go through Invoke.
         Me.FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), New Object() {vMsg, False, False}) 'Sharing Form Control to thread main form
+        Try
         vPartStream = SmartConnectionLib.Instance.SmartDynamicSQL.DownloadFilePart(vState.FileName, vState.ChunkNo, vState.ChunkSize)
         Dim FBuffer() As Byte
         ' The buffer is sized to the bytes actually returned, so a shorter last chunk writes only
@@ -160,6 +161,9 @@ Public Class SyncVoucher
         Dim vDiffTime As TimeSpan = vEndTime - vStartTime
         vMsg = $"{vEndTime.ToString("HH:mm:ss:ffff")}: Chunk #{vState.ChunkNo} was downloaded successfully, download takes {CLng(vDiffTime.TotalMilliseconds).ToString} ms."
         Me.FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), New Object() {vMsg, True, False}) 'Sharing Form Control to thread main form
+        Catch ex As Exception
+            Me.FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), New Object() {$"Chunk #{vState.ChunkNo} failed: {ex.Message}", False, False})
+        End Try
         ' Only the work item that brings the counter to zero flushes and closes the shared stream.
         ' Closing it earlier would fail writes still pending on other threads.
         If Interlocked.Decrement(AsyncOpsCount) <= 0 Then
