@@ -165,6 +165,7 @@ Inherits SmartSync
         ' UI thread must therefore keep processing messages while chunks download, or every worker
         ' stalls here.
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), s, False, False)
+        Try
         fileData = SmartConnectionLib.Instance.SmartDynamicSQL.DownloadFilePart(LState.FileName, LState.ChunkNo, LState.ChunkSize)
 
         ' Transfer the memory stream into a byte array.
@@ -189,6 +190,9 @@ Inherits SmartSync
 
         s = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", vEndTime.ToString("HH:mm:ss:ffff"), LState.ChunkNo, CLng(duration.TotalMilliseconds).ToString)
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), s, True, False)
+        Catch ex As Exception
+            FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), String.Format("Chunk #{0} failed: {1}", LState.ChunkNo, ex.Message), False, False)
+        End Try
 
         ' When we're done, detect and flag the main thread.
         If Interlocked.Decrement(AsyncOpsCount) <= 0 Then
