@@ -178,6 +178,7 @@ Public Class SyncStock
         ' order of chunk events can be read from the log.
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), New Object() {sMsg, False, False})
 
+        Try
         FRemObjectsBinary = SmartConnectionLib.Instance.SmartDynamicSQL.DownloadFilePart(MyState.FileName, MyState.ChunkNo, MyState.ChunkSize)
 
         Dim contentsBuffer As Byte() = New Byte(CInt(FRemObjectsBinary.Length - 1)) {}
@@ -198,6 +199,9 @@ Public Class SyncStock
 
         'Invoke do not to be blocking
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), New Object() {sMsg, True, False})
+        Catch ex As Exception
+            FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), New Object() {String.Format("Chunk #{0} failed: {1}", MyState.ChunkNo, ex.Message), False, False})
+        End Try
 
         ' Decrement returns the new count, so exactly one worker (the one that takes it to zero)
         ' signals completion and flushes and closes the shared stream. This relies on ChunkCount
