@@ -164,6 +164,7 @@ Public Class SyncStock
         Dim xMsg As String = String.Format("{0}: Downloading chunk#{1} has been started...", xStartTime.ToString("HH:mm:ss:ffff"), xState.ChunkNo)
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), New Object() {xMsg, False, False})
 
+        Try
         'Load content of the chunk...
         xBinaryServer = SmartConnectionLib.Instance().SmartDynamicSQL.DownloadFilePart(xState.FileName, xState.ChunkNo, xState.ChunkSize)
         ' A VB array bound is the last index, so Length - 1 gives exactly Length bytes. For
@@ -184,6 +185,9 @@ Public Class SyncStock
         Dim xDuration As TimeSpan = xEndTime - xStartTime
         xMsg = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", xEndTime.ToString("HH:mm:ss:ffff"), xState.ChunkNo, CLng(xDuration.TotalMilliseconds).ToString)
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), New Object() {xMsg, True, False})
+        Catch ex As Exception
+            FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), New Object() {String.Format("Chunk #{0} failed: {1}", xState.ChunkNo, ex.Message), False, False})
+        End Try
 
         ' Only the worker whose decrement brings the shared counter to zero flushes and closes
         ' the file stream. The counter must equal the number of queued chunks before the first
