@@ -171,6 +171,7 @@ Public Class SyncStockImage
         ' Invoke.
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), iValue, False, False)
 
+        Try
         iFilePart = SmartConnectionLib.Instance().SmartDynamicSQL.DownloadFilePart(iThreadState.FileName, iThreadState.ChunkNo, iThreadState.ChunkSize)
         Dim iPart As Byte() = New Byte(CInt(iFilePart.Length - 1)) {}
 
@@ -189,6 +190,9 @@ Public Class SyncStockImage
         iValue = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", iEndTime.ToString("HH:mm:ss:ffff"), iThreadState.ChunkNo, CLng(iDuration.TotalMilliseconds).ToString())
 
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), iValue, True, False)
+        Catch ex As Exception
+            FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), String.Format("Chunk #{0} failed: {1}", iThreadState.ChunkNo, ex.Message), False, False)
+        End Try
 
         ' Every thread but the last one to finish returns here. Only the thread that takes the
         ' count to zero closes the stream, so the count must equal the number of chunks queued.
