@@ -180,6 +180,7 @@ Public Class SyncStockImage : Inherits SmartSync
         ' progress bar. The message text is not shown; only finished parts advance the bar.
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), sResult, False, False)
 
+        Try
         lStream = SmartConnectionLib.Instance.SmartDynamicSQL.DownloadFilePart(lState.FileName, lState.ChunkNo, lState.ChunkSize)
 
         ' The buffer is sized to what the server returned, so a shorter last chunk writes only its
@@ -202,6 +203,9 @@ Public Class SyncStockImage : Inherits SmartSync
                     dtFinish.ToString("HH:mm:ss:ffff"), lState.ChunkNo, CLng(tsprocesstime.TotalMilliseconds).ToString())
 
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), sResult, True, False)
+        Catch ex As Exception
+            FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), String.Format("Chunk #{0} failed: {1}", lState.ChunkNo, ex.Message), False, False)
+        End Try
 
         ' Only the worker that brings the shared counter to zero sets the event and closes the
         ' file. Interlocked keeps concurrent decrements from being lost.
