@@ -55,11 +55,10 @@ Public Class SyncPOSReceiptEmail : Inherits SmartSync
                     sqlscmd.Parameters.Add("@CompanyEmailAddress", SqlDbType.NVarChar).Value = dr("CompanyEmailAddress").ToString()
                     sqlscmd.Parameters.Add("@CompanyEmailName", SqlDbType.NVarChar).Value = dr("CompanyEmailName").ToString()
                     sqlscmd.Parameters.Add("@OutgoingMailServerSMTP", SqlDbType.NVarChar).Value = dr("OutgoingMailServerSMTP").ToString()
-                    ' Port, timeout, stamp and both dates are converted rather than passed
-                    ' through, so a null in any of them throws out of this method. The text
+                    ' A null port, timeout, stamp or date is passed on as DBNull. The text
                     ' columns use ToString, which turns a null into an empty string.
-                    sqlscmd.Parameters.Add("@OutgoingMailServerPort", SqlDbType.Int).Value = Convert.ToInt32(dr("OutgoingMailServerPort"))
-                    sqlscmd.Parameters.Add("@MailServerTimeout", SqlDbType.Int).Value = Convert.ToInt32(dr("MailServerTimeout"))
+                    sqlscmd.Parameters.Add("@OutgoingMailServerPort", SqlDbType.Int).Value = If(IsDBNull(dr("OutgoingMailServerPort")), CObj(DBNull.Value), Convert.ToInt32(dr("OutgoingMailServerPort")))
+                    sqlscmd.Parameters.Add("@MailServerTimeout", SqlDbType.Int).Value = If(IsDBNull(dr("MailServerTimeout")), CObj(DBNull.Value), Convert.ToInt32(dr("MailServerTimeout")))
                     ' Passed without ToString, so a null stays a database NULL instead of becoming
                     ' an empty string.
                     sqlscmd.Parameters.Add("@IsEnableAuthentication", SqlDbType.NVarChar).Value = dr("IsEnableAuthentication")
@@ -69,10 +68,10 @@ Public Class SyncPOSReceiptEmail : Inherits SmartSync
                     sqlscmd.Parameters.Add("@IsEnableSSL", SqlDbType.NVarChar).Value = dr("IsEnableSSL").ToString()
                     sqlscmd.Parameters.Add("@IsActive", SqlDbType.NVarChar).Value = dr("IsActive").ToString()
                     sqlscmd.Parameters.Add("@CreateBy", SqlDbType.NVarChar).Value = dr("CreateBy").ToString()
-                    sqlscmd.Parameters.Add("@CreateDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dr("CreateDate"))
+                    sqlscmd.Parameters.Add("@CreateDate", SqlDbType.DateTime).Value = If(IsDBNull(dr("CreateDate")), CObj(DBNull.Value), Convert.ToDateTime(dr("CreateDate")))
                     sqlscmd.Parameters.Add("@EditBy", SqlDbType.NVarChar).Value = dr("EditBy").ToString()
-                    sqlscmd.Parameters.Add("@EditDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dr("EditDate"))
-                    sqlscmd.Parameters.Add("@Stamp", SqlDbType.Int).Value = Convert.ToInt32(dr("Stamp"))
+                    sqlscmd.Parameters.Add("@EditDate", SqlDbType.DateTime).Value = If(IsDBNull(dr("EditDate")), CObj(DBNull.Value), Convert.ToDateTime(dr("EditDate")))
+                    sqlscmd.Parameters.Add("@Stamp", SqlDbType.Int).Value = If(IsDBNull(dr("Stamp")), CObj(DBNull.Value), Convert.ToInt32(dr("Stamp")))
 
                     Dim scriptRsc As New SmartAccErrMsgList
                     scriptRsc = SmartSQLClient.Instance().ExecuteNonQueryAsync(sqlscmd).Result
@@ -141,12 +140,10 @@ Public Class SyncPOSReceiptEmail : Inherits SmartSync
                     sqlscmd.Parameters.Add("@Email_BCC", SqlDbType.NVarChar).Value = dr("Email_BCC").ToString()
                     sqlscmd.Parameters.Add("@IsActive", SqlDbType.NVarChar).Value = dr("IsActive").ToString()
                     sqlscmd.Parameters.Add("@CreateBy", SqlDbType.NVarChar).Value = dr("CreateBy").ToString()
-                    ' CreateDate, EditDate and Stamp must be non-null, because Convert throws on a
-                    ' null and the exception leaves this method.
-                    sqlscmd.Parameters.Add("@CreateDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dr("CreateDate"))
+                    sqlscmd.Parameters.Add("@CreateDate", SqlDbType.DateTime).Value = If(IsDBNull(dr("CreateDate")), CObj(DBNull.Value), Convert.ToDateTime(dr("CreateDate")))
                     sqlscmd.Parameters.Add("@EditBy", SqlDbType.NVarChar).Value = dr("EditBy").ToString()
-                    sqlscmd.Parameters.Add("@EditDate", SqlDbType.DateTime).Value = Convert.ToDateTime(dr("EditDate"))
-                    sqlscmd.Parameters.Add("@Stamp", SqlDbType.Int).Value = Convert.ToInt32(dr("Stamp"))
+                    sqlscmd.Parameters.Add("@EditDate", SqlDbType.DateTime).Value = If(IsDBNull(dr("EditDate")), CObj(DBNull.Value), Convert.ToDateTime(dr("EditDate")))
+                    sqlscmd.Parameters.Add("@Stamp", SqlDbType.Int).Value = If(IsDBNull(dr("Stamp")), CObj(DBNull.Value), Convert.ToInt32(dr("Stamp")))
 
                     Dim scriptRsc As New SmartAccErrMsgList
                     scriptRsc = SmartSQLClient.Instance().ExecuteNonQueryAsync(sqlscmd).Result
