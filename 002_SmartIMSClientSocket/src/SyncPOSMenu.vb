@@ -22,8 +22,7 @@ Public Class SyncPOSMenu
     ''' <summary>
     ''' eRscMaster collects errors for the whole run and is also the gate: most steps only run while
     ''' it is empty, so the caller should pass an empty list or the add-on block and the menu reload
-    ''' are skipped. Truncate steps assign their result to eRscMaster, which replaces any messages
-    ''' gathered so far, while row steps append with Add.
+    ''' are skipped.
     ''' </summary>
     Public Sub SynchronizeData(pbarMaster As DevExpress.XtraEditors.ProgressBarControl, ByRef eRscMaster As SmartAccErrMsgList)
         ' The Start entry and the End entry at the bottom use the same label and batch ID, so one
@@ -126,7 +125,10 @@ Public Class SyncPOSMenu
                         ' then assignments. Each table goes through the same clear-or-reconcile
                         ' step followed by an upsert.
                         If IsFreshDownloadAll = True Then
-                            eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcPOSAddOnMenuD").Result
+                            msgError = SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcPOSAddOnMenuD").Result
+                            If msgError.Count > 0 Then
+                                eRscMaster.Add(msgError.Text)
+                            End If
                         Else
                             Dim sqlSelectWithoutCompany As New SmartSQLClientCommand("Select AcPOSAddOnMenuDID From AcPOSAddOnMenuD")
                             Dim dtPOSAddOnMenuDServerData As DataTable = sqlSelectWithoutCompany.ExecuteDataTable
@@ -171,7 +173,10 @@ Public Class SyncPOSMenu
                             End If
                         Next
                         If IsFreshDownloadAll = True Then
-                            eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcPOSAddOnMenuTemplateM").Result
+                            msgError = SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcPOSAddOnMenuTemplateM").Result
+                            If msgError.Count > 0 Then
+                                eRscMaster.Add(msgError.Text)
+                            End If
                         Else
                             ' Reconciles template headers against the location-filtered set, so
                             ' templates no longer assigned here are deleted locally.
@@ -202,7 +207,10 @@ Public Class SyncPOSMenu
                             End If
                         Next
                         If IsFreshDownloadAll = True Then
-                            eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcPOSAddOnMenuTemplateD").Result
+                            msgError = SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcPOSAddOnMenuTemplateD").Result
+                            If msgError.Count > 0 Then
+                                eRscMaster.Add(msgError.Text)
+                            End If
                         Else
                             ' Reconciles template lines against the location-filtered set using
                             ' the same pattern.
@@ -239,7 +247,10 @@ Public Class SyncPOSMenu
                             End If
                         Next
                         If IsFreshDownloadAll = True Then
-                            eRscMaster = SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcPOSAddOnMenuTemplateAs").Result
+                            msgError = SmartSQLClient.Instance.ExecuteNonQueryAsync("Truncate Table AcPOSAddOnMenuTemplateAs").Result
+                            If msgError.Count > 0 Then
+                                eRscMaster.Add(msgError.Text)
+                            End If
                         Else
                             ' Assignment rows are reconciled last. dtPOSAddOnMenuTemplateAs was
                             ' fetched at the start, so the result matches the set used for the
