@@ -287,7 +287,7 @@ Public Class SyncPaymentType
                         sb.AppendLine("END")
                         sb.AppendLine("ELSE ")
                         sb.AppendLine("BEGIN")
-                        sb.AppendLine("    UPDATE AcSarawakPayPaymentSetting SET MerchantID = @MerchantID, IsActive = @IsActive, MerchantRSAPrivateKey = @MerchantRSAPrivateKey, SarawakPayRSAPublicKey = @SarawakPayRSAPublicKey")
+                        sb.AppendLine("    UPDATE AcSarawakPayPaymentSetting SET MerchantID = @MerchantID, BaseApiUrl = @BaseApiUrl, IsActive = @IsActive, MerchantRSAPrivateKey = @MerchantRSAPrivateKey, SarawakPayRSAPublicKey = @SarawakPayRSAPublicKey")
                         sb.AppendLine("END")
 
                         Dim cmd As New SqlClient.SqlCommand
