@@ -389,22 +389,21 @@ Public Class SyncSurvey
         Next
 
         Dim sbScriptDel As New System.Text.StringBuilder
-        ' Local rows are matched on AcLocationID only, not on AcSurveyCampaignLocationAsID. A row
-        ' for this location survives whenever upstream returned at least one row for the location.
-        ' Rows for any other location are always deleted.
-        Dim cmDel As New SmartSQLClientCommand("SELECT AcLocationID FROM AcSurveyCampaignLocationAs")
+        ' Local rows are matched on AcSurveyCampaignLocationAsID. Rows for any other location are
+        ' always deleted.
+        Dim cmDel As New SmartSQLClientCommand("SELECT AcSurveyCampaignLocationAsID FROM AcSurveyCampaignLocationAs")
         Dim dtDel As DataTable = cmDel.ExecuteDataTable(erscMaster)
 
         ' If upstream returns no rows for this location and no error was recorded, every local
         ' assignment is deleted. For example, 0 fetched rows and 5 local rows leaves 0.
         If erscMaster.Count = 0 Then
             For Each rowDel As DataRow In dtDel.Rows
-                Dim sc As New SmartCommand("AcLocationID = @AcLocationID#s")
-                sc.SetParameter("AcLocationID", rowDel("AcLocationID").ToString())
+                Dim sc As New SmartCommand("AcSurveyCampaignLocationAsID = @AcSurveyCampaignLocationAsID#s")
+                sc.SetParameter("AcSurveyCampaignLocationAsID", rowDel("AcSurveyCampaignLocationAsID").ToString())
                 Dim selRows() As DataRow = dt.Select(sc.GenerateScript(False))
                 If selRows.Length = 0 Then
-                    Dim scmDel As New SmartCommand("DELETE FROM AcSurveyCampaignLocationAs WHERE AcLocationID = @AcLocationID#s")
-                    scmDel.SetParameter("AcLocationID", rowDel("AcLocationID").ToString())
+                    Dim scmDel As New SmartCommand("DELETE FROM AcSurveyCampaignLocationAs WHERE AcSurveyCampaignLocationAsID = @AcSurveyCampaignLocationAsID#s")
+                    scmDel.SetParameter("AcSurveyCampaignLocationAsID", rowDel("AcSurveyCampaignLocationAsID").ToString())
 
                     sbScriptDel.AppendLine(scmDel.GenerateScript(scmDel.SQL, False))
                 End If
