@@ -216,13 +216,12 @@ Public Class SyncShoppe2GoStore : Inherits SmartSync
                                 .Parameters.Add("@PaymentType", SqlDbType.NVarChar).Value = drServerData("PaymentType").ToString
                                 .Parameters.Add("@AcPaymentCode", SqlDbType.NVarChar).Value = drServerData("AcPaymentCode").ToString
                                 .Parameters.Add("@CreateBy", SqlDbType.NVarChar).Value = drServerData("CreateBy").ToString
-                                ' Convert throws on a null CreateDate, EditDate or Stamp. Nothing
-                                ' here catches it, so the method ends without writing the End log
-                                ' line.
-                                .Parameters.Add("@CreateDate", SqlDbType.DateTime).Value = Convert.ToDateTime(drServerData("CreateDate"))
+                                ' A null CreateDate, EditDate or Stamp is passed through as a
+                                ' database null.
+                                .Parameters.Add("@CreateDate", SqlDbType.DateTime).Value = drServerData("CreateDate")
                                 .Parameters.Add("@EditBy", SqlDbType.NVarChar).Value = drServerData("EditBy").ToString
-                                .Parameters.Add("@EditDate", SqlDbType.DateTime).Value = Convert.ToDateTime(drServerData("EditDate"))
-                                .Parameters.Add("@Stamp", SqlDbType.Int).Value = Convert.ToInt32(drServerData("Stamp"))
+                                .Parameters.Add("@EditDate", SqlDbType.DateTime).Value = drServerData("EditDate")
+                                .Parameters.Add("@Stamp", SqlDbType.Int).Value = drServerData("Stamp")
                                 Dim eRscMasterRow As SmartAccErrMsgList = SmartSQLClient.Instance().ExecuteNonQueryAsync(InsCmd).Result
                                 If eRscMasterRow.Count > 0 Then eRscMaster.Add(eRscMasterRow.Text)
                             End With
