@@ -44,7 +44,8 @@ Partial Public Class SyncPOSDataBackup
                 Exit Sub
             End If
             ' The parameter list is read once and reused for every row.
-            Dim dtParam As DataTable = GetServerStoredProcParameters("pfSyncPOS_SysLogRMSTNGTerminalAddNewUpdateExists")
+            Dim dtParam As DataTable = GetServerStoredProcParameters("pfSyncPOS_SysLogRMSTNGTerminalAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each row As DataRow In tbl.Rows
                 counter = counter + 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -150,7 +151,8 @@ Partial Public Class SyncPOSDataBackup
             If rowTotal = 0 Then
                 Exit Sub
             End If
-            Dim dtParam As DataTable = GetServerStoredProcParameters("pfSyncPOS_SysLogUserLoginAddNewUpdateExists")
+            Dim dtParam As DataTable = GetServerStoredProcParameters("pfSyncPOS_SysLogUserLoginAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each row As DataRow In tbl.Rows
                 counter = counter + 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -246,7 +248,8 @@ Partial Public Class SyncPOSDataBackup
             If rowTotal = 0 Then
                 Exit Sub
             End If
-            Dim dtParam As DataTable = GetServerStoredProcParameters("pfSyncPOS_SysTerminalCounterHistAddNewUpdateExists")
+            Dim dtParam As DataTable = GetServerStoredProcParameters("pfSyncPOS_SysTerminalCounterHistAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each row As DataRow In tbl.Rows
                 counter = counter + 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -338,7 +341,8 @@ Partial Public Class SyncPOSDataBackup
             If rowTotal = 0 Then
                 Exit Sub
             End If
-            Dim dtParam As DataTable = GetServerStoredProcParameters("pfSyncPOS_SysTerminalCounterShiftHistAddNewUpdateExists")
+            Dim dtParam As DataTable = GetServerStoredProcParameters("pfSyncPOS_SysTerminalCounterShiftHistAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each row As DataRow In tbl.Rows
                 counter = counter + 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -433,7 +437,8 @@ Partial Public Class SyncPOSDataBackup
             If rowTotal = 0 Then
                 Exit Sub
             End If
-            Dim dtParam As DataTable = GetServerStoredProcParameters("pfSyncPOS_SysTerminalSettingAddNewUpdateExists")
+            Dim dtParam As DataTable = GetServerStoredProcParameters("pfSyncPOS_SysTerminalSettingAddNewUpdateExists", erscMaster)
+            If erscMaster.Count > 0 Then Exit Sub
             For Each row As DataRow In tbl.Rows
                 counter = counter + 1
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
