@@ -23,7 +23,8 @@ Partial Public Class SyncPOSDataBackup
         Dim xCount As Integer = dtRs.Rows.Count
         If xCount = 0 Then Exit Sub
 
-        Dim dtParams As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSMRazerDirectPaymentLinkAddNewUpdateExists")
+        Dim dtParams As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSMRazerDirectPaymentLinkAddNewUpdateExists", erscMaster)
+        If erscMaster.Count > 0 Then Exit Sub
         For Each dr As DataRow In dtRs.Rows
             xCounter += 1
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -101,7 +102,8 @@ Partial Public Class SyncPOSDataBackup
         Dim xCount As Integer = dtRs.Rows.Count
         If xCount = 0 Then Exit Sub
 
-        Dim dtParams As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSMRazerMerchantServicesAddNewUpdateExists")
+        Dim dtParams As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSMRazerMerchantServicesAddNewUpdateExists", erscMaster)
+        If erscMaster.Count > 0 Then Exit Sub
         For Each dr As DataRow In dtRs.Rows
             xCounter += 1
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -179,7 +181,8 @@ Partial Public Class SyncPOSDataBackup
         Dim xCount As Integer = dtRs.Rows.Count
         If xCount = 0 Then Exit Sub
 
-        Dim dtParams As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSMSurveyResultAddNewUpdateExists")
+        Dim dtParams As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcCSMSurveyResultAddNewUpdateExists", erscMaster)
+        If erscMaster.Count > 0 Then Exit Sub
         For Each dr As DataRow In dtRs.Rows
             xCounter += 1
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -258,7 +261,8 @@ Partial Public Class SyncPOSDataBackup
         Dim xCount As Integer = dtRs.Rows.Count
         If xCount = 0 Then Exit Sub
 
-        Dim dtParams As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcDeliveryOrderStatusHistoryAddNewUpdateExists")
+        Dim dtParams As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcDeliveryOrderStatusHistoryAddNewUpdateExists", erscMaster)
+        If erscMaster.Count > 0 Then Exit Sub
         For Each dr As DataRow In dtRs.Rows
             xCounter += 1
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
@@ -336,7 +340,8 @@ Partial Public Class SyncPOSDataBackup
         Dim xCount As Integer = dtRs.Rows.Count
         If xCount = 0 Then Exit Sub
 
-        Dim dtParams As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcHomeDeliveryServiceDocNoAddNewUpdateExists")
+        Dim dtParams As DataTable = GetServerStoredProcParameters("pfSyncPOS_AcHomeDeliveryServiceDocNoAddNewUpdateExists", erscMaster)
+        If erscMaster.Count > 0 Then Exit Sub
         For Each dr As DataRow In dtRs.Rows
             xCounter += 1
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
