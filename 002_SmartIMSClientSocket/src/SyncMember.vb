@@ -175,6 +175,7 @@ Public Class SyncMember : Inherits SmartSync
         ' UI thread must keep pumping messages while chunks download, or every worker blocks here.
         Me.FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), New Object() {lvMessage, False, False})
 
+        Try
         lvFileStream = SmartConnectionLib.Instance.SmartDynamicSQL.DownloadFilePart(lvDownloadState.FileName, lvDownloadState.ChunkNo, lvDownloadState.ChunkSize)
 
         ' VB array bounds are upper bounds, so (Length - 1) gives exactly Length bytes. A
@@ -199,6 +200,9 @@ Public Class SyncMember : Inherits SmartSync
         ' TimeSpan.TotalMilliseconds is the whole duration, so a chunk taking 1,250 ms logs 1250.
         lvMessage = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", lvStopDateTime.ToString("HH:mm:ss:ffff"), lvDownloadState.ChunkNo, CLng(lvDuration.TotalMilliseconds).ToString)
         Me.FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), New Object() {lvMessage, True, False})
+        Catch ex As Exception
+            Me.FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), New Object() {String.Format("Chunk #{0} failed: {1}", lvDownloadState.ChunkNo, ex.Message), False, False})
+        End Try
 
         ' The counter falls to zero only in the worker that finishes last, which is not
         ' necessarily the highest chunk number. Every write happens under the lock before its
