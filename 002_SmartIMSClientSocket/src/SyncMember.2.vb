@@ -181,6 +181,7 @@ Public Class SyncMember
         ' UI thread therefore also holds up the download.
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), strTime, False, False)
         ' Fetches up to ChunkSize bytes for chunk ChunkNo. The last chunk comes back shorter.
+        Try
         Bin = SmartConnectionLib.Instance.SmartDynamicSQL.DownloadFilePart(State.FileName, State.ChunkNo, State.ChunkSize)
 
         ' The buffer is sized from what the server returned, not from ChunkSize. The short final
@@ -202,6 +203,9 @@ Public Class SyncMember
         Dim TimeElapsed As TimeSpan = EndTime - StartTime
         strTime = String.Format("{0}: Chunk #{1} was downloaded successfully, download takes {2} ms.", EndTime.ToString("HH:mm:ss:ffff"), State.ChunkNo, CLng(TimeElapsed.TotalMilliseconds).ToString)
         FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), strTime, True, False)
+        Catch ex As Exception
+            FMyUI.Invoke(New AddToLogCallback(AddressOf AddToLog), String.Format("Chunk #{0} failed: {1}", State.ChunkNo, ex.Message), False, False)
+        End Try
 
         ' Interlocked.Decrement returns the new value atomically, so exactly one worker sees zero
         ' and does the close; the others skip this block.
