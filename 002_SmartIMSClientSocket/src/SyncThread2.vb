@@ -79,7 +79,7 @@ Public Class SyncPOSReportFormat
                                 ' a search pattern and may match several files.
                                 Dim lFileNameOnly As String = System.IO.Path.GetFileName(lFileToDelete.Trim)
                                 Dim dii As New System.IO.DirectoryInfo(lPath)
-                                Dim LFiles As System.IO.FileInfo() = dii.GetFiles(lFileNameOnly)
+                                Dim LFiles As System.IO.FileInfo() = If(dii.Exists, dii.GetFiles(lFileNameOnly), New System.IO.FileInfo() {})
                                 For Each LFile As System.IO.FileInfo In LFiles
                                     Try
                                         System.IO.File.Delete(LFile.FullName)
@@ -115,9 +115,9 @@ Public Class SyncPOSReportFormat
                             End Using
                         Catch ex As Exception
                             ' Write failures go to eRscMaster and the loop carries on. The row
-                            ' is still marked below, and its LastExecuteLog holds only delete
-                            ' failures.
+                            ' is then not marked below, so the report is sent again.
                             eRscMaster.Add($"Failed to extract/copy file {lFullFileName}{vbCrLf}{ex.Message}")
+                            eRscDetail.Add($"Failed to extract/copy file {lFullFileName}{vbCrLf}{ex.Message}")
                         End Try
                     Next
 
@@ -125,7 +125,7 @@ Public Class SyncPOSReportFormat
                     ' The detail ID comes from the report row, not from the file rows.
                     LSQLCmdDupdate.SetParameter("AcClientSocketReportDID", LRowData("AcClientSocketReportDID").ToString)
                     LSQLCmdDupdate.SetParameter("LastExecuteLog", eRscExecuteLog.Text)
-                    LSQLCmdDupdate.ExecuteNonQueryCommand(eRscMaster)
+                    If eRscDetail.Count = 0 Then LSQLCmdDupdate.ExecuteNonQueryCommand(eRscMaster)
                 Else
                     eRscMaster.Add(eRscDetail.Text)
                 End If
