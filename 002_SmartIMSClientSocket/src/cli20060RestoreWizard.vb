@@ -286,6 +286,7 @@ Public Class cli20060RestoreWizard
             lblStatus.Text = String.Format("Status: No analysed data for [{0}]", TableName)
             Exit Sub
         End If
+        Dim dtStoredProcParameters = GetPOSStoredProcParameters(strSP)
         Dim oCmdDelete As New SmartSQLClientCommand(strDeleteSQL)
         oCmdDelete.ExecuteNonQueryCommand()
 
@@ -317,7 +318,6 @@ Public Class cli20060RestoreWizard
             oRowProcess.Item("RecordLog") = lblStatus.Text
             Application.DoEvents()
 
-            Dim dtStoredProcParameters = GetPOSStoredProcParameters(strSP)
             Dim strSPSQL As New Text.StringBuilder()
             ' Parameters are appended in ORDINAL_POSITION order and comma-separated, so the list
             ' matches the procedure's declared order.
@@ -456,13 +456,16 @@ Public Class cli20060RestoreWizard
 
     ''' <summary>
     ''' The caller relies on the ORDINAL_POSITION, PARAMETER_NAME_ONLY and SmartCommandParam
-    ''' columns. Errors collected in oAcc are not returned.
+    ''' columns. Errors collected in oAcc are thrown.
     ''' </summary>
     Private Function GetPOSStoredProcParameters(paramStoredProcName As String) As DataTable
         Dim oAcc As New SmartAccErrMsgList
         Dim oCmd As New SmartSQLClientCommand("EXEC pfUtilGetStoredProcParameters @StoredProcName#s")
         oCmd.SetParameter("StoredProcName", paramStoredProcName)
         Dim dt As DataTable = oCmd.ExecuteDataTable(oAcc)
+        If oAcc.Count > 0 Then
+            Throw New Exception(oAcc.Text)
+        End If
 
         Return dt
 
