@@ -495,6 +495,9 @@ Public Class cli20060RestoreWizard
         oCmdAcRestoreProcess.ExecuteNonQueryCommand()
 
         DoInitData()
+        FIsValidToRestore = False
+        btnRestorePOSDataSelected.Enabled = False
+        btnRestorePOSDataAll.Enabled = False
         ' Moves from step 2 to step 3, where analysis and restore are run.
         wzMain.SetNextPage()
         MessageBox.Show("New restore task created.", "Create New Restore Task", MessageBoxButtons.OK, MessageBoxIcon.Information)
