@@ -297,6 +297,11 @@ Public Class cli20060RestoreWizard
             lcTruncSQL = String.Format("DELETE FROM [{0}]", lcTargetTableName.Replace("]", "]]"))
         End If
 
+        If Not FdsRestorable.Tables.Contains(lcTargetTableName) Then
+            lblStatus.Text = String.Format("Status: No analysed data for [{0}]", lcTargetTableName)
+            Exit Sub
+        End If
+
         'Get Stored Proc Parameters
         Dim lcDMSParamList As DataTable = GetPOSStoredProcParameters(lcStoredProcName)
 
@@ -304,8 +309,8 @@ Public Class cli20060RestoreWizard
         lcCmdTrunc.ExecuteNonQueryCommand()
 
         Dim lcIndex As Integer = 0
-        ' This needs a table of this name added by DoAnalyseRestorableData. A missing table gives
-        ' Nothing here, and by this point the local table has already been emptied.
+        ' This needs a table of this name added by DoAnalyseRestorableData. A missing table is
+        ' caught above, before the local table is emptied.
         Dim lcRecordCount As Integer = FdsRestorable.Tables(lcTargetTableName).Rows.Count()
         pbarMaster.Properties.Maximum = lcRecordCount
         pbarMaster.Position = 0
