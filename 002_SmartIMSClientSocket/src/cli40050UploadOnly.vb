@@ -257,6 +257,9 @@ Public Class cli40050UploadOnly
 
                     XCmd.SetParameter("AcClientSocketID", SmartClientEmbeddedDB.Instance.AcClientSocketID)
                     Dim dt1 As DataTable = XCmd.ExecuteDataTable(err)
+                    If err.Count > 0 Then
+                        Throw New ApplicationException(String.Format("Exception Occured: {0}", err.Text))
+                    End If
                     ' The socket ID must be registered on the server. Without a matching row the
                     ' session is logged out here.
                     If dt1.Rows.Count < 1 Then
