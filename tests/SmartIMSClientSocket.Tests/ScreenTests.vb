@@ -302,6 +302,16 @@ Public Class ScreenTests
     End Sub
 
     <Fact>
+    Public Sub ProcessManager_SyncIDWithoutPanel_WaitsItsIntervalWhileOthersRun()
+        Using vManager As cli40060ProcessManager = QueuedManager(SyncSettings({"EInvoiceSetting", "Y", 30}, {"Voucher", "Y", 30}))
+            Assert.Null(Tick(vManager))
+
+            Assert.True(CDate(TaskRow(vManager, "EInvoiceSetting")("TaskNextRunDateTime")) > Now.AddMinutes(29))
+            Assert.IsType(Of cli90200SyncVoucher)(Tick(vManager))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub UploadOnly_UploadNowMakesItsPanelsDueWithAutoRunFromSettings()
         SyncSettings({"CashSales", "Y", 10}, {"Member", "N", 5}, {"Voucher", "Y", 30}, {"Stock", "Y", 15})
         Using vScreen As New cli40050UploadOnly()
