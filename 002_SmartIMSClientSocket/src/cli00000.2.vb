@@ -565,7 +565,7 @@ Public Class cli00000
             txtTest03_ClientSocketConnection.SelectedIndex = 1
         End If
 
-        FTestConnectionIntervalCounter = 180
+        System.Threading.Interlocked.Exchange(FTestConnectionIntervalCounter, 180)
         tmrMaster.Enabled = True
     End Sub
 
@@ -917,11 +917,11 @@ Public Class cli00000
     ''' </summary>
     Private Sub timer_Elapsed(ByVal sender As Object, ByVal e As EventArgs)
         If Not Me.DesignMode Then
-            InvokeIfRequired_Label(Me.lblRetryLogin, String.Format("Test connection in {0} secs...", FTestConnectionIntervalCounter.ToString))
-            FTestConnectionIntervalCounter -= 1
-            If FTestConnectionIntervalCounter <= 0 Then
+            Dim nCounter As Integer = System.Threading.Interlocked.Decrement(FTestConnectionIntervalCounter)
+            InvokeIfRequired_Label(Me.lblRetryLogin, String.Format("Test connection in {0} secs...", (nCounter + 1).ToString))
+            If nCounter <= 0 Then
                 tmrMaster.Enabled = False
-                FTestConnectionIntervalCounter = 180
+                System.Threading.Interlocked.Exchange(FTestConnectionIntervalCounter, 180)
             End If
         End If
     End Sub
