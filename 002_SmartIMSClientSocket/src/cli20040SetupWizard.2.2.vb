@@ -257,7 +257,7 @@ Partial Public Class cli20040SetupWizard
 
                 ' The final argument is False here and True in the restore path; the other values
                 ' come from the form and the selected location.
-                SmartClientEmbeddedDB.Instance.WritePropertyClientSocketRegistrationDetail(txtAcClientSocketID.Text, txtAcClientSocketID.Text, txtTerminalID.Text, _DataRowView("AcLocationID").ToString, "18099", False)
+                SmartClientEmbeddedDB.Instance.WritePropertyClientSocketRegistrationDetail(txtAcClientSocketID.Text, txtAcClientSocketID.Text, txtTerminalID.Text, _DataRowView("AcLocationID").ToString, SmartClientEmbeddedDB.Instance.ClientSocketPort, False)
                 SmartClientEmbeddedDB.Instance.RefreshProperty()
                 UpdatePOSSetting()
                 Me.RefreshLabelStatus(String.Format("Register Client Socket ID: {0} succeed.", txtAcClientSocketID.EditValue), True)
