@@ -121,7 +121,9 @@ Partial Public Class cli20040SetupWizard
                 ' same order as in the register and restore paths.
                 SmartClientEmbeddedDB.Instance.RefreshProperty()
                 UpdatePOSSetting()
-                Me.RefreshLabelStatus("POS database connection information saved.", True)
+                If lblConnectStatus.Appearance.ForeColor <> Color.Red Then
+                    Me.RefreshLabelStatus("POS database connection information saved.", True)
+                End If
             Else
                 Me.RefreshLabelStatus("Unable to save POS database connection. Failed to connect to POS database: " & Me.DatabaseName, False)
             End If
