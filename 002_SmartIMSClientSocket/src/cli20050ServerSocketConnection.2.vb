@@ -1,6 +1,8 @@
 Imports SmartAccLibrary
 
 Public Class cli20050ServerSocketConnection
+    Private loadedPort As String
+
     Private Sub LoadData()
 
         ' The file sits next to the executable and is named after the assembly, for example
@@ -21,6 +23,7 @@ Public Class cli20050ServerSocketConnection
         Next
 
         txtPort.Text = SmartClientEmbeddedDB.Instance.ClientSocketPort
+        loadedPort = txtPort.Text
 
     End Sub
     Private Sub cli20050ServerSocketConnection_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -61,6 +64,7 @@ Public Class cli20050ServerSocketConnection
                 SmartClientEmbeddedDB.Instance.WritePropertyClientSocketRegistrationDetail(Me.txtPort.Text)
                 ' Clears pending changes so that closing afterwards does not prompt again.
                 dsMaster.AcceptChanges()
+                loadedPort = Me.txtPort.Text
                 MessageBox.Show("Setting successfully saved. You need to restart application in order to refresh the connection.", "Reminder", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Save Connection Settings", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -70,11 +74,11 @@ Public Class cli20050ServerSocketConnection
     End Sub
 
     Private Sub cli20050ServerSocketConnection_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
-        ' Pushes any value still being edited into dsMaster so HasChanges sees it. Only dsMaster
-        ' is checked, so a changed port alone does not prompt.
+        ' Pushes any value still being edited into dsMaster so HasChanges sees it. The port is not
+        ' in dsMaster, so it is compared with the one loaded.
         Me.Validate()
 
-        If dsMaster.HasChanges() Then
+        If dsMaster.HasChanges() OrElse Me.txtPort.Text <> loadedPort Then
             If MessageBox.Show("Do you want to save your setting before close this form?", "Save Change", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
 
                 Try
