@@ -373,12 +373,15 @@ Public Class cli20030SetupConnection
         Dim lErrMsg As New SmartAccErrMsgList
         Try
 
-            ' A failed duplicate check is reported, but registration continues to the later checks
-            ' and the insert.
+            ' A failed duplicate check is reported and stops registration.
             Dim lCommand As New SmartCommand("Select 1 As Record From AcClientSocket Where AcClientSocketID = @AcClientSocketID#s")
             With lCommand
                 .SetParameter("AcClientSocketID", txtAcClientSocketID.EditValue.ToString)
                 Dim lData As DataTable = .ExecuteDataTable(lErrMsg)
+                If lErrMsg.Count > 0 Then
+                    MessageBox.Show(lErrMsg.Text, "Check Client Socket ID Is Exists", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    Exit Sub
+                End If
                 If lData.Rows.Count > 0 Then
                     MessageBox.Show($"Client Socket ID: {txtAcClientSocketID.EditValue} already exists. Please use another ID.", "Register", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Sub
@@ -387,6 +390,7 @@ Public Class cli20030SetupConnection
         Catch ex As Exception
             lErrMsg.Add(ex.ToString)
             MessageBox.Show(lErrMsg.Text, "Check Client Socket ID Is Exists", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
         End Try
         If Me.txtAcClientSocketDesc.Text = String.Empty Then
             MessageBox.Show("Please input for description of socket.", "Register", MessageBoxButtons.OK, MessageBoxIcon.Error)
