@@ -390,7 +390,7 @@ Public Class cli20030SetupConnection
     End Sub
     Private Sub RegisterClientSocket()
         ' Validate User Input
-        If Trim(txtAcClientSocketDesc.Text) = "" Then
+        If Trim(txtAcClientSocketID.Text) = "" Then
             MessageBox.Show("Please input for description of Client Socket ID.", "Register", MessageBoxButtons.OK, MessageBoxIcon.Error)
             txtAcClientSocketID.Focus()
             Exit Sub
@@ -453,11 +453,19 @@ Public Class cli20030SetupConnection
 
                 ' The same command object is reused. The procedure runs after the insert, for the
                 ' same socket ID.
-                oLocalCmd.SQL = "Exec pfGenAcClientSocketSyncAs @AcClientSocketID#s"
-                oLocalCmd.SetParameter("AcClientSocketID", Me.txtAcClientSocketID.EditValue.ToString)
-                oLocalCmd.ExecuteNonQueryCommand(errList2)
+                If errList2.Count = 0 Then
+                    oLocalCmd.SQL = "Exec pfGenAcClientSocketSyncAs @AcClientSocketID#s"
+                    oLocalCmd.SetParameter("AcClientSocketID", Me.txtAcClientSocketID.EditValue.ToString)
+                    oLocalCmd.ExecuteNonQueryCommand(errList2)
+                End If
 
                 oLocalCmd = Nothing
+
+                If errList2.Count > 0 Then
+                    RefreshLabelStatus(String.Format("Register Client Socket ID: {0} failed. Please retry.", Me.txtAcClientSocketID.EditValue), False)
+                    MessageBox.Show(String.Format("Register Client Socket ID: {0} failed." & vbCrLf & vbCrLf & errList2.Text, Me.txtAcClientSocketID.EditValue), "Register", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    Exit Sub
+                End If
 
                 ' Only the location part of the selection is saved locally.
                 SmartClientEmbeddedDB.Instance.WritePropertyClientSocketRegistrationDetail(txtAcClientSocketID.Text, txtAcClientSocketDesc.Text, txtTerminalID.Text, cboAcLocation.Text.Split("@")(0).ToString, "18099", False)
