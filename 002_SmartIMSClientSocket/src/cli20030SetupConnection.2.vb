@@ -403,16 +403,22 @@ Public Class cli20030SetupConnection
         End If
         Dim errList As New SmartAccErrMsgList
         Try
-            ' If this duplicate check throws, the error is shown and registration still continues.
+            ' If this duplicate check fails, the error is shown and registration stops.
             Dim oCmd As New SmartCommand("Select 1 As Record From AcClientSocket Where AcClientSocketID = @AcClientSocketID#s")
             oCmd.SetParameter("AcClientSocketID", Me.txtAcClientSocketID.EditValue.ToString)
-            If oCmd.ExecuteDataTable(errList).Rows.Count > 0 Then
+            Dim oData As DataTable = oCmd.ExecuteDataTable(errList)
+            If errList.Count > 0 Then
+                MessageBox.Show(errList.Text, "Check Client Socket ID Is Exists", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Sub
+            End If
+            If oData.Rows.Count > 0 Then
                 MessageBox.Show(String.Format("Client Socket ID: {0} already exists. Please use another ID.", txtAcClientSocketID.EditValue), "Register", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub
             End If
         Catch ex As Exception
             errList.Add(ex.ToString)
             MessageBox.Show(errList.Text, "Check Client Socket ID Is Exists", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
         End Try
 
         If txtAcClientSocketDesc.Text = String.Empty Then
