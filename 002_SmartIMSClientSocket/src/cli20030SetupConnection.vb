@@ -190,8 +190,10 @@ Public Class cli20030SetupConnection
             ' UpdatePOSSetting reads from SmartClientEmbeddedDB.Instance, so it must run after the
             ' write and RefreshProperty.
             UpdatePOSSetting()
-            ' This message replaces any status that UpdatePOSSetting or PerformLogin just set.
-            RefreshLabelStatus("GalsaRo database connection information saved.", True)
+            ' A failure that UpdatePOSSetting or PerformLogin just set stays shown.
+            If lblConnectStatus.Appearance.ForeColor <> Color.Red Then
+                RefreshLabelStatus("GalsaRo database connection information saved.", True)
+            End If
         End If
     End Sub
 
@@ -338,7 +340,9 @@ Public Class cli20030SetupConnection
                 SmartClientEmbeddedDB.Instance.WritePropertyPOSConnectionDetail(DatabaseInstanceName, DatabaseName, UserName, Password, getYNFromBoolean(IsIntegratedSecurity), getConnectionString)
                 SmartClientEmbeddedDB.Instance.RefreshProperty()
                 UpdatePOSSetting()
-                RefreshLabelStatus("POS database connection information saved.", True)
+                If lblConnectStatus.Appearance.ForeColor <> Color.Red Then
+                    RefreshLabelStatus("POS database connection information saved.", True)
+                End If
             Else
                 RefreshLabelStatus("Unable to save POS database connection. Failed to connect to POS database: " & DatabaseName, False)
             End If
