@@ -200,8 +200,10 @@ Public Class cli20030SetupConnection
 
             UpdatePOSSetting()
 
-            ' This is shown whether or not UpdatePOSSetting wrote anything.
-            RefreshLabelStatus("DynaMod database connection information saved.", True)
+            ' A failure that UpdatePOSSetting or PerformLogin just set stays shown.
+            If lblConnectStatus.Appearance.ForeColor <> System.Drawing.Color.Red Then
+                RefreshLabelStatus("DynaMod database connection information saved.", True)
+            End If
         End If
     End Sub
 
@@ -359,7 +361,9 @@ Public Class cli20030SetupConnection
                 SmartClientEmbeddedDB.Instance.RefreshProperty()
                 UpdatePOSSetting()
 
-                RefreshLabelStatus("POS database connection information saved.", True)
+                If lblConnectStatus.Appearance.ForeColor <> System.Drawing.Color.Red Then
+                    RefreshLabelStatus("POS database connection information saved.", True)
+                End If
             Else
                 RefreshLabelStatus("Unable to save POS database connection. Failed to connect to POS database: " & DatabaseName, False)
             End If
