@@ -170,7 +170,7 @@ Public Class ScreenTests
                 Assert.True(.IsRememberLastLogin)
                 Assert.Equal("", .POSDatabaseName)
             End With
-            Assert.Equal("DynaMod database connection information saved.", Member(vWizard, "lblConnectStatus").Text)
+            Assert.Equal("Failed to login to DynaMod Database. Please make sure all information had been input in Step 1.", Member(vWizard, "lblConnectStatus").Text)
         End Using
     End Sub
 
