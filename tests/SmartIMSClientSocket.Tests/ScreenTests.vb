@@ -221,6 +221,17 @@ Public Class ScreenTests
     End Sub
 
     <Fact>
+    Public Sub DatabaseList_POSServerNotAnswering_ReportedAndBoxReset()
+        Using vWizard As cli20040SetupWizard = FilledWizard()
+            Dim vBoxes As List(Of String) = Answering(Sub(vBox) vBox.DialogResult = DialogResult.OK, Sub() Run(vWizard, "cboDatabaseName_ButtonClick", Nothing, Nothing))
+
+            Assert.Equal(1, vBoxes.Count)
+            Assert.StartsWith("Retrieve Database: ", vBoxes(0))
+            Assert.Equal(SmartClientEmbeddedDB.Instance.POSDatabaseName, Member(vWizard, "cboDatabaseName").EditValue)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Step4Save_HeadOfficeDown_ConnectionsFileAndPortUntouched()
         Using vWizard As cli20040SetupWizard = FilledWizard()
             Dim vConnections As Byte() = File.ReadAllBytes(FConnectionsFile)
