@@ -221,6 +221,15 @@ Public Class ScreenTests
     End Sub
 
     <Fact>
+    Public Sub SqlAuthentication_PasswordWithSemicolon_KeptWholeInConnectionString()
+        Using vWizard As cli20040SetupWizard = FilledWizard()
+            Member(vWizard, "txtPassword").EditValue = "pw;2024"
+
+            Assert.Equal(String.Format("Data Source={0};Initial Catalog=POS;Persist Security Info=True;User ID=sa;Password=""pw;2024"";Asynchronous Processing = True", Member(vWizard, "cboSQLServerInstanceName").EditValue), Member(vWizard, "txtConnectionString").EditValue)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DatabaseList_POSServerNotAnswering_ReportedAndBoxReset()
         Using vWizard As cli20040SetupWizard = FilledWizard()
             Dim vBoxes As List(Of String) = Answering(Sub(vBox) vBox.DialogResult = DialogResult.OK, Sub() Run(vWizard, "cboDatabaseName_ButtonClick", Nothing, Nothing))
