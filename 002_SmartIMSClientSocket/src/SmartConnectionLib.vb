@@ -552,6 +552,17 @@ Public Class SmartLib
         Return "N"
     End Function
 
+    ''' <summary>
+    ''' A connection-string value holding ; = ' " or outer spaces is put in double quotes, with its
+    ''' own double quotes doubled; any other value is returned as it is.
+    ''' </summary>
+    Public Shared Function QuoteConnectionValue(ByVal value As String) As String
+        If String.IsNullOrEmpty(value) OrElse (value.IndexOfAny(New Char() {";"c, "="c, "'"c, """"c}) < 0 AndAlso value.Trim() = value) Then
+            Return value
+        End If
+        Return """" & value.Replace("""", """""") & """"
+    End Function
+
 
     Public Shared Function Compress(ByVal data As Byte()) As Byte()
         Using mstream As New MemoryStream()

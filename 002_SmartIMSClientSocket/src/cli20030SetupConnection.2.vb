@@ -278,16 +278,9 @@ Public Class cli20030SetupConnection
         If Me.IsIntegratedSecurity = True Then
             strConnectionString = String.Format("Data Source={0};Initial Catalog={1};Integrated Security=True;MultipleActiveResultSets = True", Me.DatabaseInstanceName, Me.DatabaseName)
         Else
-            strConnectionString = String.Format("Data Source={0};Initial Catalog={1};Persist Security Info=True;User ID={2};Password={3};MultipleActiveResultSets = True", Me.DatabaseInstanceName, Me.DatabaseName, quoteConnectionValue(Me.UserName), quoteConnectionValue(Me.Password))
+            strConnectionString = String.Format("Data Source={0};Initial Catalog={1};Persist Security Info=True;User ID={2};Password={3};MultipleActiveResultSets = True", Me.DatabaseInstanceName, Me.DatabaseName, SmartLib.QuoteConnectionValue(Me.UserName), SmartLib.QuoteConnectionValue(Me.Password))
         End If
         Return strConnectionString
-    End Function
-
-    Private Function quoteConnectionValue(value As String) As String
-        If String.IsNullOrEmpty(value) OrElse (value.IndexOfAny(New Char() {";"c, "="c, "'"c, """"c}) < 0 AndAlso value.Trim() = value) Then
-            Return value
-        End If
-        Return """" & value.Replace("""", """""") & """"
     End Function
 
     ''' <summary>

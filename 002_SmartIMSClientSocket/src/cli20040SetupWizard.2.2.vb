@@ -28,18 +28,11 @@ Partial Public Class cli20040SetupWizard
             strConnectionString = String.Format("Data Source={0};Initial Catalog={1};Persist Security Info=True;User ID={2};Password={3};Asynchronous Processing = True",
                                             DatabaseInstanceName,
                                             DatabaseName,
-                                            quoteConnectionValue(UserName),
-                                            quoteConnectionValue(Password))
+                                            SmartLib.QuoteConnectionValue(UserName),
+                                            SmartLib.QuoteConnectionValue(Password))
         End If
 
         Return strConnectionString
-    End Function
-
-    Private Function quoteConnectionValue(value As String) As String
-        If String.IsNullOrEmpty(value) OrElse (value.IndexOfAny(New Char() {";"c, "="c, "'"c, """"c}) < 0 AndAlso value.Trim() = value) Then
-            Return value
-        End If
-        Return """" & value.Replace("""", """""") & """"
     End Function
 
     Private Function getYNFromBoolean(value As Boolean) As String

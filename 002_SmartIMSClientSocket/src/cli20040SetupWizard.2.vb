@@ -229,17 +229,10 @@ Partial Public Class cli20040SetupWizard
         If IsIntegratedSecurity Then
             strConnectionString = String.Format("Data Source={0};Initial Catalog={1};Integrated Security=True;Asynchronous Processing = True", DatabaseInstanceName, DatabaseName)
         Else
-            strConnectionString = String.Format("Data Source={0};Initial Catalog={1};Persist Security Info=True;User ID={2};Password={3};Asynchronous Processing = True", DatabaseInstanceName, DatabaseName, quoteConnectionValue(UserName), quoteConnectionValue(Password))
+            strConnectionString = String.Format("Data Source={0};Initial Catalog={1};Persist Security Info=True;User ID={2};Password={3};Asynchronous Processing = True", DatabaseInstanceName, DatabaseName, SmartLib.QuoteConnectionValue(UserName), SmartLib.QuoteConnectionValue(Password))
         End If
 
         Return strConnectionString
-    End Function
-
-    Private Function quoteConnectionValue(ByVal value As String) As String
-        If String.IsNullOrEmpty(value) OrElse (value.IndexOfAny(New Char() {";"c, "="c, "'"c, """"c}) < 0 AndAlso value.Trim() = value) Then
-            Return value
-        End If
-        Return """" & value.Replace("""", """""") & """"
     End Function
 
     Private Function getYNFromBoolean(ByVal value As Boolean) As String
