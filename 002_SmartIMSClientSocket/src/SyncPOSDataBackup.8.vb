@@ -234,25 +234,14 @@ Partial Public Class SyncPOSDataBackup
 
     ''' <summary>
     ''' Returns one row per parameter of the named procedure. Callers read ORDINAL_POSITION,
-    ''' PARAMETER_NAME_ONLY and SmartCommandParam from it.
+    ''' PARAMETER_NAME_ONLY and SmartCommandParam from it. Lookup errors are added to ers.
     ''' </summary>
-    Private Function GetServerStoredProcParameters(paramStoredProcName As String) As DataTable
-        Dim ers As New SmartAccErrMsgList
-
+    Private Function GetServerStoredProcParameters(paramStoredProcName As String, ByRef ers As SmartAccErrMsgList) As DataTable
         Dim soTbl As New SmartCommand("EXEC pfUtilGetStoredProcParameters @StoredProcName#s")
         soTbl.SetParameter("StoredProcName", paramStoredProcName)
         Dim dt As DataTable = soTbl.ExecuteDataTable(ers)
 
         Return dt
-    End Function
-
-    ''' <summary>
-    ''' Same as above, but lookup errors are added to ers.
-    ''' </summary>
-    Private Function GetServerStoredProcParameters(paramStoredProcName As String, ByRef ers As SmartAccErrMsgList) As DataTable
-        Dim soTbl As New SmartCommand("EXEC pfUtilGetStoredProcParameters @StoredProcName#s")
-        soTbl.SetParameter("StoredProcName", paramStoredProcName)
-        Return soTbl.ExecuteDataTable(ers)
     End Function
 End Class
 

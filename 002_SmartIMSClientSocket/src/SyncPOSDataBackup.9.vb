@@ -222,17 +222,7 @@ Partial Public Class SyncPOSDataBackup
 
     ''' <summary>
     ''' Returns parameter metadata for a server stored procedure. Callers read PARAMETER_NAME_ONLY,
-    ''' SmartCommandParam and ORDINAL_POSITION from it.
-    ''' </summary>
-    Private Function GetServerStoredProcParameters(paramStoredProcName As String) As DataTable
-        Dim eRsc As New SmartAccErrMsgList
-        Dim sqlCommand As New SmartCommand("EXEC pfUtilGetStoredProcParameters @StoredProcName#s")
-        sqlCommand.SetParameter("StoredProcName", paramStoredProcName)
-        Return sqlCommand.ExecuteDataTable(eRsc)
-    End Function
-
-    ''' <summary>
-    ''' Same as above, but lookup errors are added to eRsc.
+    ''' SmartCommandParam and ORDINAL_POSITION from it. Lookup errors are added to eRsc.
     ''' </summary>
     Private Function GetServerStoredProcParameters(paramStoredProcName As String, ByRef eRsc As SmartAccErrMsgList) As DataTable
         Dim sqlCommand As New SmartCommand("EXEC pfUtilGetStoredProcParameters @StoredProcName#s")
