@@ -33,7 +33,6 @@ Public Class cli20060RestoreWizard
 
     Dim FdsRestorable As DataSet = Nothing
     Dim FIsValidToRestore As Boolean = False
-    Dim FRowProcessLast As DataRow = Nothing
 
     Public Sub New()
 
@@ -425,8 +424,7 @@ Public Class cli20060RestoreWizard
         dsMaster.Tables(FTableAcRestoreProcessD).AcceptChanges()
         DoUpdate_AcRestoreProcessD(oRowProcess)
 
-        FRowProcessLast = oRowProcess
-        DoUpdate_AcRestoreProcessM()
+        DoUpdate_AcRestoreProcessM(oRowProcess)
 
     End Sub
 
@@ -469,10 +467,9 @@ Public Class cli20060RestoreWizard
     ''' <summary>
     ''' Writes the header fields back to AcRestoreProcessM, keyed by AcRestoreProcessMID.
     ''' </summary>
-    Private Sub DoUpdate_AcRestoreProcessM()
+    Private Sub DoUpdate_AcRestoreProcessM(lcRowProcess As DataRow)
 
         ' The header values come from the detail row restored last.
-        Dim lcRowProcess As DataRow = FRowProcessLast
 
         Dim lcErrList As SmartAccErrMsgList = New SmartAccErrMsgList
 

@@ -21,7 +21,6 @@ Public Class cli20060RestoreWizard
     Private FAcTerminalID As String = String.Empty
     Private FdsRestorable As DataSet = Nothing
     Private FIsValidToRestore As Boolean = False
-    Private FRowProcessLast As DataRow = Nothing
 #End Region
 
     Public Sub New()
@@ -395,8 +394,7 @@ Public Class cli20060RestoreWizard
         'Update to server
         DoUpdate_AcRestoreProcessD(oRowProcess)
         'Update Last Process
-        FRowProcessLast = oRowProcess
-        DoUpdate_AcRestoreProcessM()
+        DoUpdate_AcRestoreProcessM(oRowProcess)
     End Sub
 
     ''' <summary>
@@ -428,9 +426,8 @@ Public Class cli20060RestoreWizard
         End Using
     End Sub
 
-    Private Sub DoUpdate_AcRestoreProcessM()
+    Private Sub DoUpdate_AcRestoreProcessM(oRowProcess As DataRow)
         ' Header values come from the detail row just restored.
-        Dim oRowProcess = FRowProcessLast
         Dim oAcc As New SmartAccErrMsgList
         Dim oCmd As New SqlClient.SqlCommand
         oCmd.CommandType = CommandType.Text
