@@ -37,7 +37,7 @@ Partial Public Class SyncStockPromotion
 
             'Step 2
             Dim commandSender As New SmartCommand("AcPromotionMemberGroupPlanSchStockGroupID=@AcPromotionMemberGroupPlanSchStockGroupID#s")
-            commandSender.SetParameter("AcPromotionMemberGroupPlanSchStockGroupID", CType(drow("AcPromotionMemberGroupPlanSchStockGroupID").ToString, String))
+            commandSender.SetParameter("AcPromotionMemberGroupPlanSchStockGroupID", drow("AcPromotionMemberGroupPlanSchStockGroupID").ToString)
             ' The filter uses the same parameter name and #s marker as the delete below, so the
             ' incoming table is searched with the same text value. The ID is compared as text from
             ' ToString, so both sides must format the key the same way.
@@ -46,7 +46,7 @@ Partial Public Class SyncStockPromotion
             ' or more incoming rows is kept.
             If dRowSender.Length = 0 Then
                 Dim sqlCmd As New SmartSQLClientCommand("Delete From AcPromotionMemberGroupPlanSchStockGroup Where AcPromotionMemberGroupPlanSchStockGroupID=@AcPromotionMemberGroupPlanSchStockGroupID#s")
-                sqlCmd.SetParameter("AcPromotionMemberGroupPlanSchStockGroupID", CType(drow("AcPromotionMemberGroupPlanSchStockGroupID").ToString, String))
+                sqlCmd.SetParameter("AcPromotionMemberGroupPlanSchStockGroupID", drow("AcPromotionMemberGroupPlanSchStockGroupID").ToString)
                 Dim eRscMsg As New SmartAccErrMsgList
                 ' .Result blocks until the delete finishes, so rows are removed one at a time in
                 ' the order the server returned them.
@@ -78,11 +78,11 @@ Partial Public Class SyncStockPromotion
 
             'Step 2
             Dim commandSender As New SmartCommand("AcPromotionMemberGroupPlanAdhStockGroupID=@AcPromotionMemberGroupPlanAdhStockGroupID#s")
-            commandSender.SetParameter("AcPromotionMemberGroupPlanAdhStockGroupID", CType(drow("AcPromotionMemberGroupPlanAdhStockGroupID").ToString, String))
+            commandSender.SetParameter("AcPromotionMemberGroupPlanAdhStockGroupID", drow("AcPromotionMemberGroupPlanAdhStockGroupID").ToString)
             Dim dRowSender() = dtAdhStockGroup.Select(commandSender.GenerateScript(commandSender.SQL, False))
             If dRowSender.Length = 0 Then
                 Dim sqlCmd As New SmartSQLClientCommand("Delete From AcPromotionMemberGroupPlanAdhStockGroup Where AcPromotionMemberGroupPlanAdhStockGroupID=@AcPromotionMemberGroupPlanAdhStockGroupID#s")
-                sqlCmd.SetParameter("AcPromotionMemberGroupPlanAdhStockGroupID", CType(drow("AcPromotionMemberGroupPlanAdhStockGroupID").ToString, String))
+                sqlCmd.SetParameter("AcPromotionMemberGroupPlanAdhStockGroupID", drow("AcPromotionMemberGroupPlanAdhStockGroupID").ToString)
                 Dim eRscMsg As New SmartAccErrMsgList
                 eRscMsg = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd.GenerateScript(sqlCmd.SQL)).Result
                 If eRscMsg.Count > 0 Then
@@ -110,11 +110,11 @@ Partial Public Class SyncStockPromotion
 
             'Step 2
             Dim commandSender As New SmartCommand("AcPromotionMemberGroupPlanSchMemGrpID=@AcPromotionMemberGroupPlanSchMemGrpID#s")
-            commandSender.SetParameter("AcPromotionMemberGroupPlanSchMemGrpID", CType(drow("AcPromotionMemberGroupPlanSchMemGrpID").ToString, String))
+            commandSender.SetParameter("AcPromotionMemberGroupPlanSchMemGrpID", drow("AcPromotionMemberGroupPlanSchMemGrpID").ToString)
             Dim dRowSender() = dtSchMemGrp.Select(commandSender.GenerateScript(commandSender.SQL, False))
             If dRowSender.Length = 0 Then
                 Dim sqlCmd As New SmartSQLClientCommand("Delete From AcPromotionMemberGroupPlanSchMemGrp Where AcPromotionMemberGroupPlanSchMemGrpID=@AcPromotionMemberGroupPlanSchMemGrpID#s")
-                sqlCmd.SetParameter("AcPromotionMemberGroupPlanSchMemGrpID", CType(drow("AcPromotionMemberGroupPlanSchMemGrpID").ToString, String))
+                sqlCmd.SetParameter("AcPromotionMemberGroupPlanSchMemGrpID", drow("AcPromotionMemberGroupPlanSchMemGrpID").ToString)
                 Dim eRscMsg As New SmartAccErrMsgList
                 eRscMsg = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd.GenerateScript(sqlCmd.SQL)).Result
                 If eRscMsg.Count > 0 Then
@@ -141,11 +141,11 @@ Partial Public Class SyncStockPromotion
 
             'Step 2
             Dim commandSender As New SmartCommand("AcPromotionMemberGroupPlanAdhMemGrpID=@AcPromotionMemberGroupPlanAdhMemGrpID#s")
-            commandSender.SetParameter("AcPromotionMemberGroupPlanAdhMemGrpID", CType(drow("AcPromotionMemberGroupPlanAdhMemGrpID").ToString, String))
+            commandSender.SetParameter("AcPromotionMemberGroupPlanAdhMemGrpID", drow("AcPromotionMemberGroupPlanAdhMemGrpID").ToString)
             Dim dRowSender() = dtAdhMemGrp.Select(commandSender.GenerateScript(commandSender.SQL, False))
             If dRowSender.Length = 0 Then
                 Dim sqlCmd As New SmartSQLClientCommand("Delete From AcPromotionMemberGroupPlanAdhMemGrp Where AcPromotionMemberGroupPlanAdhMemGrpID=@AcPromotionMemberGroupPlanAdhMemGrpID#s")
-                sqlCmd.SetParameter("AcPromotionMemberGroupPlanAdhMemGrpID", CType(drow("AcPromotionMemberGroupPlanAdhMemGrpID").ToString, String))
+                sqlCmd.SetParameter("AcPromotionMemberGroupPlanAdhMemGrpID", drow("AcPromotionMemberGroupPlanAdhMemGrpID").ToString)
                 Dim eRscMsg As New SmartAccErrMsgList
                 eRscMsg = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd.GenerateScript(sqlCmd.SQL)).Result
                 If eRscMsg.Count > 0 Then
@@ -173,11 +173,11 @@ Partial Public Class SyncStockPromotion
 
             'Step 2
             Dim commandSender As New SmartCommand("AcPromotionMemberGroupPlanSchPromoMBatchID=@AcPromotionMemberGroupPlanSchPromoMBatchID#s")
-            commandSender.SetParameter("AcPromotionMemberGroupPlanSchPromoMBatchID", CType(drow("AcPromotionMemberGroupPlanSchPromoMBatchID").ToString, String))
+            commandSender.SetParameter("AcPromotionMemberGroupPlanSchPromoMBatchID", drow("AcPromotionMemberGroupPlanSchPromoMBatchID").ToString)
             Dim dRowSender() = dtSchPromoMBatch.Select(commandSender.GenerateScript(commandSender.SQL, False))
             If dRowSender.Length = 0 Then
                 Dim sqlCmd As New SmartSQLClientCommand("Delete From AcPromotionMemberGroupPlanSchPromoMBatch Where AcPromotionMemberGroupPlanSchPromoMBatchID=@AcPromotionMemberGroupPlanSchPromoMBatchID#s")
-                sqlCmd.SetParameter("AcPromotionMemberGroupPlanSchPromoMBatchID", CType(drow("AcPromotionMemberGroupPlanSchPromoMBatchID").ToString, String))
+                sqlCmd.SetParameter("AcPromotionMemberGroupPlanSchPromoMBatchID", drow("AcPromotionMemberGroupPlanSchPromoMBatchID").ToString)
                 Dim eRscMsg As New SmartAccErrMsgList
                 eRscMsg = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd.GenerateScript(sqlCmd.SQL)).Result
                 If eRscMsg.Count > 0 Then
@@ -204,11 +204,11 @@ Partial Public Class SyncStockPromotion
 
             'Step 2
             Dim commandSender As New SmartCommand("AcPromotionMemberGroupPlanAdhPromoMBatchID=@AcPromotionMemberGroupPlanAdhPromoMBatchID#s")
-            commandSender.SetParameter("AcPromotionMemberGroupPlanAdhPromoMBatchID", CType(drow("AcPromotionMemberGroupPlanAdhPromoMBatchID").ToString, String))
+            commandSender.SetParameter("AcPromotionMemberGroupPlanAdhPromoMBatchID", drow("AcPromotionMemberGroupPlanAdhPromoMBatchID").ToString)
             Dim dRowSender() = dtAdhPromoMBatch.Select(commandSender.GenerateScript(commandSender.SQL, False))
             If dRowSender.Length = 0 Then
                 Dim sqlCmd As New SmartSQLClientCommand("Delete From AcPromotionMemberGroupPlanAdhPromoMBatch Where AcPromotionMemberGroupPlanAdhPromoMBatchID=@AcPromotionMemberGroupPlanAdhPromoMBatchID#s")
-                sqlCmd.SetParameter("AcPromotionMemberGroupPlanAdhPromoMBatchID", CType(drow("AcPromotionMemberGroupPlanAdhPromoMBatchID").ToString, String))
+                sqlCmd.SetParameter("AcPromotionMemberGroupPlanAdhPromoMBatchID", drow("AcPromotionMemberGroupPlanAdhPromoMBatchID").ToString)
                 Dim eRscMsg As New SmartAccErrMsgList
                 eRscMsg = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd.GenerateScript(sqlCmd.SQL)).Result
                 If eRscMsg.Count > 0 Then
@@ -236,11 +236,11 @@ Partial Public Class SyncStockPromotion
 
             'Step 2
             Dim commandSender As New SmartCommand("AcPromotionMemberGroupPlanSchPromoDayID=@AcPromotionMemberGroupPlanSchPromoDayID#s")
-            commandSender.SetParameter("AcPromotionMemberGroupPlanSchPromoDayID", CType(drow("AcPromotionMemberGroupPlanSchPromoDayID").ToString, String))
+            commandSender.SetParameter("AcPromotionMemberGroupPlanSchPromoDayID", drow("AcPromotionMemberGroupPlanSchPromoDayID").ToString)
             Dim dRowSender() = dtSchPromoDay.Select(commandSender.GenerateScript(commandSender.SQL, False))
             If dRowSender.Length = 0 Then
                 Dim sqlCmd As New SmartSQLClientCommand("Delete From AcPromotionMemberGroupPlanSchPromoDay Where AcPromotionMemberGroupPlanSchPromoDayID=@AcPromotionMemberGroupPlanSchPromoDayID#s")
-                sqlCmd.SetParameter("AcPromotionMemberGroupPlanSchPromoDayID", CType(drow("AcPromotionMemberGroupPlanSchPromoDayID").ToString, String))
+                sqlCmd.SetParameter("AcPromotionMemberGroupPlanSchPromoDayID", drow("AcPromotionMemberGroupPlanSchPromoDayID").ToString)
                 Dim eRscMsg As New SmartAccErrMsgList
                 eRscMsg = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd.GenerateScript(sqlCmd.SQL)).Result
                 If eRscMsg.Count > 0 Then
@@ -267,11 +267,11 @@ Partial Public Class SyncStockPromotion
 
             'Step 2
             Dim commandSender As New SmartCommand("AcPromotionMemberGroupPlanAdhPromoDayID=@AcPromotionMemberGroupPlanAdhPromoDayID#s")
-            commandSender.SetParameter("AcPromotionMemberGroupPlanAdhPromoDayID", CType(drow("AcPromotionMemberGroupPlanAdhPromoDayID").ToString, String))
+            commandSender.SetParameter("AcPromotionMemberGroupPlanAdhPromoDayID", drow("AcPromotionMemberGroupPlanAdhPromoDayID").ToString)
             Dim dRowSender() = dtAdhPromoDay.Select(commandSender.GenerateScript(commandSender.SQL, False))
             If dRowSender.Length = 0 Then
                 Dim sqlCmd As New SmartSQLClientCommand("Delete From AcPromotionMemberGroupPlanAdhPromoDay Where AcPromotionMemberGroupPlanAdhPromoDayID=@AcPromotionMemberGroupPlanAdhPromoDayID#s")
-                sqlCmd.SetParameter("AcPromotionMemberGroupPlanAdhPromoDayID", CType(drow("AcPromotionMemberGroupPlanAdhPromoDayID").ToString, String))
+                sqlCmd.SetParameter("AcPromotionMemberGroupPlanAdhPromoDayID", drow("AcPromotionMemberGroupPlanAdhPromoDayID").ToString)
                 Dim eRscMsg As New SmartAccErrMsgList
                 eRscMsg = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd.GenerateScript(sqlCmd.SQL)).Result
                 If eRscMsg.Count > 0 Then
@@ -299,11 +299,11 @@ Partial Public Class SyncStockPromotion
 
             'Step 2
             Dim commandSender As New SmartCommand("AcPromotionMemberGroupPlanSchPromoMID=@AcPromotionMemberGroupPlanSchPromoMID#s")
-            commandSender.SetParameter("AcPromotionMemberGroupPlanSchPromoMID", CType(drow("AcPromotionMemberGroupPlanSchPromoMID").ToString, String))
+            commandSender.SetParameter("AcPromotionMemberGroupPlanSchPromoMID", drow("AcPromotionMemberGroupPlanSchPromoMID").ToString)
             Dim dRowSender() = dtSchPromoM.Select(commandSender.GenerateScript(commandSender.SQL, False))
             If dRowSender.Length = 0 Then
                 Dim sqlCmd As New SmartSQLClientCommand("Delete From AcPromotionMemberGroupPlanSchPromoM Where AcPromotionMemberGroupPlanSchPromoMID=@AcPromotionMemberGroupPlanSchPromoMID#s")
-                sqlCmd.SetParameter("AcPromotionMemberGroupPlanSchPromoMID", CType(drow("AcPromotionMemberGroupPlanSchPromoMID").ToString, String))
+                sqlCmd.SetParameter("AcPromotionMemberGroupPlanSchPromoMID", drow("AcPromotionMemberGroupPlanSchPromoMID").ToString)
                 Dim eRscMsg As New SmartAccErrMsgList
                 eRscMsg = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd.GenerateScript(sqlCmd.SQL)).Result
                 If eRscMsg.Count > 0 Then
@@ -330,11 +330,11 @@ Partial Public Class SyncStockPromotion
 
             'Step 2
             Dim commandSender As New SmartCommand("AcPromotionMemberGroupPlanAdhPromoMID=@AcPromotionMemberGroupPlanAdhPromoMID#s")
-            commandSender.SetParameter("AcPromotionMemberGroupPlanAdhPromoMID", CType(drow("AcPromotionMemberGroupPlanAdhPromoMID").ToString, String))
+            commandSender.SetParameter("AcPromotionMemberGroupPlanAdhPromoMID", drow("AcPromotionMemberGroupPlanAdhPromoMID").ToString)
             Dim dRowSender() = dtAdhPromoM.Select(commandSender.GenerateScript(commandSender.SQL, False))
             If dRowSender.Length = 0 Then
                 Dim sqlCmd As New SmartSQLClientCommand("Delete From AcPromotionMemberGroupPlanAdhPromoM Where AcPromotionMemberGroupPlanAdhPromoMID=@AcPromotionMemberGroupPlanAdhPromoMID#s")
-                sqlCmd.SetParameter("AcPromotionMemberGroupPlanAdhPromoMID", CType(drow("AcPromotionMemberGroupPlanAdhPromoMID").ToString, String))
+                sqlCmd.SetParameter("AcPromotionMemberGroupPlanAdhPromoMID", drow("AcPromotionMemberGroupPlanAdhPromoMID").ToString)
                 Dim eRscMsg As New SmartAccErrMsgList
                 eRscMsg = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd.GenerateScript(sqlCmd.SQL)).Result
                 If eRscMsg.Count > 0 Then
@@ -364,13 +364,13 @@ Partial Public Class SyncStockPromotion
 
             'Step 2
             Dim commandSender As New SmartCommand("AcPromotionMemberGroupPlanID=@AcPromotionMemberGroupPlanID#s")
-            commandSender.SetParameter("AcPromotionMemberGroupPlanID", CType(drow("AcPromotionMemberGroupPlanID").ToString, String))
+            commandSender.SetParameter("AcPromotionMemberGroupPlanID", drow("AcPromotionMemberGroupPlanID").ToString)
             Dim dRowSender() = dtSchPlan.Select(commandSender.GenerateScript(commandSender.SQL, False))
             If dRowSender.Length = 0 Then
                 Dim eRscMsg As New SmartAccErrMsgList
                 'Step 2.2
                 Dim sqlCmd1 As New SmartSQLClientCommand("Delete From AcPromotionMemberGroupPlanLocationAs Where AcPromotionMemberGroupPlanID=@AcPromotionMemberGroupPlanID#s")
-                sqlCmd1.SetParameter("AcPromotionMemberGroupPlanID", CType(drow("AcPromotionMemberGroupPlanID").ToString, String))
+                sqlCmd1.SetParameter("AcPromotionMemberGroupPlanID", drow("AcPromotionMemberGroupPlanID").ToString)
                 eRscMsg = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd1.GenerateScript(sqlCmd1.SQL)).Result
                 If eRscMsg.Count > 0 Then
                     erscMaster.Add(eRscMsg.Text)
@@ -378,7 +378,7 @@ Partial Public Class SyncStockPromotion
 
                 'Step 2.3
                 Dim sqlCmd2 As New SmartSQLClientCommand("Delete From AcPromotionMemberGroupPlan Where AcPromotionMemberGroupPlanID=@AcPromotionMemberGroupPlanID#s")
-                sqlCmd2.SetParameter("AcPromotionMemberGroupPlanID", CType(drow("AcPromotionMemberGroupPlanID").ToString, String))
+                sqlCmd2.SetParameter("AcPromotionMemberGroupPlanID", drow("AcPromotionMemberGroupPlanID").ToString)
                 eRscMsg = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd2.GenerateScript(sqlCmd2.SQL)).Result
 
                 If eRscMsg.Count > 0 Then
@@ -416,13 +416,13 @@ Partial Public Class SyncStockPromotion
 
                     ' Step 1.2
                     Dim commandSender As New SmartCommand("EXEC pfSyncAcPromotionMemberGroupPlanUploadPOSServerInsert @IsPOSServer#s, @POSDatabaseInstance#s, @POSDatabaseName#s, @POSDatabaseUserName#s, @POSDatabasePassword#s,@AcClientSocketID#s,@AcLocationID#s ")
-                    commandSender.SetParameter("IsPOSServer", CType(drow("IsPOSServer").ToString, String))
-                    commandSender.SetParameter("POSDatabaseInstance", CType(drow("POSDatabaseInstance").ToString, String))
-                    commandSender.SetParameter("POSDatabaseName", CType(drow("POSDatabaseName").ToString, String))
-                    commandSender.SetParameter("POSDatabaseUserName", CType(drow("POSDatabaseUserName").ToString, String))
-                    commandSender.SetParameter("POSDatabasePassword", CType(drow("POSDatabasePassword").ToString, String))
-                    commandSender.SetParameter("AcClientSocketID", CType(drow("AcClientSocketID").ToString, String))
-                    commandSender.SetParameter("AcLocationID", CType(drow("AcLocationID").ToString, String))
+                    commandSender.SetParameter("IsPOSServer", drow("IsPOSServer").ToString)
+                    commandSender.SetParameter("POSDatabaseInstance", drow("POSDatabaseInstance").ToString)
+                    commandSender.SetParameter("POSDatabaseName", drow("POSDatabaseName").ToString)
+                    commandSender.SetParameter("POSDatabaseUserName", drow("POSDatabaseUserName").ToString)
+                    commandSender.SetParameter("POSDatabasePassword", drow("POSDatabasePassword").ToString)
+                    commandSender.SetParameter("AcClientSocketID", drow("AcClientSocketID").ToString)
+                    commandSender.SetParameter("AcLocationID", drow("AcLocationID").ToString)
 
                     commandSender.ExecuteNonQueryCommand(eRscMaster)
 
@@ -430,7 +430,7 @@ Partial Public Class SyncStockPromotion
                     Dim sqlCmd As New SmartSQLClientCommand("UPDATE AcClientSocketPOSServer SET IsNew = 'N' WHERE AcClientSocketID = @AcClientSocketID#s AND IsNew = 'Y'")
                     ' Keyed by client socket ID, so every 'Y' row of that socket is cleared, not
                     ' just the row just sent.
-                    sqlCmd.SetParameter("AcClientSocketID", CType(drow("AcClientSocketID").ToString, String))
+                    sqlCmd.SetParameter("AcClientSocketID", drow("AcClientSocketID").ToString)
                     sqlCmd.ExecuteNonQueryCommandAsync(eRscMaster)
                 Next
 
@@ -453,7 +453,7 @@ Partial Public Class SyncStockPromotion
             Dim commandSender As New SmartCommand("EXEC pfSyncAcPromotionMemberGroupPlanDownloadPOSServerSelect @AcLocationID#s")
             ' The location comes from GetPOSCounterDownload, not from the rows, so the server
             ' returns only this counter's location data.
-            commandSender.SetParameter("AcLocationID", CType(SmartSQLClient.Instance.GetPOSCounterDownload(), String))
+            commandSender.SetParameter("AcLocationID", SmartSQLClient.Instance.GetPOSCounterDownload())
 
             Dim dTable As DataTable
             dTable = commandSender.ExecuteDataTable(eRscMaster)
@@ -475,21 +475,21 @@ Partial Public Class SyncStockPromotion
                     System.Windows.Forms.Application.DoEvents()
 
                     Dim sqlCmd As New SmartSQLClientCommand("EXEC pfSyncAcPromotionMemberGroupPlanDownloadPOSServerInsert @IsPOSServer#s, @POSDatabaseInstance#s, @POSDatabaseName#s, @POSDatabaseUserName#s, @POSDatabasePassword#s, @AcClientSocketID#s, @AcLocationID#s, @IsNew#s, @CreateBy#s, @CreateDate#t, @EditBy#s, @EditDate#t ")
-                    sqlCmd.SetParameter("IsPOSServer", CType(drow("IsPOSServer").ToString, String))
-                    sqlCmd.SetParameter("POSDatabaseInstance", CType(drow("POSDatabaseInstance").ToString, String))
-                    sqlCmd.SetParameter("POSDatabaseName", CType(drow("POSDatabaseName").ToString, String))
-                    sqlCmd.SetParameter("POSDatabaseUserName", CType(drow("POSDatabaseUserName").ToString, String))
-                    sqlCmd.SetParameter("POSDatabasePassword", CType(drow("POSDatabasePassword").ToString, String))
-                    sqlCmd.SetParameter("AcClientSocketID", CType(drow("AcClientSocketID").ToString, String))
-                    sqlCmd.SetParameter("AcLocationID", CType(drow("AcLocationID").ToString, String))
+                    sqlCmd.SetParameter("IsPOSServer", drow("IsPOSServer").ToString)
+                    sqlCmd.SetParameter("POSDatabaseInstance", drow("POSDatabaseInstance").ToString)
+                    sqlCmd.SetParameter("POSDatabaseName", drow("POSDatabaseName").ToString)
+                    sqlCmd.SetParameter("POSDatabaseUserName", drow("POSDatabaseUserName").ToString)
+                    sqlCmd.SetParameter("POSDatabasePassword", drow("POSDatabasePassword").ToString)
+                    sqlCmd.SetParameter("AcClientSocketID", drow("AcClientSocketID").ToString)
+                    sqlCmd.SetParameter("AcLocationID", drow("AcLocationID").ToString)
                     ' Downloaded rows are stored as not new, so the IsNew = 'Y' update in the
                     ' upload step never matches them.
                     sqlCmd.SetParameter("IsNew", "N")
-                    sqlCmd.SetParameter("CreateBy", CType(drow("CreateBy").ToString, String))
+                    sqlCmd.SetParameter("CreateBy", drow("CreateBy").ToString)
                     ' Dates are sent as DateTime.ToString text under the #t marker, so the text
                     ' follows the current culture's format. A DBNull date becomes an empty string.
                     sqlCmd.SetParameter("CreateDate", drow("CreateDate").ToString)
-                    sqlCmd.SetParameter("EditBy", CType(drow("EditBy").ToString, String))
+                    sqlCmd.SetParameter("EditBy", drow("EditBy").ToString)
                     sqlCmd.SetParameter("EditDate", drow("EditDate").ToString)
                     sqlCmd.ExecuteNonQueryCommandAsync(eRscMaster)
 
