@@ -16,9 +16,9 @@ Partial Public Class SyncStockPromotion
     ''' made during the loop do not change the rows being walked.
     ''' </summary>
     Private Sub DeletePromotionPlan(ByVal dtSchPlan As DataTable, ByVal dtSchPromoM As DataTable, ByVal dtSchPromoDay As DataTable, ByVal dtSchPromoMBatch As DataTable, ByVal dtSchStock As DataTable, ByVal dtAdhPromoM As DataTable, ByVal dtAdhPromoDay As DataTable, ByVal dtAdhPromoMBatch As DataTable, ByVal dtAdhStock As DataTable, ByRef erscMaster As SmartAccErrMsgList, ByVal pbarMaster As ProgressBarControl)
-        Dim project As New SmartSQLClientCommand("Select AcPromotionPlanSchPromoMBatchID From AcPromotionPlanSchPromoMBatch")
+        Dim objSchBatch As New SmartSQLClientCommand("Select AcPromotionPlanSchPromoMBatchID From AcPromotionPlanSchPromoMBatch")
         ' Query errors go into erscMaster. The loop then walks whatever rows came back.
-        Dim dt As DataTable = project.ExecuteDataTable(erscMaster)
+        Dim dt As DataTable = objSchBatch.ExecuteDataTable(erscMaster)
 
 
         ' The bar is reset for every stage and its maximum set to that stage's row count, so it
@@ -32,33 +32,33 @@ Partial Public Class SyncStockPromotion
             ' rows during a long loop.
             System.Windows.Forms.Application.DoEvents()
 
-            Dim project10_1 As New SmartCommand("AcPromotionPlanSchPromoMBatchID=@AcPromotionPlanSchPromoMBatchID#s")
-            project10_1.SetParameter("AcPromotionPlanSchPromoMBatchID", drow("AcPromotionPlanSchPromoMBatchID").ToString)
+            Dim sCom As New SmartCommand("AcPromotionPlanSchPromoMBatchID=@AcPromotionPlanSchPromoMBatchID#s")
+            sCom.SetParameter("AcPromotionPlanSchPromoMBatchID", drow("AcPromotionPlanSchPromoMBatchID").ToString)
 
             ' The result lists the received rows carrying this ID. An empty result means the row
             ' exists only locally and is deleted, so an empty received table removes every local
             ' row of that stage.
-            Dim drDay As DataRow() = dtSchPromoMBatch.Select(project10_1.GenerateScript(project10_1.SQL, False))
+            Dim drReceived As DataRow() = dtSchPromoMBatch.Select(sCom.GenerateScript(sCom.SQL, False))
 
-            If drDay.Length = 0 Then
+            If drReceived.Length = 0 Then
                 Dim oCom As New SmartSQLClientCommand("Delete From AcPromotionPlanSchPromoMBatch Where AcPromotionPlanSchPromoMBatchID=@AcPromotionPlanSchPromoMBatchID#s")
 
                 oCom.SetParameter("AcPromotionPlanSchPromoMBatchID", drow("AcPromotionPlanSchPromoMBatchID").ToString)
 
-                Dim myLink As New SmartAccErrMsgList
+                Dim erscLine As New SmartAccErrMsgList
                 ' Result blocks until the delete finishes, so deletes run one at a time in row
                 ' order. Failures come back as messages rather than exceptions, so one failed row
                 ' does not stop the rest of the stage.
-                myLink = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
-                If myLink.Count > 0 Then
-                    erscMaster.Add(myLink.Text)
+                erscLine = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
+                If erscLine.Count > 0 Then
+                    erscMaster.Add(erscLine.Text)
                 End If
             End If
         Next
         ' Ad hoc batches are matched against the received ad hoc batch table, not the scheduled
         ' one.
-        Dim projects As New SmartSQLClientCommand("Select AcPromotionPlanAdhPromoMBatchID From AcPromotionPlanAdhPromoMBatch")
-        Dim dtr As DataTable = projects.ExecuteDataTable(erscMaster)
+        Dim objAdhBatch As New SmartSQLClientCommand("Select AcPromotionPlanAdhPromoMBatchID From AcPromotionPlanAdhPromoMBatch")
+        Dim dtr As DataTable = objAdhBatch.ExecuteDataTable(erscMaster)
 
 
         InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -68,27 +68,27 @@ Partial Public Class SyncStockPromotion
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             System.Windows.Forms.Application.DoEvents()
 
-            Dim project10_1 As New SmartCommand("AcPromotionPlanAdhPromoMBatchID=@AcPromotionPlanAdhPromoMBatchID#s")
-            project10_1.SetParameter("AcPromotionPlanAdhPromoMBatchID", drow("AcPromotionPlanAdhPromoMBatchID").ToString)
+            Dim sCom As New SmartCommand("AcPromotionPlanAdhPromoMBatchID=@AcPromotionPlanAdhPromoMBatchID#s")
+            sCom.SetParameter("AcPromotionPlanAdhPromoMBatchID", drow("AcPromotionPlanAdhPromoMBatchID").ToString)
 
-            Dim drDay As DataRow() = dtAdhPromoMBatch.Select(project10_1.GenerateScript(project10_1.SQL, False))
+            Dim drReceived As DataRow() = dtAdhPromoMBatch.Select(sCom.GenerateScript(sCom.SQL, False))
 
-            If drDay.Length = 0 Then
+            If drReceived.Length = 0 Then
                 Dim oCom As New SmartSQLClientCommand("Delete From AcPromotionPlanAdhPromoMBatch Where AcPromotionPlanAdhPromoMBatchID=@AcPromotionPlanAdhPromoMBatchID#s")
 
                 oCom.SetParameter("AcPromotionPlanAdhPromoMBatchID", drow("AcPromotionPlanAdhPromoMBatchID").ToString)
 
-                Dim myLink As New SmartAccErrMsgList
-                myLink = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
-                If myLink.Count > 0 Then
-                    erscMaster.Add(myLink.Text)
+                Dim erscLine As New SmartAccErrMsgList
+                erscLine = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
+                If erscLine.Count > 0 Then
+                    erscMaster.Add(erscLine.Text)
                 End If
             End If
         Next
 
         ' Day rows are removed after both batch stages and before the schedule masters.
-        Dim projectn As New SmartSQLClientCommand("Select AcPromotionPlanSchPromoDayID From AcPromotionPlanSchPromoDay")
-        Dim dtn As DataTable = projectn.ExecuteDataTable(erscMaster)
+        Dim objSchDay As New SmartSQLClientCommand("Select AcPromotionPlanSchPromoDayID From AcPromotionPlanSchPromoDay")
+        Dim dtn As DataTable = objSchDay.ExecuteDataTable(erscMaster)
 
 
         InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -98,26 +98,26 @@ Partial Public Class SyncStockPromotion
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             System.Windows.Forms.Application.DoEvents()
 
-            Dim project10_1 As New SmartCommand("AcPromotionPlanSchPromoDayID=@AcPromotionPlanSchPromoDayID#s")
-            project10_1.SetParameter("AcPromotionPlanSchPromoDayID", drow("AcPromotionPlanSchPromoDayID").ToString)
+            Dim sCom As New SmartCommand("AcPromotionPlanSchPromoDayID=@AcPromotionPlanSchPromoDayID#s")
+            sCom.SetParameter("AcPromotionPlanSchPromoDayID", drow("AcPromotionPlanSchPromoDayID").ToString)
 
-            Dim drDay As DataRow() = dtSchPromoDay.Select(project10_1.GenerateScript(project10_1.SQL, False))
+            Dim drReceived As DataRow() = dtSchPromoDay.Select(sCom.GenerateScript(sCom.SQL, False))
 
-            If drDay.Length = 0 Then
+            If drReceived.Length = 0 Then
                 Dim oCom As New SmartSQLClientCommand("Delete From AcPromotionPlanSchPromoDay Where AcPromotionPlanSchPromoDayID=@AcPromotionPlanSchPromoDayID#s")
 
                 oCom.SetParameter("AcPromotionPlanSchPromoDayID", drow("AcPromotionPlanSchPromoDayID").ToString)
 
-                Dim myLink As New SmartAccErrMsgList
-                myLink = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
-                If myLink.Count > 0 Then
-                    erscMaster.Add(myLink.Text)
+                Dim erscLine As New SmartAccErrMsgList
+                erscLine = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
+                If erscLine.Count > 0 Then
+                    erscMaster.Add(erscLine.Text)
                 End If
             End If
         Next
 
-        Dim projects10 As New SmartSQLClientCommand("Select AcPromotionPlanAdhPromoDayID From AcPromotionPlanAdhPromoDay")
-        Dim dt10 As DataTable = projects10.ExecuteDataTable(erscMaster)
+        Dim objAdhDay As New SmartSQLClientCommand("Select AcPromotionPlanAdhPromoDayID From AcPromotionPlanAdhPromoDay")
+        Dim dt10 As DataTable = objAdhDay.ExecuteDataTable(erscMaster)
 
 
         InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -127,27 +127,27 @@ Partial Public Class SyncStockPromotion
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             System.Windows.Forms.Application.DoEvents()
 
-            Dim project10_1 As New SmartCommand("AcPromotionPlanAdhPromoDayID=@AcPromotionPlanAdhPromoDayID#s")
-            project10_1.SetParameter("AcPromotionPlanAdhPromoDayID", drow("AcPromotionPlanAdhPromoDayID").ToString)
+            Dim sCom As New SmartCommand("AcPromotionPlanAdhPromoDayID=@AcPromotionPlanAdhPromoDayID#s")
+            sCom.SetParameter("AcPromotionPlanAdhPromoDayID", drow("AcPromotionPlanAdhPromoDayID").ToString)
 
-            Dim drDay As DataRow() = dtAdhPromoDay.Select(project10_1.GenerateScript(project10_1.SQL, False))
+            Dim drReceived As DataRow() = dtAdhPromoDay.Select(sCom.GenerateScript(sCom.SQL, False))
 
-            If drDay.Length = 0 Then
+            If drReceived.Length = 0 Then
                 Dim oCom As New SmartSQLClientCommand("Delete From AcPromotionPlanAdhPromoDay Where AcPromotionPlanAdhPromoDayID=@AcPromotionPlanAdhPromoDayID#s")
 
                 oCom.SetParameter("AcPromotionPlanAdhPromoDayID", drow("AcPromotionPlanAdhPromoDayID").ToString)
 
-                Dim myLink As New SmartAccErrMsgList
-                myLink = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
-                If myLink.Count > 0 Then
-                    erscMaster.Add(myLink.Text)
+                Dim erscLine As New SmartAccErrMsgList
+                erscLine = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
+                If erscLine.Count > 0 Then
+                    erscMaster.Add(erscLine.Text)
                 End If
             End If
         Next
 
         ' Masters are removed only after their days and batches have been handled.
-        Dim project1 As New SmartSQLClientCommand("Select AcPromotionPlanSchPromoMID From AcPromotionPlanSchPromoM")
-        Dim dt1 As DataTable = project1.ExecuteDataTable(erscMaster)
+        Dim objSchM As New SmartSQLClientCommand("Select AcPromotionPlanSchPromoMID From AcPromotionPlanSchPromoM")
+        Dim dt1 As DataTable = objSchM.ExecuteDataTable(erscMaster)
 
         InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
         InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dt1.Rows.Count)
@@ -157,25 +157,25 @@ Partial Public Class SyncStockPromotion
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             System.Windows.Forms.Application.DoEvents()
 
-            Dim project10_1 As New SmartCommand("AcPromotionPlanSchPromoMID=@AcPromotionPlanSchPromoMID#s")
-            project10_1.SetParameter("AcPromotionPlanSchPromoMID", drow("AcPromotionPlanSchPromoMID").ToString)
+            Dim sCom As New SmartCommand("AcPromotionPlanSchPromoMID=@AcPromotionPlanSchPromoMID#s")
+            sCom.SetParameter("AcPromotionPlanSchPromoMID", drow("AcPromotionPlanSchPromoMID").ToString)
 
-            Dim drDay As DataRow() = dtSchPromoM.Select(project10_1.GenerateScript(project10_1.SQL, False))
+            Dim drReceived As DataRow() = dtSchPromoM.Select(sCom.GenerateScript(sCom.SQL, False))
 
-            If drDay.Length = 0 Then
+            If drReceived.Length = 0 Then
                 Dim oCom As New SmartSQLClientCommand("Delete From AcPromotionPlanSchPromoM Where AcPromotionPlanSchPromoMID=@AcPromotionPlanSchPromoMID#s")
                 oCom.SetParameter("AcPromotionPlanSchPromoMID", drow("AcPromotionPlanSchPromoMID").ToString)
 
-                Dim myLink As New SmartAccErrMsgList
-                myLink = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
-                If myLink.Count > 0 Then
-                    erscMaster.Add(myLink.Text)
+                Dim erscLine As New SmartAccErrMsgList
+                erscLine = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
+                If erscLine.Count > 0 Then
+                    erscMaster.Add(erscLine.Text)
                 End If
             End If
         Next
 
-        Dim project11 As New SmartSQLClientCommand("Select AcPromotionPlanAdhPromoMID From AcPromotionPlanAdhPromoM")
-        Dim dt11 As DataTable = project11.ExecuteDataTable(erscMaster)
+        Dim objAdhM As New SmartSQLClientCommand("Select AcPromotionPlanAdhPromoMID From AcPromotionPlanAdhPromoM")
+        Dim dt11 As DataTable = objAdhM.ExecuteDataTable(erscMaster)
 
         InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
         InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dt11.Rows.Count)
@@ -185,27 +185,27 @@ Partial Public Class SyncStockPromotion
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             System.Windows.Forms.Application.DoEvents()
 
-            Dim project10_1 As New SmartCommand("AcPromotionPlanAdhPromoMID=@AcPromotionPlanAdhPromoMID#s")
-            project10_1.SetParameter("AcPromotionPlanAdhPromoMID", drow("AcPromotionPlanAdhPromoMID").ToString)
+            Dim sCom As New SmartCommand("AcPromotionPlanAdhPromoMID=@AcPromotionPlanAdhPromoMID#s")
+            sCom.SetParameter("AcPromotionPlanAdhPromoMID", drow("AcPromotionPlanAdhPromoMID").ToString)
 
-            Dim drDay As DataRow() = dtAdhPromoM.Select(project10_1.GenerateScript(project10_1.SQL, False))
+            Dim drReceived As DataRow() = dtAdhPromoM.Select(sCom.GenerateScript(sCom.SQL, False))
 
-            If drDay.Length = 0 Then
+            If drReceived.Length = 0 Then
                 Dim oCom As New SmartSQLClientCommand("Delete From AcPromotionPlanAdhPromoM Where AcPromotionPlanAdhPromoMID=@AcPromotionPlanAdhPromoMID#s")
                 oCom.SetParameter("AcPromotionPlanAdhPromoMID", drow("AcPromotionPlanAdhPromoMID").ToString)
 
-                Dim myLink As New SmartAccErrMsgList
-                myLink = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
-                If myLink.Count > 0 Then
-                    erscMaster.Add(myLink.Text)
+                Dim erscLine As New SmartAccErrMsgList
+                erscLine = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
+                If erscLine.Count > 0 Then
+                    erscMaster.Add(erscLine.Text)
                 End If
             End If
         Next
 
         ' Plans go last, after every schedule stage. Both scheduled and ad hoc plans are checked
         ' against dtSchPlan.
-        Dim projectm As New SmartSQLClientCommand("Select AcPromotionPlanID From AcPromotionPlan")
-        Dim dtm As DataTable = projectm.ExecuteDataTable(erscMaster)
+        Dim objPlan As New SmartSQLClientCommand("Select AcPromotionPlanID From AcPromotionPlan")
+        Dim dtm As DataTable = objPlan.ExecuteDataTable(erscMaster)
 
         InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
         InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtm.Rows.Count)
@@ -215,32 +215,32 @@ Partial Public Class SyncStockPromotion
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             System.Windows.Forms.Application.DoEvents()
 
-            Dim project10_1 As New SmartCommand("AcPromotionPlanID=@AcPromotionPlanID#s")
-            project10_1.SetParameter("AcPromotionPlanID", drow("AcPromotionPlanID").ToString)
+            Dim sCom As New SmartCommand("AcPromotionPlanID=@AcPromotionPlanID#s")
+            sCom.SetParameter("AcPromotionPlanID", drow("AcPromotionPlanID").ToString)
 
-            Dim drDay As DataRow() = dtSchPlan.Select(project10_1.GenerateScript(project10_1.SQL, False))
+            Dim drReceived As DataRow() = dtSchPlan.Select(sCom.GenerateScript(sCom.SQL, False))
 
-            If drDay.Length = 0 Then
+            If drReceived.Length = 0 Then
                 ' For a plan missing from the received data, its location rows keyed by the same
                 ' plan ID are removed first, then the plan row itself. This keeps location rows
                 ' from outliving their plan.
-                Dim myLink As New SmartAccErrMsgList
+                Dim erscLine As New SmartAccErrMsgList
                 Dim oCom As New SmartSQLClientCommand("Delete From AcPromotionPlanLocationAs Where AcPromotionPlanID=@AcPromotionPlanID#s")
                 oCom.SetParameter("AcPromotionPlanID", drow("AcPromotionPlanID").ToString)
 
-                myLink = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
-                If myLink.Count > 0 Then
-                    erscMaster.Add(myLink.Text)
+                erscLine = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
+                If erscLine.Count > 0 Then
+                    erscMaster.Add(erscLine.Text)
                 End If
 
                 oCom = New SmartSQLClientCommand("Delete From AcPromotionPlan Where AcPromotionPlanID=@AcPromotionPlanID#s")
                 oCom.SetParameter("AcPromotionPlanID", drow("AcPromotionPlanID").ToString)
 
-                myLink = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
+                erscLine = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
                 ' This checks the message list from the plan delete. The location delete's list
                 ' was reported above.
-                If myLink.Count > 0 Then
-                    erscMaster.Add(myLink.Text)
+                If erscLine.Count > 0 Then
+                    erscMaster.Add(erscLine.Text)
                 End If
 
             End If
@@ -252,8 +252,8 @@ Partial Public Class SyncStockPromotion
     ''' version check allows.
     ''' </summary>
     Private Sub DeleteBuyNFree(ByRef erscMaster As SmartAccErrMsgList, ByVal pbarMaster As DevExpress.XtraEditors.ProgressBarControl, ByVal dtSchPlan As DataTable, ByVal dtSchPromoM As DataTable, ByVal dtSchPromoDay As DataTable, ByVal dtSchPromoMBatch As DataTable, ByVal dtSchStock As DataTable, ByVal dtSchMemGrp As DataTable)
-        Dim projects As New SmartSQLClientCommand("Select AcPromotionBuyAndFreePlanSchPromoMBatchID From AcPromotionBuyAndFreePlanSchPromoMBatch")
-        Dim dtr As DataTable = projects.ExecuteDataTable(erscMaster)
+        Dim objBatch As New SmartSQLClientCommand("Select AcPromotionBuyAndFreePlanSchPromoMBatchID From AcPromotionBuyAndFreePlanSchPromoMBatch")
+        Dim dtr As DataTable = objBatch.ExecuteDataTable(erscMaster)
 
 
         InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -263,27 +263,27 @@ Partial Public Class SyncStockPromotion
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             System.Windows.Forms.Application.DoEvents()
 
-            Dim project10_1 As New SmartCommand("AcPromotionBuyAndFreePlanSchPromoMBatchID=@AcPromotionBuyAndFreePlanSchPromoMBatchID#s")
-            project10_1.SetParameter("AcPromotionBuyAndFreePlanSchPromoMBatchID", drow("AcPromotionBuyAndFreePlanSchPromoMBatchID").ToString)
+            Dim sCom As New SmartCommand("AcPromotionBuyAndFreePlanSchPromoMBatchID=@AcPromotionBuyAndFreePlanSchPromoMBatchID#s")
+            sCom.SetParameter("AcPromotionBuyAndFreePlanSchPromoMBatchID", drow("AcPromotionBuyAndFreePlanSchPromoMBatchID").ToString)
 
-            Dim drDay As DataRow() = dtSchPromoMBatch.Select(project10_1.GenerateScript(project10_1.SQL, False))
+            Dim drReceived As DataRow() = dtSchPromoMBatch.Select(sCom.GenerateScript(sCom.SQL, False))
 
-            If drDay.Length = 0 Then
+            If drReceived.Length = 0 Then
                 Dim oCom As New SmartSQLClientCommand("Delete From AcPromotionBuyAndFreePlanSchPromoMBatch Where AcPromotionBuyAndFreePlanSchPromoMBatchID=@AcPromotionBuyAndFreePlanSchPromoMBatchID#s")
 
                 oCom.SetParameter("AcPromotionBuyAndFreePlanSchPromoMBatchID", drow("AcPromotionBuyAndFreePlanSchPromoMBatchID").ToString)
 
-                Dim myLink As New SmartAccErrMsgList
+                Dim erscLine As New SmartAccErrMsgList
                 ' This stage uses the synchronous call. As in the other stages, the loop waits for
                 ' each delete before moving to the next row.
-                myLink = SmartSQLClient.Instance().ExecuteNonQuery(oCom.GenerateScript(oCom.SQL))
-                If myLink.Count > 0 Then
-                    erscMaster.Add(myLink.Text)
+                erscLine = SmartSQLClient.Instance().ExecuteNonQuery(oCom.GenerateScript(oCom.SQL))
+                If erscLine.Count > 0 Then
+                    erscMaster.Add(erscLine.Text)
                 End If
             End If
         Next
-        Dim project As New SmartSQLClientCommand("Select AcPromotionBuyAndFreePlanSchPromoDayID From AcPromotionBuyAndFreePlanSchPromoDay")
-        Dim dt As DataTable = project.ExecuteDataTable(erscMaster)
+        Dim objDay As New SmartSQLClientCommand("Select AcPromotionBuyAndFreePlanSchPromoDayID From AcPromotionBuyAndFreePlanSchPromoDay")
+        Dim dt As DataTable = objDay.ExecuteDataTable(erscMaster)
 
 
         InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -293,25 +293,25 @@ Partial Public Class SyncStockPromotion
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             System.Windows.Forms.Application.DoEvents()
 
-            Dim project10_1 As New SmartCommand("AcPromotionBuyAndFreePlanSchPromoDayID=@AcPromotionBuyAndFreePlanSchPromoDayID#s")
-            project10_1.SetParameter("AcPromotionBuyAndFreePlanSchPromoDayID", drow("AcPromotionBuyAndFreePlanSchPromoDayID").ToString)
+            Dim sCom As New SmartCommand("AcPromotionBuyAndFreePlanSchPromoDayID=@AcPromotionBuyAndFreePlanSchPromoDayID#s")
+            sCom.SetParameter("AcPromotionBuyAndFreePlanSchPromoDayID", drow("AcPromotionBuyAndFreePlanSchPromoDayID").ToString)
 
-            Dim drDay As DataRow() = dtSchPromoDay.Select(project10_1.GenerateScript(project10_1.SQL, False))
+            Dim drReceived As DataRow() = dtSchPromoDay.Select(sCom.GenerateScript(sCom.SQL, False))
 
-            If drDay.Length = 0 Then
+            If drReceived.Length = 0 Then
                 Dim oCom As New SmartSQLClientCommand("Delete From AcPromotionBuyAndFreePlanSchPromoDay Where AcPromotionBuyAndFreePlanSchPromoDayID=@AcPromotionBuyAndFreePlanSchPromoDayID#s")
 
                 oCom.SetParameter("AcPromotionBuyAndFreePlanSchPromoDayID", drow("AcPromotionBuyAndFreePlanSchPromoDayID").ToString)
 
-                Dim myLink As New SmartAccErrMsgList
-                myLink = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
-                If myLink.Count > 0 Then
-                    erscMaster.Add(myLink.Text)
+                Dim erscLine As New SmartAccErrMsgList
+                erscLine = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
+                If erscLine.Count > 0 Then
+                    erscMaster.Add(erscLine.Text)
                 End If
             End If
         Next
-        Dim project1 As New SmartSQLClientCommand("Select AcPromotionBuyAndFreePlanSchPromoMID From AcPromotionBuyAndFreePlanSchPromoM")
-        Dim dt1 As DataTable = project1.ExecuteDataTable(erscMaster)
+        Dim objSchM As New SmartSQLClientCommand("Select AcPromotionBuyAndFreePlanSchPromoMID From AcPromotionBuyAndFreePlanSchPromoM")
+        Dim dt1 As DataTable = objSchM.ExecuteDataTable(erscMaster)
 
         InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
         InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dt1.Rows.Count)
@@ -321,27 +321,27 @@ Partial Public Class SyncStockPromotion
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             System.Windows.Forms.Application.DoEvents()
 
-            Dim project10_1 As New SmartCommand("AcPromotionBuyAndFreePlanSchPromoMID=@AcPromotionBuyAndFreePlanSchPromoMID#s")
-            project10_1.SetParameter("AcPromotionBuyAndFreePlanSchPromoMID", drow("AcPromotionBuyAndFreePlanSchPromoMID").ToString)
+            Dim sCom As New SmartCommand("AcPromotionBuyAndFreePlanSchPromoMID=@AcPromotionBuyAndFreePlanSchPromoMID#s")
+            sCom.SetParameter("AcPromotionBuyAndFreePlanSchPromoMID", drow("AcPromotionBuyAndFreePlanSchPromoMID").ToString)
 
-            Dim drDay As DataRow() = dtSchPromoM.Select(project10_1.GenerateScript(project10_1.SQL, False))
+            Dim drReceived As DataRow() = dtSchPromoM.Select(sCom.GenerateScript(sCom.SQL, False))
 
-            If drDay.Length = 0 Then
+            If drReceived.Length = 0 Then
                 Dim oCom As New SmartSQLClientCommand("Delete From AcPromotionBuyAndFreePlanSchPromoM Where AcPromotionBuyAndFreePlanSchPromoMID=@AcPromotionBuyAndFreePlanSchPromoMID#s")
                 oCom.SetParameter("AcPromotionBuyAndFreePlanSchPromoMID", drow("AcPromotionBuyAndFreePlanSchPromoMID").ToString)
 
-                Dim myLink As New SmartAccErrMsgList
-                myLink = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
-                If myLink.Count > 0 Then
-                    erscMaster.Add(myLink.Text)
+                Dim erscLine As New SmartAccErrMsgList
+                erscLine = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
+                If erscLine.Count > 0 Then
+                    erscMaster.Add(erscLine.Text)
                 End If
             End If
         Next
 
         ' Buy-and-free plans are matched against dtSchPlan, the same plan table passed in for the
         ' other stages of this method.
-        Dim projectm As New SmartSQLClientCommand("Select AcPromotionBuyAndFreePlanID From AcPromotionBuyAndFreePlan")
-        Dim dtm As DataTable = projectm.ExecuteDataTable(erscMaster)
+        Dim objPlan As New SmartSQLClientCommand("Select AcPromotionBuyAndFreePlanID From AcPromotionBuyAndFreePlan")
+        Dim dtm As DataTable = objPlan.ExecuteDataTable(erscMaster)
 
         InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
         InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtm.Rows.Count)
@@ -351,27 +351,27 @@ Partial Public Class SyncStockPromotion
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             System.Windows.Forms.Application.DoEvents()
 
-            Dim project10_1 As New SmartCommand("AcPromotionBuyAndFreePlanID=@AcPromotionBuyAndFreePlanID#s")
-            project10_1.SetParameter("AcPromotionBuyAndFreePlanID", drow("AcPromotionBuyAndFreePlanID").ToString)
+            Dim sCom As New SmartCommand("AcPromotionBuyAndFreePlanID=@AcPromotionBuyAndFreePlanID#s")
+            sCom.SetParameter("AcPromotionBuyAndFreePlanID", drow("AcPromotionBuyAndFreePlanID").ToString)
 
-            Dim drDay As DataRow() = dtSchPlan.Select(project10_1.GenerateScript(project10_1.SQL, False))
+            Dim drReceived As DataRow() = dtSchPlan.Select(sCom.GenerateScript(sCom.SQL, False))
 
-            If drDay.Length = 0 Then
-                Dim myLink As New SmartAccErrMsgList
+            If drReceived.Length = 0 Then
+                Dim erscLine As New SmartAccErrMsgList
                 Dim oCom As New SmartSQLClientCommand("Delete From AcPromotionBuyAndFreePlanLocationAs Where AcPromotionBuyAndFreePlanID=@AcPromotionBuyAndFreePlanID#s")
                 oCom.SetParameter("AcPromotionBuyAndFreePlanID", drow("AcPromotionBuyAndFreePlanID").ToString)
 
-                myLink = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
-                If myLink.Count > 0 Then
-                    erscMaster.Add(myLink.Text)
+                erscLine = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
+                If erscLine.Count > 0 Then
+                    erscMaster.Add(erscLine.Text)
                 End If
 
                 oCom = New SmartSQLClientCommand("Delete From AcPromotionBuyAndFreePlan Where AcPromotionBuyAndFreePlanID=@AcPromotionBuyAndFreePlanID#s")
                 oCom.SetParameter("AcPromotionBuyAndFreePlanID", drow("AcPromotionBuyAndFreePlanID").ToString)
 
-                myLink = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
-                If myLink.Count > 0 Then
-                    erscMaster.Add(myLink.Text)
+                erscLine = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
+                If erscLine.Count > 0 Then
+                    erscMaster.Add(erscLine.Text)
                 End If
 
             End If
@@ -382,8 +382,8 @@ Partial Public Class SyncStockPromotion
         ' example, "2025.1 Build 0003" passes because its fourth character '5' is greater than
         ' '4'.
         If SmartUpdaterInfo.Instance().POSVersion >= "2024.4 Build 0000" AndAlso SmartUpdaterInfo.Instance().DynaModVersion >= "2024.4 Build 0000" Then
-            Dim projecte As New SmartSQLClientCommand("Select AcPromotionBuyAndFreePlanSchMemGrpID From AcPromotionBuyAndFreePlanSchMemGrp")
-            Dim dte As DataTable = projecte.ExecuteDataTable(erscMaster)
+            Dim objSchMemGrp As New SmartSQLClientCommand("Select AcPromotionBuyAndFreePlanSchMemGrpID From AcPromotionBuyAndFreePlanSchMemGrp")
+            Dim dte As DataTable = objSchMemGrp.ExecuteDataTable(erscMaster)
 
 
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
@@ -393,22 +393,22 @@ Partial Public Class SyncStockPromotion
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
                 System.Windows.Forms.Application.DoEvents()
 
-                Dim project10_1 As New SmartCommand("AcPromotionBuyAndFreePlanSchMemGrpID=@AcPromotionBuyAndFreePlanSchMemGrpID#s")
-                project10_1.SetParameter("AcPromotionBuyAndFreePlanSchMemGrpID", drow("AcPromotionBuyAndFreePlanSchMemGrpID").ToString)
+                Dim sCom As New SmartCommand("AcPromotionBuyAndFreePlanSchMemGrpID=@AcPromotionBuyAndFreePlanSchMemGrpID#s")
+                sCom.SetParameter("AcPromotionBuyAndFreePlanSchMemGrpID", drow("AcPromotionBuyAndFreePlanSchMemGrpID").ToString)
 
                 ' A local member-group row survives only if its ID is in the received member-group
                 ' table.
-                Dim drDay As DataRow() = dtSchMemGrp.Select(project10_1.GenerateScript(project10_1.SQL, False))
+                Dim drReceived As DataRow() = dtSchMemGrp.Select(sCom.GenerateScript(sCom.SQL, False))
 
-                If drDay.Length = 0 Then
+                If drReceived.Length = 0 Then
                     Dim oCom As New SmartSQLClientCommand("Delete From AcPromotionBuyAndFreePlanSchMemGrp Where AcPromotionBuyAndFreePlanSchMemGrpID=@AcPromotionBuyAndFreePlanSchMemGrpID#s")
 
                     oCom.SetParameter("AcPromotionBuyAndFreePlanSchMemGrpID", drow("AcPromotionBuyAndFreePlanSchMemGrpID").ToString)
 
-                    Dim myLink As New SmartAccErrMsgList
-                    myLink = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
-                    If myLink.Count > 0 Then
-                        erscMaster.Add(myLink.Text)
+                    Dim erscLine As New SmartAccErrMsgList
+                    erscLine = SmartSQLClient.Instance().ExecuteNonQueryAsync(oCom.GenerateScript(oCom.SQL)).Result()
+                    If erscLine.Count > 0 Then
+                        erscMaster.Add(erscLine.Text)
                     End If
                 End If
             Next
