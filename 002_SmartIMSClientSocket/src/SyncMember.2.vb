@@ -915,10 +915,10 @@ Public Class SyncMember
         InvokeIfRequired_lblProgressStatus(lblProgressStatus, String.Format("Getting member data..."))
 
         '---GET MEMBER PAGE (X, 0, null)--------------------------------------------------------------------------
-        Dim ScGetPageXXX As New SmartCommand("EXEC pfSyncAcCustomerSelectGetPage @AcClientSocketID#s")
+        Dim ScGetPage As New SmartCommand("EXEC pfSyncAcCustomerSelectGetPage @AcClientSocketID#s")
         ' Lists the pages still waiting on the server for this socket.
-        ScGetPageXXX.SetParameter("AcClientSocketID", AcClientSocketID)
-        Dim DatatableGetPage As System.Data.DataTable = ScGetPageXXX.ExecuteDataTable(eRscMaster)
+        ScGetPage.SetParameter("AcClientSocketID", AcClientSocketID)
+        Dim DatatableGetPage As System.Data.DataTable = ScGetPage.ExecuteDataTable(eRscMaster)
         ' Any error already in the shared list, from this step or an earlier one, skips building
         ' pages. The loop below then stops after fetching the first listed page, without saving
         ' it.
@@ -949,7 +949,7 @@ Public Class SyncMember
 
                 InvokeIfRequired_lblProgressStatus(lblProgressStatus, String.Format("Getting member data pages..."))
                 ' Read again to get the numbers of the pages just built.
-                DatatableGetPage = ScGetPageXXX.ExecuteDataTable(eRscMaster)
+                DatatableGetPage = ScGetPage.ExecuteDataTable(eRscMaster)
             End If
         End If
 
