@@ -100,20 +100,20 @@ Public Class SyncPOSReceiptEmail
             ' every pulled row was stored.
             If erscMaster.Count = 0 Then
                 For Each drSync As DataRow In dtSync.Rows
-                    Dim xCMD As SmartCommand
+                    Dim cmFindData As SmartCommand
 
                     ' SmartCommand only renders the ID into a filter expression here.
                     ' DataTable.Select evaluates it against the pulled rows, and it is not sent to
                     ' a database.
-                    xCMD = New SmartCommand("AcPOSEReceiptEmailSettingID = @AcPOSEReceiptEmailSettingID#s")
-                    xCMD.SetParameter("AcPOSEReceiptEmailSettingID", drSync("AcPOSEReceiptEmailSettingID").ToString)
+                    cmFindData = New SmartCommand("AcPOSEReceiptEmailSettingID = @AcPOSEReceiptEmailSettingID#s")
+                    cmFindData.SetParameter("AcPOSEReceiptEmailSettingID", drSync("AcPOSEReceiptEmailSettingID").ToString)
                     ' No match means the ID is gone from the pulled set. A local ID listed twice
                     ' just queues the same delete twice.
-                    If dtData.Select(xCMD.GenerateScript()).Length = 0 Then
+                    If dtData.Select(cmFindData.GenerateScript()).Length = 0 Then
 
-                        Dim xCMD2 As SmartCommand = New SmartCommand("DELETE FROM AcPOSEReceiptEmailSetting WHERE AcPOSEReceiptEmailSettingID = @AcPOSEReceiptEmailSettingID#s")
-                        xCMD2.SetParameter("AcPOSEReceiptEmailSettingID", drSync("AcPOSEReceiptEmailSettingID").ToString)
-                        sb.AppendLine(xCMD2.GenerateScript(xCMD2.SQL))
+                        Dim cmdDelete As SmartCommand = New SmartCommand("DELETE FROM AcPOSEReceiptEmailSetting WHERE AcPOSEReceiptEmailSettingID = @AcPOSEReceiptEmailSettingID#s")
+                        cmdDelete.SetParameter("AcPOSEReceiptEmailSettingID", drSync("AcPOSEReceiptEmailSettingID").ToString)
+                        sb.AppendLine(cmdDelete.GenerateScript(cmdDelete.SQL))
 
                     End If
                 Next
@@ -190,17 +190,17 @@ Public Class SyncPOSReceiptEmail
             ' Clean-up runs only if every template upsert and the ID read succeeded.
             If erscMaster.Count = 0 Then
                 For Each drSync As DataRow In dtSync.Rows
-                    Dim xCMD As SmartCommand
+                    Dim cmFindData As SmartCommand
 
-                    xCMD = New SmartCommand("AcPOSEReceiptEmailMessageID = @AcPOSEReceiptEmailMessageID#s")
-                    xCMD.SetParameter("AcPOSEReceiptEmailMessageID", drSync("AcPOSEReceiptEmailMessageID").ToString)
+                    cmFindData = New SmartCommand("AcPOSEReceiptEmailMessageID = @AcPOSEReceiptEmailMessageID#s")
+                    cmFindData.SetParameter("AcPOSEReceiptEmailMessageID", drSync("AcPOSEReceiptEmailMessageID").ToString)
                     ' Same ID match against the pulled templates. Each missing ID gets its own
                     ' delete statement.
-                    If dtData.Select(xCMD.GenerateScript()).Length = 0 Then
+                    If dtData.Select(cmFindData.GenerateScript()).Length = 0 Then
 
-                        Dim xCMD2 As SmartCommand = New SmartCommand("DELETE FROM AcPOSEReceiptEmailMessage WHERE AcPOSEReceiptEmailMessageID = @AcPOSEReceiptEmailMessageID#s")
-                        xCMD2.SetParameter("AcPOSEReceiptEmailMessageID", drSync("AcPOSEReceiptEmailMessageID").ToString)
-                        sb.AppendLine(xCMD2.GenerateScript(xCMD2.SQL))
+                        Dim cmdDelete As SmartCommand = New SmartCommand("DELETE FROM AcPOSEReceiptEmailMessage WHERE AcPOSEReceiptEmailMessageID = @AcPOSEReceiptEmailMessageID#s")
+                        cmdDelete.SetParameter("AcPOSEReceiptEmailMessageID", drSync("AcPOSEReceiptEmailMessageID").ToString)
+                        sb.AppendLine(cmdDelete.GenerateScript(cmdDelete.SQL))
 
                     End If
                 Next
