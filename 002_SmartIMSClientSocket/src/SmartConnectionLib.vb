@@ -503,17 +503,13 @@ Public Class SmartLib
     ''' This is a fixed upper default date, built fresh on each call.
     ''' </summary>
     Public Shared Function SmartMaxDate() As DateTime
-        Dim dt As DateTime
-        dt = New DateTime(3000, 1, 1)
-        Return dt
+        Return New DateTime(3000, 1, 1)
     End Function
     ''' <summary>
     ''' This is a fixed lower default date, built fresh on each call.
     ''' </summary>
     Public Shared Function SmartMinDate() As DateTime
-        Dim dt As DateTime
-        dt = New DateTime(1899, 1, 1)
-        Return dt
+        Return New DateTime(1899, 1, 1)
     End Function
 #End Region
 
