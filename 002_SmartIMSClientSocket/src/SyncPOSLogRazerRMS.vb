@@ -88,12 +88,12 @@ Public Class SyncPOSLogRazerRMS
     ''' </summary>
     Private Sub DoSyncAcCSMRazerMerchantServices(pbarMaster As ProgressBarControl, ByRef eRscMaster As SmartAccErrMsgList)
         Dim _AcLocationID As String = SmartSQLClient.Instance.GetPOSCounterUpload()
-        Dim _CmdSysLogRMSTNGTerminal As New SmartSQLClientCommand("SELECT * FROM AcCSMRazerMerchantServices WHERE IsSync = 'N' ORDER BY DocumentNo ")
-        Dim _dtSysLogRMSTNGTerminal As DataTable = _CmdSysLogRMSTNGTerminal.ExecuteDataTable(eRscMaster)
+        Dim _CmdAcCSMRazerMerchantServices As New SmartSQLClientCommand("SELECT * FROM AcCSMRazerMerchantServices WHERE IsSync = 'N' ORDER BY DocumentNo ")
+        Dim _dtAcCSMRazerMerchantServices As DataTable = _CmdAcCSMRazerMerchantServices.ExecuteDataTable(eRscMaster)
         If eRscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
-            InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, _dtSysLogRMSTNGTerminal.Rows.Count)
-            For Each dr As DataRow In _dtSysLogRMSTNGTerminal.Rows
+            InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, _dtAcCSMRazerMerchantServices.Rows.Count)
+            For Each dr As DataRow In _dtAcCSMRazerMerchantServices.Rows
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
                 Application.DoEvents()
                 Dim sb1 As New StringBuilder
@@ -187,12 +187,12 @@ Public Class SyncPOSLogRazerRMS
     ''' </summary>
     Private Sub DoSyncAcPOSSysLogRazerRMSExceptionalTrxRecords(pbarMaster As ProgressBarControl, ByRef eRscMaster As SmartAccErrMsgList)
         Dim _AcLocationID As String = SmartSQLClient.Instance.GetPOSCounterUpload()
-        Dim _CmdSysLogRMSTNGTerminal As New SmartSQLClientCommand("SELECT * FROM AcRazerRMSExceptionalTrxRecords WHERE IsSync = 'N' ORDER BY RecordID ")
-        Dim _dtSysLogRMSTNGTerminal As DataTable = _CmdSysLogRMSTNGTerminal.ExecuteDataTable(eRscMaster)
+        Dim _CmdAcRazerRMSExceptionalTrxRecords As New SmartSQLClientCommand("SELECT * FROM AcRazerRMSExceptionalTrxRecords WHERE IsSync = 'N' ORDER BY RecordID ")
+        Dim _dtAcRazerRMSExceptionalTrxRecords As DataTable = _CmdAcRazerRMSExceptionalTrxRecords.ExecuteDataTable(eRscMaster)
         If eRscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
-            InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, _dtSysLogRMSTNGTerminal.Rows.Count)
-            For Each dr As DataRow In _dtSysLogRMSTNGTerminal.Rows
+            InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, _dtAcRazerRMSExceptionalTrxRecords.Rows.Count)
+            For Each dr As DataRow In _dtAcRazerRMSExceptionalTrxRecords.Rows
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
                 Application.DoEvents()
                 Dim sb1 As New StringBuilder
