@@ -224,12 +224,12 @@ Partial Public Class SyncStockPromotion
                 sCom.SetParameter("AcPromotionMixMatchPlanSchMemGrpID", drMemGrp("AcPromotionMixMatchPlanSchMemGrpID").ToString)
                 ' Each row is deleted only when its ID is absent from dtSchMemGrp.
                 If dtSchMemGrp.Select(sCom.GenerateScript(sCom.SQL, False)).Length = 0 Then
-                    Dim CommandRange As New SmartSQLClientCommand("Delete From AcPromotionMixMatchPlanSchMemGrp Where AcPromotionMixMatchPlanSchMemGrpID=@AcPromotionMixMatchPlanSchMemGrpID#s")
-                    CommandRange.SetParameter("AcPromotionMixMatchPlanSchMemGrpID", drMemGrp("AcPromotionMixMatchPlanSchMemGrpID").ToString)
-                    Dim erscRange As New SmartAccErrMsgList
-                    erscRange = SmartSQLClient.Instance.ExecuteNonQueryAsync(CommandRange.GenerateScript(CommandRange.SQL)).Result
-                    If erscRange.Count > 0 Then
-                        erscMaster.Add(erscRange.Text)
+                    Dim CommandMemGrp As New SmartSQLClientCommand("Delete From AcPromotionMixMatchPlanSchMemGrp Where AcPromotionMixMatchPlanSchMemGrpID=@AcPromotionMixMatchPlanSchMemGrpID#s")
+                    CommandMemGrp.SetParameter("AcPromotionMixMatchPlanSchMemGrpID", drMemGrp("AcPromotionMixMatchPlanSchMemGrpID").ToString)
+                    Dim erscMemGrp As New SmartAccErrMsgList
+                    erscMemGrp = SmartSQLClient.Instance.ExecuteNonQueryAsync(CommandMemGrp.GenerateScript(CommandMemGrp.SQL)).Result
+                    If erscMemGrp.Count > 0 Then
+                        erscMaster.Add(erscMemGrp.Text)
                     End If
                 Else
 #If DEBUG Then
