@@ -700,16 +700,16 @@ Public Class SyncMember : Inherits SmartSync
         For Each dr As DataRow In dt.Rows
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             Application.DoEvents()
-            Dim lvSmartCommandMemberLevelMaster As New SmartSQLClientCommand("Exec pfSyncAcIncomeAddNewUpdateExists @Code#s, @Description#s, @CreateBy#s, @CreateDate#t, @EditBy#s, @EditDate#t")
-            lvSmartCommandMemberLevelMaster.SetParameter("Code", dr.Item("AcMemberIncomeID").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("Description", dr.Item("AcMemberIncomeDesc").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("CreateBy", dr.Item("CreateBy").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("CreateDate", dr.Item("CreateDate").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("EditBy", dr.Item("EditBy").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("EditDate", dr.Item("EditDate").ToString)
+            Dim lvSmartCommandAddNewUpdate As New SmartSQLClientCommand("Exec pfSyncAcIncomeAddNewUpdateExists @Code#s, @Description#s, @CreateBy#s, @CreateDate#t, @EditBy#s, @EditDate#t")
+            lvSmartCommandAddNewUpdate.SetParameter("Code", dr.Item("AcMemberIncomeID").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("Description", dr.Item("AcMemberIncomeDesc").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("CreateBy", dr.Item("CreateBy").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("CreateDate", dr.Item("CreateDate").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("EditBy", dr.Item("EditBy").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("EditDate", dr.Item("EditDate").ToString)
 
             Dim lvSmartAccErrMsgList As New SmartAccErrMsgList
-            lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandMemberLevelMaster.GenerateScript(lvSmartCommandMemberLevelMaster.SQL)).Result
+            lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandAddNewUpdate.GenerateScript(lvSmartCommandAddNewUpdate.SQL)).Result
 
             If lvSmartAccErrMsgList.Count > 0 Then erscMaster.Add(lvSmartAccErrMsgList.Text)
         Next
@@ -725,17 +725,17 @@ Public Class SyncMember : Inherits SmartSync
             For Each dr As DataRow In dt2.Rows
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
                 Application.DoEvents()
-                Dim lvSmartCommandLocation As New SmartCommand("AcMemberIncomeID = @Code#s")
-                lvSmartCommandLocation.SetParameter("Code", dr.Item("Code").ToString)
+                Dim lvSmartCommandFindRow As New SmartCommand("AcMemberIncomeID = @Code#s")
+                lvSmartCommandFindRow.SetParameter("Code", dr.Item("Code").ToString)
                 ' DataTable.Select takes a filter expression, here with the code written into the
                 ' text, and finds server rows with the same ID. An empty result means the code no
                 ' longer exists on the server.
-                Dim lvRowFound = dt.Select(lvSmartCommandLocation.GenerateScript(lvSmartCommandLocation.SQL, False))
+                Dim lvRowFound = dt.Select(lvSmartCommandFindRow.GenerateScript(lvSmartCommandFindRow.SQL, False))
                 If lvRowFound.Length = 0 Then
-                    Dim lvSmartCommandLocation2 As New SmartSQLClientCommand("Delete From AcIncome Where Code = @Code#s")
-                    lvSmartCommandLocation2.SetParameter("Code", dr.Item("Code").ToString)
+                    Dim lvSmartCommandDelete As New SmartSQLClientCommand("Delete From AcIncome Where Code = @Code#s")
+                    lvSmartCommandDelete.SetParameter("Code", dr.Item("Code").ToString)
                     Dim lvSmartAccErrMsgList As New SmartAccErrMsgList
-                    lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandLocation2.GenerateScript(lvSmartCommandLocation2.SQL)).Result
+                    lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandDelete.GenerateScript(lvSmartCommandDelete.SQL)).Result
                     If lvSmartAccErrMsgList.Count > 0 Then erscMaster.Add(lvSmartAccErrMsgList.Text)
                 End If
             Next
@@ -752,16 +752,16 @@ Public Class SyncMember : Inherits SmartSync
         For Each dr As DataRow In dt.Rows
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             Application.DoEvents()
-            Dim lvSmartCommandMemberLevelMaster As New SmartSQLClientCommand("Exec pfSyncAcInterestAddNewUpdateExists @Code#s, @Description#s, @CreateBy#s, @CreateDate#t, @EditBy#s, @EditDate#t")
-            lvSmartCommandMemberLevelMaster.SetParameter("Code", dr.Item("AcMemberInterestID").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("Description", dr.Item("AcMemberInterestDesc").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("CreateBy", dr.Item("CreateBy").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("CreateDate", dr.Item("CreateDate").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("EditBy", dr.Item("EditBy").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("EditDate", dr.Item("EditDate").ToString)
+            Dim lvSmartCommandAddNewUpdate As New SmartSQLClientCommand("Exec pfSyncAcInterestAddNewUpdateExists @Code#s, @Description#s, @CreateBy#s, @CreateDate#t, @EditBy#s, @EditDate#t")
+            lvSmartCommandAddNewUpdate.SetParameter("Code", dr.Item("AcMemberInterestID").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("Description", dr.Item("AcMemberInterestDesc").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("CreateBy", dr.Item("CreateBy").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("CreateDate", dr.Item("CreateDate").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("EditBy", dr.Item("EditBy").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("EditDate", dr.Item("EditDate").ToString)
 
             Dim lvSmartAccErrMsgList As New SmartAccErrMsgList
-            lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandMemberLevelMaster.GenerateScript(lvSmartCommandMemberLevelMaster.SQL)).Result
+            lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandAddNewUpdate.GenerateScript(lvSmartCommandAddNewUpdate.SQL)).Result
 
             If lvSmartAccErrMsgList.Count > 0 Then erscMaster.Add(lvSmartAccErrMsgList.Text)
         Next
@@ -774,14 +774,14 @@ Public Class SyncMember : Inherits SmartSync
             For Each dr As DataRow In dt2.Rows
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
                 Application.DoEvents()
-                Dim lvSmartCommandLocation As New SmartCommand("AcMemberInterestID = @Code#s")
-                lvSmartCommandLocation.SetParameter("Code", dr.Item("Code").ToString)
-                Dim lvRowFound = dt.Select(lvSmartCommandLocation.GenerateScript(lvSmartCommandLocation.SQL, False))
+                Dim lvSmartCommandFindRow As New SmartCommand("AcMemberInterestID = @Code#s")
+                lvSmartCommandFindRow.SetParameter("Code", dr.Item("Code").ToString)
+                Dim lvRowFound = dt.Select(lvSmartCommandFindRow.GenerateScript(lvSmartCommandFindRow.SQL, False))
                 If lvRowFound.Length = 0 Then
-                    Dim lvSmartCommandLocation2 As New SmartSQLClientCommand("Delete From AcInterest Where Code = @Code#s")
-                    lvSmartCommandLocation2.SetParameter("Code", dr.Item("Code").ToString)
+                    Dim lvSmartCommandDelete As New SmartSQLClientCommand("Delete From AcInterest Where Code = @Code#s")
+                    lvSmartCommandDelete.SetParameter("Code", dr.Item("Code").ToString)
                     Dim lvSmartAccErrMsgList As New SmartAccErrMsgList
-                    lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandLocation2.GenerateScript(lvSmartCommandLocation2.SQL)).Result
+                    lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandDelete.GenerateScript(lvSmartCommandDelete.SQL)).Result
                     If lvSmartAccErrMsgList.Count > 0 Then erscMaster.Add(lvSmartAccErrMsgList.Text)
                 End If
             Next
@@ -798,16 +798,16 @@ Public Class SyncMember : Inherits SmartSync
         For Each dr As DataRow In dt.Rows
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             Application.DoEvents()
-            Dim lvSmartCommandMemberLevelMaster As New SmartSQLClientCommand("Exec pfSyncAcRaceAddNewUpdateExists @Code#s, @Description#s, @CreateBy#s, @CreateDate#t, @EditBy#s, @EditDate#t")
-            lvSmartCommandMemberLevelMaster.SetParameter("Code", dr.Item("AcMemberEthnicID").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("Description", dr.Item("AcMemberEthnicDesc").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("CreateBy", dr.Item("CreateBy").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("CreateDate", dr.Item("CreateDate").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("EditBy", dr.Item("EditBy").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("EditDate", dr.Item("EditDate").ToString)
+            Dim lvSmartCommandAddNewUpdate As New SmartSQLClientCommand("Exec pfSyncAcRaceAddNewUpdateExists @Code#s, @Description#s, @CreateBy#s, @CreateDate#t, @EditBy#s, @EditDate#t")
+            lvSmartCommandAddNewUpdate.SetParameter("Code", dr.Item("AcMemberEthnicID").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("Description", dr.Item("AcMemberEthnicDesc").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("CreateBy", dr.Item("CreateBy").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("CreateDate", dr.Item("CreateDate").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("EditBy", dr.Item("EditBy").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("EditDate", dr.Item("EditDate").ToString)
 
             Dim lvSmartAccErrMsgList As New SmartAccErrMsgList
-            lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandMemberLevelMaster.GenerateScript(lvSmartCommandMemberLevelMaster.SQL)).Result
+            lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandAddNewUpdate.GenerateScript(lvSmartCommandAddNewUpdate.SQL)).Result
 
             If lvSmartAccErrMsgList.Count > 0 Then erscMaster.Add(lvSmartAccErrMsgList.Text)
         Next
@@ -820,14 +820,14 @@ Public Class SyncMember : Inherits SmartSync
             For Each dr As DataRow In dt2.Rows
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
                 Application.DoEvents()
-                Dim lvSmartCommandLocation As New SmartCommand("AcMemberEthnicID = @Code#s")
-                lvSmartCommandLocation.SetParameter("Code", dr.Item("Code").ToString)
-                Dim lvRowFound = dt.Select(lvSmartCommandLocation.GenerateScript(lvSmartCommandLocation.SQL, False))
+                Dim lvSmartCommandFindRow As New SmartCommand("AcMemberEthnicID = @Code#s")
+                lvSmartCommandFindRow.SetParameter("Code", dr.Item("Code").ToString)
+                Dim lvRowFound = dt.Select(lvSmartCommandFindRow.GenerateScript(lvSmartCommandFindRow.SQL, False))
                 If lvRowFound.Length = 0 Then
-                    Dim lvSmartCommandLocation2 As New SmartSQLClientCommand("Delete From AcRace Where Code = @Code#s")
-                    lvSmartCommandLocation2.SetParameter("Code", dr.Item("Code").ToString)
+                    Dim lvSmartCommandDelete As New SmartSQLClientCommand("Delete From AcRace Where Code = @Code#s")
+                    lvSmartCommandDelete.SetParameter("Code", dr.Item("Code").ToString)
                     Dim lvSmartAccErrMsgList As New SmartAccErrMsgList
-                    lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandLocation2.GenerateScript(lvSmartCommandLocation2.SQL)).Result
+                    lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandDelete.GenerateScript(lvSmartCommandDelete.SQL)).Result
                     If lvSmartAccErrMsgList.Count > 0 Then erscMaster.Add(lvSmartAccErrMsgList.Text)
                 End If
             Next
@@ -848,16 +848,16 @@ Public Class SyncMember : Inherits SmartSync
         For Each dr As DataRow In dt.Rows
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             Application.DoEvents()
-            Dim lvSmartCommandMemberLevelMaster As New SmartSQLClientCommand("Exec pfSyncAcCardGroupAddNewUpdateExists @Code#s, @Description#s, @CreateBy#s, @CreateDate#t, @EditBy#s, @EditDate#t")
-            lvSmartCommandMemberLevelMaster.SetParameter("Code", dr.Item("AcCusGroupID").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("Description", dr.Item("AcCusGroupDesc").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("CreateBy", dr.Item("CreateBy").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("CreateDate", dr.Item("CreateDate").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("EditBy", dr.Item("EditBy").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("EditDate", dr.Item("EditDate").ToString)
+            Dim lvSmartCommandAddNewUpdate As New SmartSQLClientCommand("Exec pfSyncAcCardGroupAddNewUpdateExists @Code#s, @Description#s, @CreateBy#s, @CreateDate#t, @EditBy#s, @EditDate#t")
+            lvSmartCommandAddNewUpdate.SetParameter("Code", dr.Item("AcCusGroupID").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("Description", dr.Item("AcCusGroupDesc").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("CreateBy", dr.Item("CreateBy").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("CreateDate", dr.Item("CreateDate").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("EditBy", dr.Item("EditBy").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("EditDate", dr.Item("EditDate").ToString)
 
             Dim lvSmartAccErrMsgList As New SmartAccErrMsgList
-            lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandMemberLevelMaster.GenerateScript(lvSmartCommandMemberLevelMaster.SQL)).Result
+            lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandAddNewUpdate.GenerateScript(lvSmartCommandAddNewUpdate.SQL)).Result
 
             If lvSmartAccErrMsgList.Count > 0 Then erscMaster.Add(lvSmartAccErrMsgList.Text)
         Next
@@ -870,14 +870,14 @@ Public Class SyncMember : Inherits SmartSync
             For Each dr As DataRow In dt2.Rows
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
                 Application.DoEvents()
-                Dim lvSmartCommandLocation As New SmartCommand("AcCusGroupID = @Code#s")
-                lvSmartCommandLocation.SetParameter("Code", dr.Item("Code").ToString)
-                Dim lvRowFound = dt.Select(lvSmartCommandLocation.GenerateScript(lvSmartCommandLocation.SQL, False))
+                Dim lvSmartCommandFindRow As New SmartCommand("AcCusGroupID = @Code#s")
+                lvSmartCommandFindRow.SetParameter("Code", dr.Item("Code").ToString)
+                Dim lvRowFound = dt.Select(lvSmartCommandFindRow.GenerateScript(lvSmartCommandFindRow.SQL, False))
                 If lvRowFound.Length = 0 Then
-                    Dim lvSmartCommandLocation2 As New SmartSQLClientCommand("Delete From AcCardGroup Where Code = @Code#s")
-                    lvSmartCommandLocation2.SetParameter("Code", dr.Item("Code").ToString)
+                    Dim lvSmartCommandDelete As New SmartSQLClientCommand("Delete From AcCardGroup Where Code = @Code#s")
+                    lvSmartCommandDelete.SetParameter("Code", dr.Item("Code").ToString)
                     Dim lvSmartAccErrMsgList As New SmartAccErrMsgList
-                    lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandLocation2.GenerateScript(lvSmartCommandLocation2.SQL)).Result
+                    lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandDelete.GenerateScript(lvSmartCommandDelete.SQL)).Result
                     If lvSmartAccErrMsgList.Count > 0 Then erscMaster.Add(lvSmartAccErrMsgList.Text)
                 End If
             Next
@@ -894,16 +894,16 @@ Public Class SyncMember : Inherits SmartSync
         For Each dr As DataRow In dt.Rows
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             Application.DoEvents()
-            Dim lvSmartCommandMemberLevelMaster As New SmartSQLClientCommand("Exec pfSyncAcOccupationAddNewUpdateExists @Code#s, @Description#s, @CreateBy#s, @CreateDate#t, @EditBy#s, @EditDate#t")
-            lvSmartCommandMemberLevelMaster.SetParameter("Code", dr.Item("AcMemberOccupationID").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("Description", dr.Item("AcMemberOccupationDesc").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("CreateBy", dr.Item("CreateBy").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("CreateDate", dr.Item("CreateDate").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("EditBy", dr.Item("EditBy").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("EditDate", dr.Item("EditDate").ToString)
+            Dim lvSmartCommandAddNewUpdate As New SmartSQLClientCommand("Exec pfSyncAcOccupationAddNewUpdateExists @Code#s, @Description#s, @CreateBy#s, @CreateDate#t, @EditBy#s, @EditDate#t")
+            lvSmartCommandAddNewUpdate.SetParameter("Code", dr.Item("AcMemberOccupationID").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("Description", dr.Item("AcMemberOccupationDesc").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("CreateBy", dr.Item("CreateBy").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("CreateDate", dr.Item("CreateDate").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("EditBy", dr.Item("EditBy").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("EditDate", dr.Item("EditDate").ToString)
 
             Dim lvSmartAccErrMsgList As New SmartAccErrMsgList
-            lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandMemberLevelMaster.GenerateScript(lvSmartCommandMemberLevelMaster.SQL)).Result
+            lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandAddNewUpdate.GenerateScript(lvSmartCommandAddNewUpdate.SQL)).Result
 
             If lvSmartAccErrMsgList.Count > 0 Then erscMaster.Add(lvSmartAccErrMsgList.Text)
         Next
@@ -916,14 +916,14 @@ Public Class SyncMember : Inherits SmartSync
             For Each dr As DataRow In dt2.Rows
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
                 Application.DoEvents()
-                Dim lvSmartCommandLocation As New SmartCommand("AcMemberOccupationID = @Code#s")
-                lvSmartCommandLocation.SetParameter("Code", dr.Item("Code").ToString)
-                Dim lvRowFound = dt.Select(lvSmartCommandLocation.GenerateScript(lvSmartCommandLocation.SQL, False))
+                Dim lvSmartCommandFindRow As New SmartCommand("AcMemberOccupationID = @Code#s")
+                lvSmartCommandFindRow.SetParameter("Code", dr.Item("Code").ToString)
+                Dim lvRowFound = dt.Select(lvSmartCommandFindRow.GenerateScript(lvSmartCommandFindRow.SQL, False))
                 If lvRowFound.Length = 0 Then
-                    Dim lvSmartCommandLocation2 As New SmartSQLClientCommand("Delete From AcOccupation Where Code = @Code#s")
-                    lvSmartCommandLocation2.SetParameter("Code", dr.Item("Code").ToString)
+                    Dim lvSmartCommandDelete As New SmartSQLClientCommand("Delete From AcOccupation Where Code = @Code#s")
+                    lvSmartCommandDelete.SetParameter("Code", dr.Item("Code").ToString)
                     Dim lvSmartAccErrMsgList As New SmartAccErrMsgList
-                    lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandLocation2.GenerateScript(lvSmartCommandLocation2.SQL)).Result
+                    lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandDelete.GenerateScript(lvSmartCommandDelete.SQL)).Result
                     If lvSmartAccErrMsgList.Count > 0 Then erscMaster.Add(lvSmartAccErrMsgList.Text)
                 End If
             Next
@@ -940,16 +940,16 @@ Public Class SyncMember : Inherits SmartSync
         For Each dr As DataRow In dt.Rows
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             Application.DoEvents()
-            Dim lvSmartCommandMemberLevelMaster As New SmartSQLClientCommand("Exec pfSyncAcAreaAddNewUpdateExists @Code#s, @Description#s, @CreateBy#s, @CreateDate#t, @EditBy#s, @EditDate#t")
-            lvSmartCommandMemberLevelMaster.SetParameter("Code", dr.Item("AcAreaID").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("Description", dr.Item("AcAreaDesc").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("CreateBy", dr.Item("CreateBy").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("CreateDate", dr.Item("CreateDate").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("EditBy", dr.Item("EditBy").ToString)
-            lvSmartCommandMemberLevelMaster.SetParameter("EditDate", dr.Item("EditDate").ToString)
+            Dim lvSmartCommandAddNewUpdate As New SmartSQLClientCommand("Exec pfSyncAcAreaAddNewUpdateExists @Code#s, @Description#s, @CreateBy#s, @CreateDate#t, @EditBy#s, @EditDate#t")
+            lvSmartCommandAddNewUpdate.SetParameter("Code", dr.Item("AcAreaID").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("Description", dr.Item("AcAreaDesc").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("CreateBy", dr.Item("CreateBy").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("CreateDate", dr.Item("CreateDate").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("EditBy", dr.Item("EditBy").ToString)
+            lvSmartCommandAddNewUpdate.SetParameter("EditDate", dr.Item("EditDate").ToString)
 
             Dim lvSmartAccErrMsgList As New SmartAccErrMsgList
-            lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandMemberLevelMaster.GenerateScript(lvSmartCommandMemberLevelMaster.SQL)).Result
+            lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandAddNewUpdate.GenerateScript(lvSmartCommandAddNewUpdate.SQL)).Result
 
             If lvSmartAccErrMsgList.Count > 0 Then erscMaster.Add(lvSmartAccErrMsgList.Text)
         Next
@@ -962,14 +962,14 @@ Public Class SyncMember : Inherits SmartSync
             For Each dr As DataRow In dt2.Rows
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
                 Application.DoEvents()
-                Dim lvSmartCommandLocation As New SmartCommand("AcAreaID = @Code#s")
-                lvSmartCommandLocation.SetParameter("Code", dr.Item("Code").ToString)
-                Dim lvRowFound = dt.Select(lvSmartCommandLocation.GenerateScript(lvSmartCommandLocation.SQL, False))
+                Dim lvSmartCommandFindRow As New SmartCommand("AcAreaID = @Code#s")
+                lvSmartCommandFindRow.SetParameter("Code", dr.Item("Code").ToString)
+                Dim lvRowFound = dt.Select(lvSmartCommandFindRow.GenerateScript(lvSmartCommandFindRow.SQL, False))
                 If lvRowFound.Length = 0 Then
-                    Dim lvSmartCommandLocation2 As New SmartSQLClientCommand("Delete From AcArea Where Code = @Code#s")
-                    lvSmartCommandLocation2.SetParameter("Code", dr.Item("Code").ToString)
+                    Dim lvSmartCommandDelete As New SmartSQLClientCommand("Delete From AcArea Where Code = @Code#s")
+                    lvSmartCommandDelete.SetParameter("Code", dr.Item("Code").ToString)
                     Dim lvSmartAccErrMsgList As New SmartAccErrMsgList
-                    lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandLocation2.GenerateScript(lvSmartCommandLocation2.SQL)).Result
+                    lvSmartAccErrMsgList = SmartSQLClient.Instance.ExecuteNonQueryAsync(lvSmartCommandDelete.GenerateScript(lvSmartCommandDelete.SQL)).Result
                     If lvSmartAccErrMsgList.Count > 0 Then erscMaster.Add(lvSmartAccErrMsgList.Text)
                 End If
             Next
