@@ -40,7 +40,6 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
     Private FEnabledSyncThreadToken As Boolean = True
     Private FSyncProcessBatchID As String
 
-    '20040021
     Public Property EnabledSyncThreadToken As Boolean
         Get
             Return FEnabledSyncThreadToken
@@ -83,7 +82,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
 
             tmrMaster = New System.Timers.Timer(1000) ' Set up the timer for 1 second
             tmrMaster.Enabled = True ' Enable it
-            AddHandler tmrMaster.Elapsed, AddressOf timer_Elapsed '20042219
+            AddHandler tmrMaster.Elapsed, AddressOf timer_Elapsed
         End If
     End Sub
 
@@ -93,7 +92,6 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
             Dim d As New SetFormAccessCallBack(AddressOf SetFormAccess)
             paramForm.Invoke(d, New Object() {paramForm})
         Else
-            '20060718
         End If
     End Sub
 
@@ -114,29 +112,27 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
     ''' </summary>
     Protected Overrides Sub DoSyncTask()
         Try
-            '20020331
             If ProcessAutoRunEnabled Or ProcessTriggerMethod <> ProcessTriggerMethodEnum.Auto Then
                 If Now >= ProcessNextRunTime Then
                     ' The first 8 characters of a GUID, for example "9b1deb4d", tag this run in
                     ' the file and DB logs.
                     FSyncProcessBatchID = $"{Guid.NewGuid().ToString().Substring(0, 8)}"
                     Dim tmpSmartConnectionServerLib As New SmartConnectionServerLib(SmartConnectionLib.Instance.ServerURL, SmartConnectionLib.Instance.ServiceName, SmartClientEmbeddedDB.Instance.LastUserName, SmartClientEmbeddedDB.Instance.LastPassword, SmartClientEmbeddedDB.Instance.LastDatabaseName)
-                    SmartFileLogger.Instance.WriteToLog($"Task Init {AcClientSocketSyncID}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})") '20022917
+                    SmartFileLogger.Instance.WriteToLog($"Task Init {AcClientSocketSyncID}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})")
                     Dim IsOpenConnection = SmartSQLClient.Instance.CheckConnectionIsOpen()
                     If tmpSmartConnectionServerLib.IsLoginSuccess And IsOpenConnection Then
-                        SmartDBLogger.Instance.WriteToLog($"Task Init {AcClientSocketSyncID}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, False) '20022912
+                        SmartDBLogger.Instance.WriteToLog($"Task Init {AcClientSocketSyncID}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, False)
                         Try
                             Me.ProcessIsRunning = True
                             ' The next run time is set before the work starts so the countdown
                             ' shows a sensible time during the run. It is set again after the run,
                             ' so the interval counts from the end. For example, a 30 minute
                             ' interval and a run ending at 10:05 gives 10:35.
-                            Me.ProcessNextRunTime = DateAndTime.Now.AddMinutes(ProcessAutoRunInMinute) '20020309
+                            Me.ProcessNextRunTime = DateAndTime.Now.AddMinutes(ProcessAutoRunInMinute)
                             InvokeIfRequired_Label(lblNextProcessTime, $"Next run: {ProcessNextRunTime.ToString()}")
                             Me.DoEnableButtons(False)
                             Try
                                 InvokeIfRequired_btnProcessState_SetImageIndex(btnProcessState, 2)
-                                '20020321
                                 Me.ProcessLogDetail = String.Empty
                                 Me.ProcessLog = New SmartAccErrMsgList
 
@@ -146,10 +142,10 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
                                 tmrMaster.Enabled = False
                                 Me.SetProcessStart("")
                                 Me.BeforeProcess()
-                                Me.StartProcess() '20050121
+                                Me.StartProcess()
                                 Me.AfterProcess()
                                 Me.SetProcessEnd()
-                                ProcessNextRunTime = DateAndTime.Now.AddMinutes(ProcessAutoRunInMinute) '20020309
+                                ProcessNextRunTime = DateAndTime.Now.AddMinutes(ProcessAutoRunInMinute)
                                 ' Any entry in ProcessLog marks the run Failed even when no
                                 ' exception was thrown.
                                 If ProcessLog.Count > 0 Then
@@ -157,7 +153,6 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
                                     InvokeIfRequired_btnProcessState_SetImageIndex(btnProcessState, 1)
                                     InvokeIfRequired_Label(lblNextProcessTime, "Process failed.")
 
-                                    '20020321
                                     Me.ProcessLogDetail = $"Failed. {ControlChars.NewLine}{ProcessLog.Text}"
                                     If ProcessLog.Text.Contains("Session could not be found") Or
                                         ProcessLog.Text.Contains("No connection could be made because the target machine actively refused it") Or
@@ -168,11 +163,10 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
                                     Me.ProcessStatus = ProcessStatusEnum.Success
                                     InvokeIfRequired_btnProcessState_SetImageIndex(btnProcessState, 0)
 
-                                    '20020321
                                     Me.ProcessLogDetail = $"Success. Time Elapsed : {ProcessEndTime.Subtract(ProcessStartTime).TotalSeconds.ToString("0.0000 secs")}"
                                 End If
-                                SmartFileLogger.Instance.WriteToLog($"Task Completed {AcClientSocketSyncID}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})") '20022917
-                                SmartDBLogger.Instance.WriteToLog($"Task Completed {AcClientSocketSyncID}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, True) '20022912
+                                SmartFileLogger.Instance.WriteToLog($"Task Completed {AcClientSocketSyncID}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})")
+                                SmartDBLogger.Instance.WriteToLog($"Task Completed {AcClientSocketSyncID}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, True)
 
                             Catch ex As Exception
                                 InvokeIfRequired_Label(lblNextProcessTime, "Process failed.")
@@ -181,14 +175,14 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
                                 Me.ProcessStatus = ProcessStatusEnum.Failed
                                 InvokeIfRequired_btnProcessState_SetImageIndex(btnProcessState, 1)
 
-                                SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})") '20022917
-                                SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, True) '20022912
+                                SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})")
+                                SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, True)
 
                             Finally
                                 Me.DoProcessFinalized()
                                 Me.ProcessIsDownloadAll = False
                                 tmrMaster.Enabled = True
-                                Me.ProcessNextRunTime = DateAndTime.Now.AddMinutes(ProcessAutoRunInMinute) '20020406
+                                Me.ProcessNextRunTime = DateAndTime.Now.AddMinutes(ProcessAutoRunInMinute)
                                 ' This is a separate list so that a failure to write the run
                                 ' record is logged apart from the run's own log. ProcessLog is
                                 ' replaced only when the write throws.
@@ -208,13 +202,13 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
                                         .ExecuteNonQueryCommand(xLogMain)
                                     End With
                                     If xLogMain.Count > 0 Then
-                                        SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {xLogMain.Text}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})") '20022917
-                                        SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {xLogMain.Text}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, True) '20022912
+                                        SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {xLogMain.Text}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})")
+                                        SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {xLogMain.Text}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, True)
                                     End If
                                 Catch ex As Exception
                                     xLogMain.Add(ex.ToString())
-                                    SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {xLogMain.Text}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})") '20022917
-                                    SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, True) '20022912
+                                    SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {xLogMain.Text}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})")
+                                    SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, True)
                                     ProcessLog = xLogMain
                                 End Try
                                 ' The trigger goes back to Auto after every run, so a manual
@@ -223,10 +217,9 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
                             End Try
 
                         Catch ex As Exception
-                            SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})") '20022917
-                            SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, True) '20022912
+                            SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})")
+                            SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {ex.Message}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, True)
                             InvokeIfRequired_Label(lblNextProcessTime, $"Next run: {ProcessNextRunTime.ToString()}")
-                            '20020309
 
                             Application.DoEvents()
 
@@ -246,10 +239,9 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
                         ' A failed login or closed local connection retries in 3 minutes, whatever
                         ' the configured interval is.
                         Me.ProcessNextRunTime = DateAndTime.Now.AddMinutes(3)
-                        SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {$"Faild to connect to server. Retry again in 3 minutes. Next run: {ProcessNextRunTime.ToString()}"}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})") '20022917
-                        SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {$"Faild to connect to server. Retry again in 3 minutes. Next run: {ProcessNextRunTime.ToString()}"}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, True) '20022912
+                        SmartFileLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {$"Faild to connect to server. Retry again in 3 minutes. Next run: {ProcessNextRunTime.ToString()}"}", $"Task: {AcClientSocketSyncID} ({FSyncProcessBatchID})")
+                        SmartDBLogger.Instance.WriteToLog($"Task Completed with Error {AcClientSocketSyncID} - {$"Faild to connect to server. Retry again in 3 minutes. Next run: {ProcessNextRunTime.ToString()}"}", $"Task: {AcClientSocketSyncID}", AcClientSocketSyncID, SyncProcessBatchID, True)
                         InvokeIfRequired_Label(lblNextProcessTime, $"Next run: {ProcessNextRunTime.ToString()}")
-                        '20020309
 
                         Application.DoEvents()
 
@@ -257,7 +249,6 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
                     End If
                 Else
                     InvokeIfRequired_Label(lblNextProcessTime, $"Next run: {ProcessNextRunTime.ToString()}")
-                    '20020309
 
                     Application.DoEvents()
 
@@ -268,7 +259,6 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
                 ' tick instead of waiting a full interval.
                 Me.ProcessNextRunTime = DateAndTime.Now
                 InvokeIfRequired_Label(lblNextProcessTime, $"Next run: {ProcessNextRunTime.ToString()}")
-                '20020309
 
                 Application.DoEvents()
 
@@ -318,15 +308,15 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
                 Else
                     Me.chkSyncAutoRunEnabled.Checked = ProcessAutoRunEnabled
                     Me.txtSyncAutoRunInMinute.EditValue = ProcessAutoRunInMinute
-                    SmartFileLogger.Instance.WriteToLog($"No setting record found. Task: {Me.AcClientSocketSyncID}", "LoadSetting") '20022917
+                    SmartFileLogger.Instance.WriteToLog($"No setting record found. Task: {Me.AcClientSocketSyncID}", "LoadSetting")
                 End If
             Else
                 Me.chkSyncAutoRunEnabled.Checked = ProcessAutoRunEnabled
                 Me.txtSyncAutoRunInMinute.EditValue = ProcessAutoRunInMinute
-                SmartFileLogger.Instance.WriteToLog($"No setting record found. Task: {Me.AcClientSocketSyncID}", "LoadSetting") '20022917
+                SmartFileLogger.Instance.WriteToLog($"No setting record found. Task: {Me.AcClientSocketSyncID}", "LoadSetting")
             End If
         Catch ex As Exception
-            SmartFileLogger.Instance.WriteToLog($"Error LoadSetting. Task: {Me.AcClientSocketSyncID}", "LoadSetting") '20022917
+            SmartFileLogger.Instance.WriteToLog($"Error LoadSetting. Task: {Me.AcClientSocketSyncID}", "LoadSetting")
             xLog.Add(ex.ToString())
             ProcessLog = xLog
         Finally
@@ -334,11 +324,11 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
             ' The first run is staggered by task: CashSales after 1 minute, Member and Stock after
             ' 3, and the rest after 5. This applies even when loading failed.
             If Me.AcClientSocketSyncID = "CashSales" Then
-                ProcessNextRunTime = DateAndTime.Now.AddMinutes(1) '20020406
+                ProcessNextRunTime = DateAndTime.Now.AddMinutes(1)
             ElseIf Me.AcClientSocketSyncID = "Member" Or Me.AcClientSocketSyncID = "Stock" Then
-                ProcessNextRunTime = DateAndTime.Now.AddMinutes(3) '20020406
+                ProcessNextRunTime = DateAndTime.Now.AddMinutes(3)
             Else
-                ProcessNextRunTime = DateAndTime.Now.AddMinutes(5) '20020406
+                ProcessNextRunTime = DateAndTime.Now.AddMinutes(5)
             End If
 
 
@@ -367,7 +357,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
             End If
 
         Catch ex As Exception
-            SmartFileLogger.Instance.WriteToLog($"Failed to update setting for Task: {Me.AcClientSocketSyncID}{ControlChars.NewLine}{ex.Message}", "UpdateSynchronizeSettings") '20022917
+            SmartFileLogger.Instance.WriteToLog($"Failed to update setting for Task: {Me.AcClientSocketSyncID}{ControlChars.NewLine}{ex.Message}", "UpdateSynchronizeSettings")
             xLog.Add(ex.ToString())
             ProcessLog = xLog
         End Try
@@ -388,7 +378,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
             Dim tmpCommand As SmartCommand
             tmpCommand = New SmartCommand("Exec pfSetAcClientSocketSyncAsSetting @AcClientSocketID#s, @AcClientSocketSyncID#s, @SyncAutoRunInMinute#n, @SyncAutoRunEnabled#s")
             With tmpCommand
-                .SetParameter("AcClientSocketID", SmartClientEmbeddedDB.Instance.AcClientSocketID) '20022910
+                .SetParameter("AcClientSocketID", SmartClientEmbeddedDB.Instance.AcClientSocketID)
                 .SetParameter("AcClientSocketSyncID", Me.AcClientSocketSyncID)
                 If Me.txtSyncAutoRunInMinute.EditValue > 0 Then
                     .SetParameter("SyncAutoRunInMinute", Me.txtSyncAutoRunInMinute.EditValue)
@@ -407,7 +397,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
             End If
 
         Catch ex As Exception
-            SmartFileLogger.Instance.WriteToLog($"Failed to update setting for Task: {Me.AcClientSocketSyncID}{ControlChars.NewLine}{ex.Message}", "UpdateSynchronizeSettings") '20022917
+            SmartFileLogger.Instance.WriteToLog($"Failed to update setting for Task: {Me.AcClientSocketSyncID}{ControlChars.NewLine}{ex.Message}", "UpdateSynchronizeSettings")
             xLog.Add(ex.ToString())
             ProcessLog = xLog
         End Try
@@ -460,7 +450,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
     ''' Exceptions are dropped so that a label update from the timer thread never ends a sync run or
     ''' a tick. Updates to a disposed label are skipped.
     ''' </summary>
-    Protected Sub InvokeIfRequired_Label(param_Label As LabelControl, ByVal strText As String) '20020305
+    Protected Sub InvokeIfRequired_Label(param_Label As LabelControl, ByVal strText As String)
 
         'https://stackoverflow.com/questions/32031749/invoke-and-invokerequired-threading-control
 
@@ -483,7 +473,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
 
     End Sub
 
-    Protected Sub InvokeIfRequired_Label_Visible(param_Label As LabelControl, paramVisible As Boolean) '20050103
+    Protected Sub InvokeIfRequired_Label_Visible(param_Label As LabelControl, paramVisible As Boolean)
 
         'https://stackoverflow.com/questions/32031749/invoke-and-invokerequired-threading-control
 
@@ -508,7 +498,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
 
     End Sub
 
-    Protected Sub InvokeIfRequired_pbarMaster_SetPosition(param_pbarMaster As ProgressBarControl, paramPosition As Integer) '20050103
+    Protected Sub InvokeIfRequired_pbarMaster_SetPosition(param_pbarMaster As ProgressBarControl, paramPosition As Integer)
 
         'https://stackoverflow.com/questions/32031749/invoke-and-invokerequired-threading-control
 
@@ -533,7 +523,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
 
     End Sub
 
-    Protected Sub InvokeIfRequired_pbarMaster_SetMaximum(param_pbarMaster As ProgressBarControl, paramMaximum As Integer) '20050103
+    Protected Sub InvokeIfRequired_pbarMaster_SetMaximum(param_pbarMaster As ProgressBarControl, paramMaximum As Integer)
 
         'https://stackoverflow.com/questions/32031749/invoke-and-invokerequired-threading-control
 
@@ -558,7 +548,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
 
     End Sub
 
-    Protected Sub InvokeIfRequired_btnProcessState_SetImageIndex(param_btnProcessState As SimpleButton, param_ImageIndex As Integer) '20040309
+    Protected Sub InvokeIfRequired_btnProcessState_SetImageIndex(param_btnProcessState As SimpleButton, param_ImageIndex As Integer)
 
         Try
             If param_btnProcessState.IsDisposed = False Then
@@ -588,7 +578,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
                     If ctl.Name.Equals("btnUpdate") Or ctl.Name.Equals("btnDownloadAll") Or ctl.Name.Equals("btnUpload") Or ctl.Name.Equals("btnSynchronize") Then
                         If ctl.IsDisposed = False Then
                             If ctl.InvokeRequired Then
-                                ctl.Invoke(Sub() ctl.Enabled = paramEnabled) '20040310
+                                ctl.Invoke(Sub() ctl.Enabled = paramEnabled)
                             Else
                                 ctl.Enabled = paramEnabled
                             End If
@@ -608,7 +598,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
     ''' </summary>
     Private Sub fsWatcherBatchCommand_Created(sender As Object, e As FileSystemEventArgs) Handles fsWatcherBatchCommand.Created
         If e.Name.EndsWith(".syn") Then
-            Me.DoProcessBatchCommand() '20050313
+            Me.DoProcessBatchCommand()
 
         End If
     End Sub
@@ -617,13 +607,13 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
     ''' Every file in the command directory is passed on, not just the one that was created. If any
     ''' file is accepted, the next run is due now and the next tick starts it.
     ''' </summary>
-    Private Sub DoProcessBatchCommand() '20050313
+    Private Sub DoProcessBatchCommand()
         Dim tmpDirectoryInfo As DirectoryInfo = New DirectoryInfo(Me.FMySmartSyncFileManager.TargetSyncCommandDirectory)
         Dim tmpFileInfoArr As FileInfo() = tmpDirectoryInfo.GetFiles()
 
         Dim tmpFileInfo As FileInfo
         For Each tmpFileInfo In tmpFileInfoArr
-            If Me.FMySmartSyncFileManager.DoProcessBatchFile(tmpFileInfo.FullName, tmpFileInfo.Name) Then '20050319
+            If Me.FMySmartSyncFileManager.DoProcessBatchFile(tmpFileInfo.FullName, tmpFileInfo.Name) Then
                 Me.ProcessNextRunTime = DateAndTime.Now
             End If
         Next
@@ -740,7 +730,7 @@ Public Class SmartSyncControlBaseUploadPOSTerminalShift
                 ' 10:30:00 and now 10:29:15, the label shows "Running in: 45 sec".
                 Dim tmpCountDown = Me.ProcessNextRunTime - Now
                 Dim strCountDown = $"Running in: {tmpCountDown.TotalSeconds.ToString("n0")} sec"
-                InvokeIfRequired_Label(lblCountDownToRun, strCountDown) '20040310
+                InvokeIfRequired_Label(lblCountDownToRun, strCountDown)
                 If Me.ProcessIsRunning Then
                     InvokeIfRequired_Label(lblSemaphoreSlimCurrentCount, $"{semaphoreSlim.CurrentCount.ToString()}/{"Y"}")
                 Else
