@@ -57,17 +57,17 @@ Public Class SyncDiscountType
         Next
 
 
-        Dim objServer As New SmartSQLClientCommand("Select AcDiscountCode From AcDiscount")
-        Dim dtServerDataAcDiscount As DataTable
-        dtServerDataAcDiscount = objServer.ExecuteDataTable(eRscMaster)
+        Dim cmdGetLocalData As New SmartSQLClientCommand("Select AcDiscountCode From AcDiscount")
+        Dim dtLocalData As DataTable
+        dtLocalData = cmdGetLocalData.ExecuteDataTable(eRscMaster)
 
         ' Deletion is skipped once any error is recorded, so a failed download never makes every
         ' local row look missing and get deleted.
         If eRscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
-            InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtServerDataAcDiscount.Rows.Count)
+            InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtLocalData.Rows.Count)
 
-            For Each dr As DataRow In dtServerDataAcDiscount.Rows
+            For Each dr As DataRow In dtLocalData.Rows
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
                 System.Windows.Forms.Application.DoEvents()
 
