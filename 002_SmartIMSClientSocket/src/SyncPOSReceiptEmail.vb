@@ -80,10 +80,10 @@ Public Class SyncPOSReceiptEmail : Inherits SmartSync
             Next
 
             Dim strBuilder As New StringBuilder
-            Dim scGetServerData As New SmartSQLClientCommand("SELECT AcPOSEReceiptEmailSettingID FROM AcPOSEReceiptEmailSetting")
+            Dim scGetLocalData As New SmartSQLClientCommand("SELECT AcPOSEReceiptEmailSettingID FROM AcPOSEReceiptEmailSetting")
             Dim dtLocalData As DataTable
 
-            dtLocalData = scGetServerData.ExecuteDataTable(erscMaster)
+            dtLocalData = scGetLocalData.ExecuteDataTable(erscMaster)
             ' Pruning is skipped if the upserts above or the local read reported any error.
             If erscMaster.Count = 0 Then
                 For Each drLocalData As DataRow In dtLocalData.Rows
@@ -152,10 +152,10 @@ Public Class SyncPOSReceiptEmail : Inherits SmartSync
             Next
 
             Dim strBuilder As New StringBuilder
-            Dim scGetServerData As New SmartSQLClientCommand("SELECT AcPOSEReceiptEmailMessageID FROM AcPOSEReceiptEmailMessage")
+            Dim scGetLocalData As New SmartSQLClientCommand("SELECT AcPOSEReceiptEmailMessageID FROM AcPOSEReceiptEmailMessage")
             Dim dtLocalData As DataTable
 
-            dtLocalData = scGetServerData.ExecuteDataTable(erscMaster)
+            dtLocalData = scGetLocalData.ExecuteDataTable(erscMaster)
             If erscMaster.Count = 0 Then
                 For Each drLocalData As DataRow In dtLocalData.Rows
                     Dim cmFindData As New SmartCommand("AcPOSEReceiptEmailMessageID = @AcPOSEReceiptEmailMessageID#s")
