@@ -79,8 +79,8 @@ Public Class SyncPOSMenu
                             ' Every local ID is listed, without a company filter, so rows left
                             ' from other companies or locations are removed as well.
                             Dim sqlSelectWithoutCompany As New SmartSQLClientCommand("Select AcPOSAddOnMenuMID From AcPOSAddOnMenuM")
-                            Dim dtPOSAddOnMenuMServerData As DataTable = sqlSelectWithoutCompany.ExecuteDataTable
-                            For Each drTable As DataRow In dtPOSAddOnMenuMServerData.Rows
+                            Dim dtPOSAddOnMenuMLocalData As DataTable = sqlSelectWithoutCompany.ExecuteDataTable
+                            For Each drTable As DataRow In dtPOSAddOnMenuMLocalData.Rows
                                 ' Single quotes are doubled because DataTable.Select uses quoted
                                 ' string literals. For example, ID O'Neil becomes the filter
                                 ' AcPOSAddOnMenuMID='O''Neil'.
@@ -131,8 +131,8 @@ Public Class SyncPOSMenu
                             End If
                         Else
                             Dim sqlSelectWithoutCompany As New SmartSQLClientCommand("Select AcPOSAddOnMenuDID From AcPOSAddOnMenuD")
-                            Dim dtPOSAddOnMenuDServerData As DataTable = sqlSelectWithoutCompany.ExecuteDataTable
-                            For Each drTable As DataRow In dtPOSAddOnMenuDServerData.Rows
+                            Dim dtPOSAddOnMenuDLocalData As DataTable = sqlSelectWithoutCompany.ExecuteDataTable
+                            For Each drTable As DataRow In dtPOSAddOnMenuDLocalData.Rows
                                 ' This reconciliation uses the same quote doubling as the header
                                 ' loop. Rows are matched on the line ID, not on the parent menu
                                 ' ID.
@@ -181,8 +181,8 @@ Public Class SyncPOSMenu
                             ' Reconciles template headers against the location-filtered set, so
                             ' templates no longer assigned here are deleted locally.
                             Dim sqlSelectWithoutCompany As New SmartSQLClientCommand("Select AcPOSAddOnMenuTemplateMID From AcPOSAddOnMenuTemplateM")
-                            Dim dtPOSAddOnMenuTemplateMServerData As DataTable = sqlSelectWithoutCompany.ExecuteDataTable
-                            For Each drTable As DataRow In dtPOSAddOnMenuTemplateMServerData.Rows
+                            Dim dtPOSAddOnMenuTemplateMLocalData As DataTable = sqlSelectWithoutCompany.ExecuteDataTable
+                            For Each drTable As DataRow In dtPOSAddOnMenuTemplateMLocalData.Rows
                                 If dtPOSAddOnMenuTemplateM.Select("AcPOSAddOnMenuTemplateMID='" & drTable.Item(0).ToString.Replace("'", "''") & "'").Length = 0 Then
                                     msgError = SmartSQLClient.Instance.ExecuteNonQueryAsync("Delete AcPOSAddOnMenuTemplateM Where AcPOSAddOnMenuTemplateMID='" & drTable.Item(0).ToString.Replace("'", "''") & "'").Result
                                     If msgError.Count > 0 Then
@@ -215,8 +215,8 @@ Public Class SyncPOSMenu
                             ' Reconciles template lines against the location-filtered set using
                             ' the same pattern.
                             Dim sqlSelectWithoutCompany As New SmartSQLClientCommand("Select AcPOSAddOnMenuTemplateDID From AcPOSAddOnMenuTemplateD")
-                            Dim dtPOSAddOnMenuTemplateDServerData As DataTable = sqlSelectWithoutCompany.ExecuteDataTable
-                            For Each drTable As DataRow In dtPOSAddOnMenuTemplateDServerData.Rows
+                            Dim dtPOSAddOnMenuTemplateDLocalData As DataTable = sqlSelectWithoutCompany.ExecuteDataTable
+                            For Each drTable As DataRow In dtPOSAddOnMenuTemplateDLocalData.Rows
                                 If dtPOSAddOnMenuTemplateD.Select("AcPOSAddOnMenuTemplateDID='" & drTable.Item(0).ToString.Replace("'", "''") & "'").Length = 0 Then
                                     msgError = SmartSQLClient.Instance.ExecuteNonQueryAsync("Delete AcPOSAddOnMenuTemplateD Where AcPOSAddOnMenuTemplateDID='" & drTable.Item(0).ToString.Replace("'", "''") & "'").Result
                                     If msgError.Count > 0 Then
@@ -256,8 +256,8 @@ Public Class SyncPOSMenu
                             ' fetched at the start, so the result matches the set used for the
                             ' filters above.
                             Dim sqlSelectWithoutCompany As New SmartSQLClientCommand("Select AcPOSAddOnMenuTemplateAsID From AcPOSAddOnMenuTemplateAs")
-                            Dim dtPOSAddOnMenuTemplateAsServerData As DataTable = sqlSelectWithoutCompany.ExecuteDataTable
-                            For Each drTable As DataRow In dtPOSAddOnMenuTemplateAsServerData.Rows
+                            Dim dtPOSAddOnMenuTemplateAsLocalData As DataTable = sqlSelectWithoutCompany.ExecuteDataTable
+                            For Each drTable As DataRow In dtPOSAddOnMenuTemplateAsLocalData.Rows
                                 If dtPOSAddOnMenuTemplateAs.Select("AcPOSAddOnMenuTemplateAsID='" & drTable.Item(0).ToString.Replace("'", "''") & "'").Length = 0 Then
                                     msgError = SmartSQLClient.Instance.ExecuteNonQueryAsync("Delete AcPOSAddOnMenuTemplateAs Where AcPOSAddOnMenuTemplateAsID='" & drTable.Item(0).ToString.Replace("'", "''") & "'").Result
                                     If msgError.Count > 0 Then
