@@ -16,8 +16,8 @@ Public Class SyncTimeAttendance : Inherits SmartSync
 		' row.
 		Dim pAcLocationID As String = SmartSQLClient.Instance.GetPOSCounterUpload
 		Dim pAcCompanyID As String = SmartSQLClient.Instance.GetPOSCounterCompanyUpload
-		Dim CmdFromServer As New SmartSQLClientCommand("Exec pfSyncAcTimeAttendSelect")
-		dtServerData = CmdFromServer.ExecuteDataTable(eRscMaster)
+		Dim CmdFromLocal As New SmartSQLClientCommand("Exec pfSyncAcTimeAttendSelect")
+		dtServerData = CmdFromLocal.ExecuteDataTable(eRscMaster)
 
 		InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
 		InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtServerData.Rows.Count)
