@@ -78,12 +78,12 @@ Public Class SyncDiscountReason : Inherits SmartSync
                     ' deleted.
                     Dim oDataSelect As New SmartCommand("AcDiscountReasonCode=@AcDiscountReasonCode#s")
                     oDataSelect.SetParameter("AcDiscountReasonCode", row("AcDiscountReasonCode").ToString)
-                    Dim oDeleteCmd As DataRow() = dtServerData.Select(oDataSelect.GenerateScript(oDataSelect.SQL))
-                    If oDeleteCmd.Length = 0 Then
-                        Dim oData As New SmartSQLClientCommand("Delete From AcDiscountReason Where AcDiscountReasonCode=@AcDiscountReasonCode#s")
-                        oData.SetParameter("AcDiscountReasonCode", row("AcDiscountReasonCode").ToString)
+                    Dim drServerRows As DataRow() = dtServerData.Select(oDataSelect.GenerateScript(oDataSelect.SQL))
+                    If drServerRows.Length = 0 Then
+                        Dim oDataDelete As New SmartSQLClientCommand("Delete From AcDiscountReason Where AcDiscountReasonCode=@AcDiscountReasonCode#s")
+                        oDataDelete.SetParameter("AcDiscountReasonCode", row("AcDiscountReasonCode").ToString)
                         Dim erSQL As SmartAccLibrary.SmartAccErrMsgList = New SmartAccLibrary.SmartAccErrMsgList
-                        erSQL = SmartSQLClient.Instance.ExecuteNonQueryAsync(oData.GenerateScript(oData.SQL)).Result
+                        erSQL = SmartSQLClient.Instance.ExecuteNonQueryAsync(oDataDelete.GenerateScript(oDataDelete.SQL)).Result
                         ' A failed delete is added to the errors, and the remaining codes are
                         ' still checked.
                         If erSQL.Count > 0 Then
@@ -173,12 +173,12 @@ Public Class SyncDiscountReason : Inherits SmartSync
                     oDataSelect.SetParameter("AcPosRefundReasonCode", row("AcPosRefundReasonCode").ToString)
                     ' No matching server row means the refund reason was removed on the server, so
                     ' it is deleted locally.
-                    Dim oDeleteCmd As DataRow() = dtServerData.Select(oDataSelect.GenerateScript(oDataSelect.SQL))
-                    If oDeleteCmd.Length = 0 Then
-                        Dim oData As New SmartSQLClientCommand("Delete From AcPosRefundReason Where AcPosRefundReasonCode=@AcPosRefundReasonCode#s")
-                        oData.SetParameter("AcPosRefundReasonCode", row("AcPosRefundReasonCode").ToString)
+                    Dim drServerRows As DataRow() = dtServerData.Select(oDataSelect.GenerateScript(oDataSelect.SQL))
+                    If drServerRows.Length = 0 Then
+                        Dim oDataDelete As New SmartSQLClientCommand("Delete From AcPosRefundReason Where AcPosRefundReasonCode=@AcPosRefundReasonCode#s")
+                        oDataDelete.SetParameter("AcPosRefundReasonCode", row("AcPosRefundReasonCode").ToString)
                         Dim erSQL As SmartAccLibrary.SmartAccErrMsgList = New SmartAccLibrary.SmartAccErrMsgList
-                        erSQL = SmartSQLClient.Instance.ExecuteNonQueryAsync(oData.GenerateScript(oData.SQL)).Result
+                        erSQL = SmartSQLClient.Instance.ExecuteNonQueryAsync(oDataDelete.GenerateScript(oDataDelete.SQL)).Result
                         If erSQL.Count > 0 Then
                             eRscMaster.Add(erSQL.Text)
                         End If
