@@ -94,11 +94,11 @@ Public Class SyncShoppe2GoStore : Inherits SmartSync
             Exit Sub
         End If
 
-        Dim SCscvcsc As New SmartCommand("Exec pfSyncShoppe2GoSettingSelect @AcLocationID#s, @AcCompanyID#s")
-        SCscvcsc.SetParameter("AcLocationID", SmartSQLClient.Instance().GetPOSCounterDownload())
-        SCscvcsc.SetParameter("AcCompanyID", SmartSQLClient.Instance().GetPOSCounterCompanyUpload())
+        Dim SettingCmd As New SmartCommand("Exec pfSyncShoppe2GoSettingSelect @AcLocationID#s, @AcCompanyID#s")
+        SettingCmd.SetParameter("AcLocationID", SmartSQLClient.Instance().GetPOSCounterDownload())
+        SettingCmd.SetParameter("AcCompanyID", SmartSQLClient.Instance().GetPOSCounterCompanyUpload())
         ' Reuses dtServerData, replacing the store rows read above.
-        dtServerData = SCscvcsc.ExecuteDataTable(eRscMaster)
+        dtServerData = SettingCmd.ExecuteDataTable(eRscMaster)
         If eRscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
             InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtServerData.Rows.Count)
@@ -172,17 +172,17 @@ Public Class SyncShoppe2GoStore : Inherits SmartSync
         ' Payment mappings need both versions at or above these values. Unlike the gate above,
         ' this one skips only this stage.
         If SmartUpdaterInfo.Instance().POSVersion >= "2021.3 Build 0003" And SmartUpdaterInfo.Instance().DynaModVersionWithHotfix >= "2021.3 Build 0000 Hotfix 0002" Then
-            Dim SELECTSCSC As New SmartCommand("SELECT * FROM AcShoppe2GoPayment")
-            Dim DTSCAC = SELECTSCSC.ExecuteDataTable(eRscMaster)
+            Dim PaymentCmd As New SmartCommand("SELECT * FROM AcShoppe2GoPayment")
+            Dim dtPayment = PaymentCmd.ExecuteDataTable(eRscMaster)
 
             If eRscMaster.Count = 0 Then
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
-                InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, DTSCAC.Rows.Count)
+                InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtPayment.Rows.Count)
                 ' There is no empty-result branch here. When the server has no rows, local
                 ' mappings stay as they are, and local rows missing from the server are never
                 ' deleted.
-                If DTSCAC.Rows.Count > 0 Then
-                    For Each drServerData As DataRow In DTSCAC.Rows
+                If dtPayment.Rows.Count > 0 Then
+                    For Each drServerData As DataRow In dtPayment.Rows
 
                         InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
 
@@ -191,22 +191,22 @@ Public Class SyncShoppe2GoStore : Inherits SmartSync
                         ' Upsert keyed on AcShoppe2GoPaymentID. The update also overwrites
                         ' CreateBy and CreateDate, so an existing local row takes on every column
                         ' from the server.
-                        Dim foo As New StringBuilder
-                        foo.AppendLine("IF NOT EXISTS (SELECT 1 FROM AcShoppe2GoPayment WHERE AcShoppe2GoPaymentID = @AcShoppe2GoPaymentID)")
-                        foo.AppendLine("BEGIN")
-                        foo.AppendLine("  INSERT INTO AcShoppe2GoPayment(AcShoppe2GoPaymentID, AcShoppe2GoPaymentDesc, Shoppe2GoPaymentCode, PaymentType, AcPaymentCode, CreateBy, CreateDate, EditBy, EditDate, Stamp)")
-                        foo.AppendLine("  VALUES(@AcShoppe2GoPaymentID, @AcShoppe2GoPaymentDesc, @Shoppe2GoPaymentCode, @PaymentType, @AcPaymentCode, @CreateBy, @CreateDate, @EditBy, @EditDate, @Stamp)")
-                        foo.AppendLine("END")
-                        foo.AppendLine("ELSE")
-                        foo.AppendLine("BEGIN")
-                        foo.AppendLine("  UPDATE AcShoppe2GoPayment ")
-                        foo.AppendLine("  SET AcShoppe2GoPaymentDesc = @AcShoppe2GoPaymentDesc, Shoppe2GoPaymentCode = @Shoppe2GoPaymentCode, PaymentType = @PaymentType, AcPaymentCode = @AcPaymentCode, CreateBy = @CreateBy, CreateDate = @CreateDate, EditBy = @EditBy, EditDate = @EditDate, Stamp = @Stamp ")
-                        foo.AppendLine("  WHERE AcShoppe2GoPaymentID = @AcShoppe2GoPaymentID")
-                        foo.AppendLine("END")
+                        Dim sbUpsert As New StringBuilder
+                        sbUpsert.AppendLine("IF NOT EXISTS (SELECT 1 FROM AcShoppe2GoPayment WHERE AcShoppe2GoPaymentID = @AcShoppe2GoPaymentID)")
+                        sbUpsert.AppendLine("BEGIN")
+                        sbUpsert.AppendLine("  INSERT INTO AcShoppe2GoPayment(AcShoppe2GoPaymentID, AcShoppe2GoPaymentDesc, Shoppe2GoPaymentCode, PaymentType, AcPaymentCode, CreateBy, CreateDate, EditBy, EditDate, Stamp)")
+                        sbUpsert.AppendLine("  VALUES(@AcShoppe2GoPaymentID, @AcShoppe2GoPaymentDesc, @Shoppe2GoPaymentCode, @PaymentType, @AcPaymentCode, @CreateBy, @CreateDate, @EditBy, @EditDate, @Stamp)")
+                        sbUpsert.AppendLine("END")
+                        sbUpsert.AppendLine("ELSE")
+                        sbUpsert.AppendLine("BEGIN")
+                        sbUpsert.AppendLine("  UPDATE AcShoppe2GoPayment ")
+                        sbUpsert.AppendLine("  SET AcShoppe2GoPaymentDesc = @AcShoppe2GoPaymentDesc, Shoppe2GoPaymentCode = @Shoppe2GoPaymentCode, PaymentType = @PaymentType, AcPaymentCode = @AcPaymentCode, CreateBy = @CreateBy, CreateDate = @CreateDate, EditBy = @EditBy, EditDate = @EditDate, Stamp = @Stamp ")
+                        sbUpsert.AppendLine("  WHERE AcShoppe2GoPaymentID = @AcShoppe2GoPaymentID")
+                        sbUpsert.AppendLine("END")
 
                         Dim InsCmd As New SqlCommand
                         InsCmd.CommandType = CommandType.Text
-                        InsCmd.CommandText = foo.ToString
+                        InsCmd.CommandText = sbUpsert.ToString
                         ' Using on the existing variable disposes InsCmd after each row.
                         Using InsCmd
                             With InsCmd
