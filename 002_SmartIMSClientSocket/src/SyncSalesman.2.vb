@@ -100,13 +100,13 @@ Public Class SyncSalesman : Inherits SmartSync
 
         ' Reads back the salesmen now stored for this location; this list drives both the push
         ' into AcSm and the stale-code deletion.
-        Dim CmdX As New SmartCommand("Exec pfSyncAcSalesmanSelect @AcLocationID#s")
-        CmdX.SetParameter("AcLocationID", AcLocationID)
-        Dim dtX As DataTable = CmdX.ExecuteDataTable(eRscMaster)
+        Dim cmdSelectAcSalesman As New SmartCommand("Exec pfSyncAcSalesmanSelect @AcLocationID#s")
+        cmdSelectAcSalesman.SetParameter("AcLocationID", AcLocationID)
+        Dim dtAcSalesman As DataTable = cmdSelectAcSalesman.ExecuteDataTable(eRscMaster)
 
         Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
-        Me.InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtX.Rows.Count)
-        For Each dr As DataRow In dtX.Rows
+        Me.InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtAcSalesman.Rows.Count)
+        For Each dr As DataRow In dtAcSalesman.Rows
             Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             System.Windows.Forms.Application.DoEvents()
 
@@ -135,20 +135,20 @@ Public Class SyncSalesman : Inherits SmartSync
 
         Dim sbDelete As New System.Text.StringBuilder
 
-        Dim cmdXDetail As New SmartSQLClientCommand("SELECT Code FROM AcSm")
-        Dim dtDetail As DataTable = cmdXDetail.ExecuteDataTable(eRscMaster)
+        Dim cmdSelectAcSm As New SmartSQLClientCommand("SELECT Code FROM AcSm")
+        Dim dtAcSm As DataTable = cmdSelectAcSm.ExecuteDataTable(eRscMaster)
 
 
         ' Stale codes are deleted only when every earlier step succeeded, so a failed or partial
-        ' read of dtX cannot wipe valid salesmen from AcSm.
+        ' read of dtAcSalesman cannot wipe valid salesmen from AcSm.
         If eRscMaster.Count = 0 Then
-            For Each dr As DataRow In dtDetail.Rows
+            For Each dr As DataRow In dtAcSm.Rows
 
                 Dim cmdCheck = New SmartCommand("AcSalesmanID = @Code#s")
                 cmdCheck.SetParameter("Code", dr("Code").ToString)
                 ' The filter is rendered through the same parameter substitution as the SQL
                 ' commands, so the code value is formatted for DataTable.Select.
-                Dim arrCheck() As DataRow = dtX.Select(cmdCheck.GenerateScript(cmdCheck.SQL, False))
+                Dim arrCheck() As DataRow = dtAcSalesman.Select(cmdCheck.GenerateScript(cmdCheck.SQL, False))
 
                 If arrCheck.Length = 0 Then
                     Dim cmdDelete = New SmartCommand("DELETE FROM AcSm Where Code = @Code#s")
