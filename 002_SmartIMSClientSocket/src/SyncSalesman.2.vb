@@ -299,10 +299,10 @@ Public Class SyncSalesman : Inherits SmartSync
             Dim FBinData As RemObjects.SDK.Types.Binary = SmartConnectionLib.Instance.SmartDynamicSQL.DownloadFile(FTargetDownloadFileID & ".zip")
 
             If FBinData IsNot Nothing Then
-                Using FDLGateFile = New IO.FileStream(FTargetDownloadDirectory & FTargetDownloadFileID & ".zip", IO.FileMode.Create, System.IO.FileAccess.Write)
-                    FBinData.SaveToStream(FDLGateFile)
-                    FDLGateFile.Flush()
-                    FDLGateFile.Close()
+                Using FFileStream = New IO.FileStream(FTargetDownloadDirectory & FTargetDownloadFileID & ".zip", IO.FileMode.Create, System.IO.FileAccess.Write)
+                    FBinData.SaveToStream(FFileStream)
+                    FFileStream.Flush()
+                    FFileStream.Close()
                 End Using
             End If
 
@@ -315,11 +315,11 @@ Public Class SyncSalesman : Inherits SmartSync
             Me.InvokeIfRequired_lblProgressStatus(lblProgressStatus, $"Unzip File...")
             System.Windows.Forms.Application.DoEvents()
 
-            Using zipGate = New ComponentSoft.Compression.Zip(FTargetDownloadDirectory & FTargetDownloadFileID & ".zip")
+            Using myZip = New ComponentSoft.Compression.Zip(FTargetDownloadDirectory & FTargetDownloadFileID & ".zip")
                 ' The "*.xml" mask limits extraction to XML entries.
                 Dim FTransferOptions As New ComponentSoft.IO.TransferOptions(False, True, True, "*.xml", 2, 1, True)
-                zipGate.ExtractAll(FTargetDownloadDirectory, FTransferOptions)
-                zipGate.Close()
+                myZip.ExtractAll(FTargetDownloadDirectory, FTransferOptions)
+                myZip.Close()
             End Using
 
             Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
