@@ -248,13 +248,13 @@ Public Class SyncCashSales
                 Dim sqlcmd2 As SmartSQLClientCommand = New SmartSQLClientCommand("Exec dbo.pfSyncAcCSDSelectByKey @DocumentNo#s")
                 sqlcmd2.SetParameter("DocumentNo", headerrow("DocumentNo").ToString)
                 Dim DtDetail As DataTable = sqlcmd2.ExecuteDataTable
-                Dim TotaItemlAmount As Decimal = 0
+                Dim TotalItemAmount As Decimal = 0
                 ' Compute returns DBNull when no detail row has a non-empty AcTaxID, and then the
                 ' total stays 0. It also stays 0 for sales without GST enabled. For example, items
                 ' of 40.00 with a tax ID and 10.00 without give 40.00.
                 If Not IsDBNull(DtDetail.Compute("SUM(ItemTotal)", "AcTaxID <> ''")) Then
                     If headerrow("IsEnableGST").ToString = "Y" Then
-                        TotaItemlAmount = DtDetail.Compute("SUM(ItemTotal)", "AcTaxID <> ''")
+                        TotalItemAmount = DtDetail.Compute("SUM(ItemTotal)", "AcTaxID <> ''")
                     End If
                 End If
 
@@ -276,7 +276,7 @@ Public Class SyncCashSales
                         ' adds service-charge GST; final adds the cent balance. Example: items
                         ' 100.00 and service charge 10.00 give 110.00. GST 6.00 plus 0.60 gives
                         ' 6.60. Net 116.58 with cent balance 0.02 gives 116.60.
-                        .SetParameter("AmountTaxable", Convert.ToDouble(TotaItemlAmount + AmountServiceChargeWithoutGSTAmount))
+                        .SetParameter("AmountTaxable", Convert.ToDouble(TotalItemAmount + AmountServiceChargeWithoutGSTAmount))
                         .SetParameter("AmountGST", Convert.ToDouble(AmountGST + AmountServiceChargeGSTAmount))
                         .SetParameter("AmountFinal", Convert.ToDouble(AmountNet + AmountCentBalance))
                         ' The sale record carries a fixed placeholder deposit date, an empty
