@@ -425,8 +425,7 @@ Partial Public Class SyncCashSales
 #End Region
 
     Private Function DoGetAccountNoByAcTaxID(ByVal paramAcTaxID As String) As String
-        Dim Result As String = String.Empty
-        Return Result
+        Return String.Empty
     End Function
 
 
