@@ -168,12 +168,12 @@ Public Class cli20060RestoreWizard
             Application.DoEvents()
             '========================================
             Dim oAcc As New SmartAccErrMsgList
-            Dim oCmdGetSectionAccCode As New SmartCommand("EXEC pfSyncPOS_GetRestorableRecordsByTable @AcClientSocketIDSyncPOS#s, @AcLocationIDSyncPOS#s, @AcTerminalIDSyncPOS#s, @TableName#s")
-            oCmdGetSectionAccCode.SetParameter("AcClientSocketIDSyncPOS", FAcClientSocketID)
-            oCmdGetSectionAccCode.SetParameter("AcLocationIDSyncPOS", FAcLocationID)
-            oCmdGetSectionAccCode.SetParameter("AcTerminalIDSyncPOS", FAcTerminalID)
-            oCmdGetSectionAccCode.SetParameter("TableName", strTargetTableName)
-            Dim dt As DataTable = oCmdGetSectionAccCode.ExecuteDataTable(oAcc)
+            Dim oCmdGetRestorableRecords As New SmartCommand("EXEC pfSyncPOS_GetRestorableRecordsByTable @AcClientSocketIDSyncPOS#s, @AcLocationIDSyncPOS#s, @AcTerminalIDSyncPOS#s, @TableName#s")
+            oCmdGetRestorableRecords.SetParameter("AcClientSocketIDSyncPOS", FAcClientSocketID)
+            oCmdGetRestorableRecords.SetParameter("AcLocationIDSyncPOS", FAcLocationID)
+            oCmdGetRestorableRecords.SetParameter("AcTerminalIDSyncPOS", FAcTerminalID)
+            oCmdGetRestorableRecords.SetParameter("TableName", strTargetTableName)
+            Dim dt As DataTable = oCmdGetRestorableRecords.ExecuteDataTable(oAcc)
 
 
             'Check error
