@@ -34,13 +34,13 @@ Public Class cli40050UploadOnly
         Application.DoEvents()
         Try
             Dim err As SmartAccErrMsgList = New SmartAccErrMsgList
-            Dim XCmd As New SmartCommand("SELECT a.SyncAutoRunInMinute,a.SyncAutoRunEnabled,a.AcClientSocketSyncID" &
+            Dim cmdGetSetting As New SmartCommand("SELECT a.SyncAutoRunInMinute,a.SyncAutoRunEnabled,a.AcClientSocketSyncID" &
                                          " FROM AcClientSocketSyncAs a" &
                                          " WHERE a.AcClientSocketID = @AcClientSocketID#s")
             ' This reads the socket ID from the cli00000 form's text box, so that form must
             ' already hold the ID.
-            XCmd.SetParameter("AcClientSocketID", My.Forms.cli00000.txtAcClientSocketID.Text)
-            Dim dt1 As DataTable = XCmd.ExecuteDataTable(err)
+            cmdGetSetting.SetParameter("AcClientSocketID", My.Forms.cli00000.txtAcClientSocketID.Text)
+            Dim dt1 As DataTable = cmdGetSetting.ExecuteDataTable(err)
 
             If err.Count > 0 Then
                 Throw New ApplicationException(String.Format("Exception Occured: {0}",
@@ -252,11 +252,11 @@ Public Class cli40050UploadOnly
 
                     End If
 
-                    Dim XCmd As New SmartCommand("Select 1 as rCount From AcClientSocket Where AcClientSocketID=@AcClientSocketID#s")
+                    Dim cmdCheckClientSocket As New SmartCommand("Select 1 as rCount From AcClientSocket Where AcClientSocketID=@AcClientSocketID#s")
                     Dim err As New SmartAccErrMsgList
 
-                    XCmd.SetParameter("AcClientSocketID", SmartClientEmbeddedDB.Instance.AcClientSocketID)
-                    Dim dt1 As DataTable = XCmd.ExecuteDataTable(err)
+                    cmdCheckClientSocket.SetParameter("AcClientSocketID", SmartClientEmbeddedDB.Instance.AcClientSocketID)
+                    Dim dt1 As DataTable = cmdCheckClientSocket.ExecuteDataTable(err)
                     If err.Count > 0 Then
                         Throw New ApplicationException(String.Format("Exception Occured: {0}", err.Text))
                     End If
