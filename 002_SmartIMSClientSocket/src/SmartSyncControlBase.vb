@@ -355,14 +355,14 @@ Public Class SmartSyncControlBase
     End Sub
 
     Private Sub btnProcessState_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnProcessState.Click
-        Using frmPicker As New cli20020ProcessLog
+        Using frmLog As New cli20020ProcessLog
             ' A failed run shows the raw log. Otherwise the success detail text is shown.
             If ProcessStatus = ProcessStatusEnum.Failed Then
-                frmPicker.mmLog.Text = ProcessLog.Text
+                frmLog.mmLog.Text = ProcessLog.Text
             Else
-                frmPicker.mmLog.Text = ProcessLogDetail
+                frmLog.mmLog.Text = ProcessLogDetail
             End If
-            frmPicker.ShowDialog()
+            frmLog.ShowDialog()
         End Using
     End Sub
 

@@ -464,13 +464,13 @@ Public Class SmartSyncControlBasePOSUpdate
     ''' shown.
     ''' </summary>
     Private Sub btnProcessState_Click(sender As Object, e As EventArgs) Handles btnProcessState.Click
-        Using X As New cli20020ProcessLog
+        Using frmLog As New cli20020ProcessLog
             If ProcessStatus = ProcessStatusEnum.Failed Then
-                X.mmLog.Text = ProcessLog.Text
+                frmLog.mmLog.Text = ProcessLog.Text
             Else
-                X.mmLog.Text = ProcessLogDetail
+                frmLog.mmLog.Text = ProcessLogDetail
             End If
-            X.ShowDialog()
+            frmLog.ShowDialog()
         End Using
     End Sub
     ''' <summary>
