@@ -17,11 +17,11 @@ Public Class SyncRazerRMS : Inherits SmartSync
     ''' </summary>
     Public Sub SynchronizeData(pbarMaster As ProgressBarControl, ByRef eRscMaster As SmartAccErrMsgList)
         SmartFileLogger.Instance.WriteToLog("Start", String.Format("Razer RMS Download ({0})", SyncProcessBatchID), "", "")
-        ' pCounterType is passed as the location ID for the enable check.
-        Dim pCounterType As String = SmartSQLClient.Instance.GetPOSCounterDownload()
+        ' The POS download counter is passed as the location ID for the enable check.
+        Dim strAcLocationID As String = SmartSQLClient.Instance.GetPOSCounterDownload()
         Dim cCheckRMSEnable As New SmartCommand("EXEC pfSyncAcClientSocketSyncCheckPointSelect @AcLocationID#s, @AcClientSocketID#s, @AcClientSocketSyncID#s, @CheckPointTaskID#s")
         With cCheckRMSEnable
-            .SetParameter("AcLocationID", pCounterType)
+            .SetParameter("AcLocationID", strAcLocationID)
             .SetParameter("AcClientSocketID", AcClientSocketID)
             .SetParameter("AcClientSocketSyncID", AcClientSocketSyncID)
             .SetParameter("CheckPointTaskID", "RazerRMS")
