@@ -76,8 +76,8 @@ Public Class SyncXilnexSalesSubmit
                                                      " where IsNull(XilnexDocumentNo,'') = '' and IsNull(ResponseStatus,'') = '' ")
             Dim dtSales As DataTable = sqlCmd.ExecuteDataTable(eRsc)
 
-            For Each dt As DataRow In dtSales.Rows
-                xilnexApiProcessManager.XilnexSalesSubmit(dt.Item("DocumentNo").ToString)
+            For Each dr As DataRow In dtSales.Rows
+                xilnexApiProcessManager.XilnexSalesSubmit(dr.Item("DocumentNo").ToString)
             Next
         Catch ex As Exception
             ' An exception ends this loop, so rows after the failing one are not sent in this run;
@@ -96,8 +96,8 @@ Public Class SyncXilnexSalesSubmit
             Dim sqlCmd As New SmartSQLClientCommand("Select * from AcXilnexVoucherSubmit where IsNull(SubmitStatus,'') = '' ")
             Dim dtMaster As DataTable = sqlCmd.ExecuteDataTable(eRsc)
 
-            For Each dt As DataRow In dtMaster.Rows
-                xilnexApiProcessManager.XilnexVoucherSubmit(dt.Item("DocumentNo").ToString)
+            For Each dr As DataRow In dtMaster.Rows
+                xilnexApiProcessManager.XilnexVoucherSubmit(dr.Item("DocumentNo").ToString)
             Next
         Catch ex As Exception
             eRscDetl.Add(ex.ToString)
@@ -115,8 +115,8 @@ Public Class SyncXilnexSalesSubmit
             Dim sqlCmd As New SmartSQLClientCommand("Select * from AcXilnexShipmentSubmit where IsNull(SubmitStatus,'') = '' ")
             Dim dtMaster As DataTable = sqlCmd.ExecuteDataTable(eRsc)
 
-            For Each dt As DataRow In dtMaster.Rows
-                xilnexApiProcessManager.XilnexShipmentSubmit(dt.Item("Documentno").ToString())
+            For Each dr As DataRow In dtMaster.Rows
+                xilnexApiProcessManager.XilnexShipmentSubmit(dr.Item("Documentno").ToString())
             Next
         Catch ex As Exception
             eRscDetl.Add(ex.ToString)
@@ -135,8 +135,8 @@ Public Class SyncXilnexSalesSubmit
             Dim sqlCmd As New SmartSQLClientCommand(" Select *  from AcXilnexDepositSalesSubmit  where isNUll(XilnexDepositDocumentno,'') = '' ")
             Dim dtMaster As DataTable = sqlCmd.ExecuteDataTable(eRsc)
 
-            For Each dt As DataRow In dtMaster.Rows
-                xilnexApiProcessManager.XilnexSalesOrderSubmit(dt.Item("Documentno").ToString())
+            For Each dr As DataRow In dtMaster.Rows
+                xilnexApiProcessManager.XilnexSalesOrderSubmit(dr.Item("Documentno").ToString())
             Next
         Catch ex As Exception
             eRscDetl.Add(ex.ToString)
@@ -157,8 +157,8 @@ Public Class SyncXilnexSalesSubmit
                                                     " and isnull(axss.xilnexdocumentno,'') = '' ")
             Dim dtMaster As DataTable = sqlCmd.ExecuteDataTable(eRsc)
 
-            For Each dt As DataRow In dtMaster.Rows
-                xilnexApiProcessManager.XilnexSalesOrderUpdate(dt.Item("HoldSalesNo").ToString(), dt.Item("Documentno").ToString())
+            For Each dr As DataRow In dtMaster.Rows
+                xilnexApiProcessManager.XilnexSalesOrderUpdate(dr.Item("HoldSalesNo").ToString(), dr.Item("Documentno").ToString())
             Next
         Catch ex As Exception
             eRscDetl.Add(ex.ToString)
@@ -176,8 +176,8 @@ Public Class SyncXilnexSalesSubmit
                                                       " where IsToRefundDeposit = 'Y' and isNUll(RefundReceiptNo,'') = '' ")
             Dim dtMaster As DataTable = sqlCmd.ExecuteDataTable(eRsc)
 
-            For Each dt As DataRow In dtMaster.Rows
-                xilnexApiProcessManager.XilnexSalesOrderCancel(dt.Item("Documentno").ToString())
+            For Each dr As DataRow In dtMaster.Rows
+                xilnexApiProcessManager.XilnexSalesOrderCancel(dr.Item("Documentno").ToString())
             Next
         Catch ex As Exception
             eRscDetl.Add(ex.ToString)
