@@ -454,10 +454,10 @@ Public Class SmartCommand
         Try
             Dim eRscLocal As New SmartAccErrMsgList
             myServerCon = New SmartConnectionServerLib(SmartConnectionLib.Instance.ServerURL, SmartConnectionLib.Instance.ServiceName, SmartClientEmbeddedDB.Instance.LastUserName, SmartClientEmbeddedDB.Instance.LastPassword, SmartClientEmbeddedDB.Instance.LastDatabaseName)
-            Dim lextAlt As String = String.Empty
-            lextAlt = myServerCon.DBExecuteSQLWithExceptionMsg(Me.SQL)
-            If lextAlt <> String.Empty Then
-                eRscLocal.Add(lextAlt)
+            Dim strExceptionMsg As String = String.Empty
+            strExceptionMsg = myServerCon.DBExecuteSQLWithExceptionMsg(Me.SQL)
+            If strExceptionMsg <> String.Empty Then
+                eRscLocal.Add(strExceptionMsg)
             End If
             If eRscLocal.Count > 0 Then
                 eRsc.Add(eRscLocal.Text)
