@@ -111,20 +111,20 @@ Partial Public Class SyncPOSDataBackup
                     If lerscResult.Count > 0 Then erscMaster.Add(lerscResult.Text)
 
                     If lerscResult.Count = 0 Then
-                        Dim ldtReader As New SqlClient.SqlCommand
-                        With ldtReader
+                        Dim lcmmdUpdate As New SqlClient.SqlCommand
+                        With lcmmdUpdate
                             .CommandType = CommandType.Text
                             ' The local flag takes GETDATE() from the local database, while the
                             ' server copy got this machine's Now. The two times can differ.
                             .CommandText = "UPDATE AcAuditTrailD SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE RecordID = @RecordID "
-                            Using sqlDa As SqlClient.SqlCommand = ldtReader
+                            Using sqlCmd As SqlClient.SqlCommand = lcmmdUpdate
                                 ' RecordID must convert to a 64-bit integer to match BigInt. A
                                 ' null or non-numeric value throws and is caught below.
-                                sqlDa.Parameters.Add("@RecordID", SqlDbType.BigInt).Value = Convert.ToInt64(ldrTemp("RecordID"))
+                                sqlCmd.Parameters.Add("@RecordID", SqlDbType.BigInt).Value = Convert.ToInt64(ldrTemp("RecordID"))
                                 ' .Result blocks until the local update finishes, so each row's
                                 ' flag is written before the next row starts. Errors returned by
                                 ' the client land in lerscResult and are copied into erscMaster.
-                                lerscResult = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlDa).Result
+                                lerscResult = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd).Result
                                 If lerscResult.Count > 0 Then erscMaster.Add(lerscResult.Text)
                             End Using
                         End With
@@ -223,13 +223,13 @@ Partial Public Class SyncPOSDataBackup
                     If lerscResult.Count > 0 Then erscMaster.Add(lerscResult.Text)
 
                     If lerscResult.Count = 0 Then
-                        Dim ldtReader As New SqlClient.SqlCommand
-                        With ldtReader
+                        Dim lcmmdUpdate As New SqlClient.SqlCommand
+                        With lcmmdUpdate
                             .CommandType = CommandType.Text
                             .CommandText = "UPDATE AcAuditTrailM SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE RecordID = @RecordID "
-                            Using sqlDa As SqlClient.SqlCommand = ldtReader
-                                sqlDa.Parameters.Add("@RecordID", SqlDbType.BigInt).Value = Convert.ToInt64(ldrTemp("RecordID"))
-                                lerscResult = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlDa).Result
+                            Using sqlCmd As SqlClient.SqlCommand = lcmmdUpdate
+                                sqlCmd.Parameters.Add("@RecordID", SqlDbType.BigInt).Value = Convert.ToInt64(ldrTemp("RecordID"))
+                                lerscResult = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd).Result
                                 If lerscResult.Count > 0 Then erscMaster.Add(lerscResult.Text)
                             End Using
                         End With
@@ -325,14 +325,14 @@ Partial Public Class SyncPOSDataBackup
                     If lerscResult.Count > 0 Then erscMaster.Add(lerscResult.Text)
 
                     If lerscResult.Count = 0 Then
-                        Dim ldtReader As New SqlClient.SqlCommand
-                        With ldtReader
+                        Dim lcmmdUpdate As New SqlClient.SqlCommand
+                        With lcmmdUpdate
                             .CommandType = CommandType.Text
                             ' Cash count headers are matched by DocumentNo alone.
                             .CommandText = "UPDATE AcCshCnt SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE DocumentNo = @DocumentNo "
-                            Using sqlDa As SqlClient.SqlCommand = ldtReader
-                                sqlDa.Parameters.Add("@DocumentNo", SqlDbType.NVarChar).Value = ldrTemp("DocumentNo").ToString
-                                lerscResult = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlDa).Result
+                            Using sqlCmd As SqlClient.SqlCommand = lcmmdUpdate
+                                sqlCmd.Parameters.Add("@DocumentNo", SqlDbType.NVarChar).Value = ldrTemp("DocumentNo").ToString
+                                lerscResult = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd).Result
                                 If lerscResult.Count > 0 Then erscMaster.Add(lerscResult.Text)
                             End Using
                         End With
@@ -430,18 +430,18 @@ Partial Public Class SyncPOSDataBackup
                     If lerscResult.Count > 0 Then erscMaster.Add(lerscResult.Text)
 
                     If lerscResult.Count = 0 Then
-                        Dim ldtReader As New SqlClient.SqlCommand
-                        With ldtReader
+                        Dim lcmmdUpdate As New SqlClient.SqlCommand
+                        With lcmmdUpdate
                             .CommandType = CommandType.Text
                             ' Detail rows are matched by document and item number together.
                             ' DocumentNo alone would flag every line of the document.
                             .CommandText = "UPDATE AcCshCntD SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE DocumentNo = @DocumentNo AND ItemNo = @ItemNo "
-                            Using sqlDa As SqlClient.SqlCommand = ldtReader
-                                sqlDa.Parameters.Add("@DocumentNo", SqlDbType.NVarChar).Value = ldrTemp("DocumentNo").ToString
+                            Using sqlCmd As SqlClient.SqlCommand = lcmmdUpdate
+                                sqlCmd.Parameters.Add("@DocumentNo", SqlDbType.NVarChar).Value = ldrTemp("DocumentNo").ToString
                                 ' ItemNo must convert to a 32-bit integer to match Int. A null
                                 ' value throws and is caught below.
-                                sqlDa.Parameters.Add("@ItemNo", SqlDbType.Int).Value = Convert.ToInt32(ldrTemp("ItemNo"))
-                                lerscResult = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlDa).Result
+                                sqlCmd.Parameters.Add("@ItemNo", SqlDbType.Int).Value = Convert.ToInt32(ldrTemp("ItemNo"))
+                                lerscResult = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd).Result
                                 If lerscResult.Count > 0 Then erscMaster.Add(lerscResult.Text)
                             End Using
                         End With
@@ -537,13 +537,13 @@ Partial Public Class SyncPOSDataBackup
                     If lerscResult.Count > 0 Then erscMaster.Add(lerscResult.Text)
 
                     If lerscResult.Count = 0 Then
-                        Dim ldtReader As New SqlClient.SqlCommand
-                        With ldtReader
+                        Dim lcmmdUpdate As New SqlClient.SqlCommand
+                        With lcmmdUpdate
                             .CommandType = CommandType.Text
                             .CommandText = "UPDATE AcCshInOut SET IsBackupSync = 'Y', BackupSyncDate = GETDATE() WHERE DocumentNo = @DocumentNo "
-                            Using sqlDa As SqlClient.SqlCommand = ldtReader
-                                sqlDa.Parameters.Add("@DocumentNo", SqlDbType.NVarChar).Value = ldrTemp("DocumentNo").ToString
-                                lerscResult = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlDa).Result
+                            Using sqlCmd As SqlClient.SqlCommand = lcmmdUpdate
+                                sqlCmd.Parameters.Add("@DocumentNo", SqlDbType.NVarChar).Value = ldrTemp("DocumentNo").ToString
+                                lerscResult = SmartSQLClient.Instance.ExecuteNonQueryAsync(sqlCmd).Result
                                 If lerscResult.Count > 0 Then erscMaster.Add(lerscResult.Text)
                             End Using
                         End With
