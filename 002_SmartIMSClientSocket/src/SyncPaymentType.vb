@@ -15,9 +15,9 @@ Public Class SyncPaymentType : Inherits SmartSync
         SmartFileLogger.Instance.WriteToLog("Start", String.Format("{0} ({1})", "Payment Type Download", SyncProcessBatchID))
 
         ' dtServerData is kept after the upsert loop because the deletion pass checks against it.
-        Dim octmd As New SmartCommand("Exec pfSyncAcPaymentSelect @AcLocationID#s")
-        octmd.SetParameter("AcLocationID", SmartSQLClient.Instance.GetPOSCounterDownload)
-        dtServerData = octmd.ExecuteDataTable(eRscMaster)
+        Dim oCmdSelect As New SmartCommand("Exec pfSyncAcPaymentSelect @AcLocationID#s")
+        oCmdSelect.SetParameter("AcLocationID", SmartSQLClient.Instance.GetPOSCounterDownload)
+        dtServerData = oCmdSelect.ExecuteDataTable(eRscMaster)
 
         InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
         InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtServerData.Rows.Count)
