@@ -146,8 +146,7 @@ Public Class cli20060RestoreWizard
         Dim lcIndex As Integer = 1
         ' The maximum is the number of process rows. The position is raised before each fetch, so
         ' it reaches the maximum on the last table.
-        Dim lcRecordCount As Integer = dsMaster.Tables(FTableAcRestoreProcessD).Rows.Count
-        pbarMaster.Properties.Maximum = lcRecordCount
+        pbarMaster.Properties.Maximum = dsMaster.Tables(FTableAcRestoreProcessD).Rows.Count
         pbarMaster.Position = 0
 
         FIsValidToRestore = True

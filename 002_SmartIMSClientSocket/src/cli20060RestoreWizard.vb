@@ -150,8 +150,7 @@ Public Class cli20060RestoreWizard
         Dim oCounter As Integer = 1
 
         ' The bar counts tables, not records. For example, 12 detail rows give a range of 0 to 12.
-        Dim TotalCount As Integer = dsMaster.Tables(FTableAcRestoreProcessD).Rows.Count
-        pbarMaster.Properties.Maximum = TotalCount
+        pbarMaster.Properties.Maximum = dsMaster.Tables(FTableAcRestoreProcessD).Rows.Count
         pbarMaster.Position = 0
         ' Starts True, and any single table whose fetch reports an error turns it False for the
         ' whole run.
