@@ -155,9 +155,9 @@ Public Class SyncGrabMartOrder
                 dtServerData = New DataTable
             End If
             GrabSyncLogger.Log("GrabMart", SyncProcessBatchID, String.Format("FOUND {0} Failed order(s){1}", dtServerData.Rows.Count, If(dtServerData.Rows.Count > 0, ": " & GrabSyncLogger.JoinColumn(dtServerData, "OrderId"), "")))
-            Dim intMaxProcessCount As Integer = CType(dtServerData.Rows.Count, Integer)
+            Dim intMaxProcessCount As Integer = dtServerData.Rows.Count
             Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
-            Me.InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, CType(intMaxProcessCount, Integer))
+            Me.InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, intMaxProcessCount)
 
             SmartFileLogger.Instance.WriteToLog(String.Format("Start GrabMart Order ({0}) records", dtServerData.Rows.Count.ToString()), String.Format("{0} ({1})", "Grab Mart Order Upload", SyncProcessBatchID), "", "")
             SmartDBLogger.Instance.WriteToLog(String.Format("Start GrabMart Order ({0}) records", dtServerData.Rows.Count.ToString()), String.Format("{0} ({1})", "Grab Mart Order Upload", SyncProcessBatchID), Me.AcClientSocketSyncID, Me.SyncProcessBatchID, False)
@@ -168,7 +168,7 @@ Public Class SyncGrabMartOrder
                 Dim intCntModifiers As Integer = 0
                 ' The bar advances before the order is processed, so skipped and failed orders
                 ' are counted too.
-                Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, CType(pbarMaster.Position + 1, Integer))
+                Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
                 Application.DoEvents()
 
                 'Push the order and its items/modifiers from server to POS, atomically
