@@ -363,8 +363,7 @@ Public Class SmartSQLClient
         ' GetPOSCounterUpload runs a query of its own here, so this method makes two round trips.
         objCommand.SetParameter("AcLocationID", GetPOSCounterUpload)
         Dim dtResult As DataTable = objCommand.ExecuteDataTable(objErrMsgList)
-        Dim strReturnValue As String = dtResult.Rows(0).Item(0).ToString
-        Return strReturnValue
+        Return dtResult.Rows(0).Item(0).ToString
     End Function
 
     ''' <summary>
@@ -376,8 +375,7 @@ Public Class SmartSQLClient
         Dim objCommand As New SmartCommand("Select AcLocationID From AcClientSocket WHERE AcClientSocketID = @AcClientSocketID#s")
         objCommand.SetParameter("AcClientSocketID", strAcClientSocketID)
         Dim dtResult As DataTable = objCommand.ExecuteDataTable(objErrMsgList)
-        Dim strReturnValue As String = dtResult.Rows(0).Item(0).ToString
-        Return strReturnValue
+        Return dtResult.Rows(0).Item(0).ToString
     End Function
 
     ''' <summary>

@@ -1466,8 +1466,7 @@ Public Class SyncPOSUpdate : Inherits SmartSync
     End Enum
     Function ConvertBytes(ByVal bytes As Long, ByVal convertTo As convTo) As Double
         If [Enum].IsDefined(GetType(convTo), convertTo) Then
-            Dim result As Double = bytes / (1024 ^ convertTo)
-            Return result
+            Return bytes / (1024 ^ convertTo)
         Else
             Return -1
         End If
