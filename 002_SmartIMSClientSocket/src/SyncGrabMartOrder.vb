@@ -31,7 +31,7 @@ Public Class SyncGrabMartOrder
         ' Each order is pushed in its own transaction, and a failure is logged and counted for
         ' that order alone. An exception outside the per-order guards ends the run, with the
         ' counts reached so far logged.
-        Dim swSW As System.Diagnostics.Stopwatch = System.Diagnostics.Stopwatch.StartNew()
+        Dim swOverall As System.Diagnostics.Stopwatch = System.Diagnostics.Stopwatch.StartNew()
         Dim intCntOK As Integer = 0
         Dim intCntFailed As Integer = 0
         Dim intCntSkipped As Integer = 0
@@ -516,7 +516,7 @@ Public Class SyncGrabMartOrder
                 NotifyPOSForNewGrabMartOrders(lstNudgeOrderMIds)
             End If
 
-            GrabSyncLogger.Log("GrabMart", SyncProcessBatchID, String.Format("END | found={0} ok={1} failed={2} skipped={3} elapsedMs={4}", dtServerData.Rows.Count, intCntOK, intCntFailed, intCntSkipped, swSW.ElapsedMilliseconds))
+            GrabSyncLogger.Log("GrabMart", SyncProcessBatchID, String.Format("END | found={0} ok={1} failed={2} skipped={3} elapsedMs={4}", dtServerData.Rows.Count, intCntOK, intCntFailed, intCntSkipped, swOverall.ElapsedMilliseconds))
             If eRscMaster.Count > 0 Then
                 SmartFileLogger.Instance.WriteToLog(String.Format("End Grab Mart Order {0}{1}", vbCrLf, eRscMaster.Text), String.Format("{0} ({1})", "Grab Mart Order Upload", SyncProcessBatchID), "", "")
                 SmartDBLogger.Instance.WriteToLog(String.Format("End Grab Mart Order {0}{1}", vbCrLf, eRscMaster.Text), String.Format("{0} ({1})", "Grab Mart Order Upload", SyncProcessBatchID), Me.AcClientSocketSyncID, Me.SyncProcessBatchID, False)
@@ -529,7 +529,7 @@ Public Class SyncGrabMartOrder
             ' An exception here leaves the orders not yet processed untouched on the server.
             ' They are picked up on the next run.
             eRscMaster.Add(ex.Message)
-            GrabSyncLogger.Log("GrabMart", SyncProcessBatchID, String.Format("END WITH EXCEPTION | ok={0} failed={1} skipped={2} elapsedMs={3} | {4}", intCntOK, intCntFailed, intCntSkipped, swSW.ElapsedMilliseconds, GrabSyncLogger.OneLine(ex.ToString())))
+            GrabSyncLogger.Log("GrabMart", SyncProcessBatchID, String.Format("END WITH EXCEPTION | ok={0} failed={1} skipped={2} elapsedMs={3} | {4}", intCntOK, intCntFailed, intCntSkipped, swOverall.ElapsedMilliseconds, GrabSyncLogger.OneLine(ex.ToString())))
             If eRscMaster.Count > 0 Then
                 SmartFileLogger.Instance.WriteToLog(String.Format("End{0}{1}", vbCrLf, eRscMaster.Text), String.Format("{0} ({1})", "Grab Mart Order Upload", SyncProcessBatchID), "", "")
                 SmartDBLogger.Instance.WriteToLog(String.Format("End{0}{1}", vbCrLf, eRscMaster.Text), String.Format("{0} ({1})", "Grab Mart Order Upload", SyncProcessBatchID), Me.AcClientSocketSyncID, Me.SyncProcessBatchID, False)
