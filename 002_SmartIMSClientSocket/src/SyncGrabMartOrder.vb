@@ -452,15 +452,15 @@ Public Class SyncGrabMartOrder
                     ' The Stamp and 'Failed' conditions make this update a no-op when the
                     ' server row changed after it was selected. IsNull(Stamp, 0) matches the 0
                     ' sent below for a NULL Stamp.
-                    Dim strSubmitting As String = "Where AcGrabMartOrderMId=@AcGrabMartOrderMId#s And OrderId=@OrderId#s And SubmitToPosStatus='Failed' And IsNull(Stamp, 0)=@Stamp#n "
+                    Dim strWhereStillFailed As String = "Where AcGrabMartOrderMId=@AcGrabMartOrderMId#s And OrderId=@OrderId#s And SubmitToPosStatus='Failed' And IsNull(Stamp, 0)=@Stamp#n "
                     Dim scmdUpdate As SmartCommand
                     If blnHasPOSResponseMessage Then
                         ' NullIf turns an empty history into NULL, so no leading line break is
                         ' added. Example: '' becomes 'line', and 'a' becomes 'a' + CRLF +
                         ' 'line'.
-                        scmdUpdate = New SmartCommand("Update AcGrabMartOrderM Set SubmitToPosStatus='Success', POSResponseMessage = IsNull(NullIf(POSResponseMessage, N'') + Char(13) + Char(10), N'') + @POSResponseLine#s " & strSubmitting)
+                        scmdUpdate = New SmartCommand("Update AcGrabMartOrderM Set SubmitToPosStatus='Success', POSResponseMessage = IsNull(NullIf(POSResponseMessage, N'') + Char(13) + Char(10), N'') + @POSResponseLine#s " & strWhereStillFailed)
                     Else
-                        scmdUpdate = New SmartCommand("Update AcGrabMartOrderM Set SubmitToPosStatus='Success' " & strSubmitting)
+                        scmdUpdate = New SmartCommand("Update AcGrabMartOrderM Set SubmitToPosStatus='Success' " & strWhereStillFailed)
                     End If
                     scmdUpdate.SetParameter("AcGrabMartOrderMId", drData("AcGrabMartOrderMId").ToString())
                     scmdUpdate.SetParameter("OrderId", drData("OrderId").ToString())
