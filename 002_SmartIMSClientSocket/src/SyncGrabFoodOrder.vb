@@ -39,7 +39,7 @@ Public Class SyncGrabFoodOrder
         Dim iOrderSkipped As Integer = 0
         Dim sGrabFoodStoreID As String    ' GrabFood store ID mapped to the POS company and location
         Dim sAcTerminalID As String       ' terminal restriction from pfGetGrabFoodStoreID
-        Dim bGetTerminalRestriction As Boolean    ' this POS has the terminal the store is assigned to
+        Dim bTerminalOnPOS As Boolean    ' this POS has the terminal the store is assigned to
         Try
             ''Use DynaMod 2026.2 Build 0000
             If SmartUpdaterInfo.Instance.POSVersion >= "2026.2 Build 0000" And SmartUpdaterInfo.Instance.DynaModVersion >= "2026.2 Build 0000" Then
@@ -59,7 +59,7 @@ Public Class SyncGrabFoodOrder
             Application.DoEvents()
 
             Dim sUpCounter As String = SmartSQLClient.Instance.GetPOSCounterUpload()
-            Dim sSaCounter As String = SmartSQLClient.Instance.GetPOSCounterCompanyUpload()
+            Dim sUpCounterCompany As String = SmartSQLClient.Instance.GetPOSCounterCompanyUpload()
             ' This gate also decides whether the store lookup can report a terminal assignment
             ' at all. Below this hotfix, sAcTerminalID always stays empty and any terminal
             ' syncs.
@@ -72,7 +72,7 @@ Public Class SyncGrabFoodOrder
             Else
                 scmdGrabFoodStoreID = New SmartCommand("Exec dbo.pfGetGrabFoodStoreID @AcCompanyID#s, @AcLocationID#s")
             End If
-            scmdGrabFoodStoreID.SetParameter("AcCompanyID", sSaCounter)
+            scmdGrabFoodStoreID.SetParameter("AcCompanyID", sUpCounterCompany)
             scmdGrabFoodStoreID.SetParameter("AcLocationID", sUpCounter)
             Dim dtGrabFoodStoreID As System.Data.DataTable = scmdGrabFoodStoreID.ExecuteDataTable(eRscMaster)
 
@@ -96,7 +96,7 @@ Public Class SyncGrabFoodOrder
             ' The terminal check applies only when the store is assigned to a terminal. An
             ' empty assignment lets every terminal sync this store.
             If sAcTerminalID <> "" Then
-                bGetTerminalRestriction = False
+                bTerminalOnPOS = False
                 Dim sPOSTerminals As String = ""
                 Dim erPOSTerminal As New SmartAccErrMsgList
                 Dim dtPOSTerminal As System.Data.DataTable = Nothing
@@ -106,7 +106,7 @@ Public Class SyncGrabFoodOrder
                 Catch ex As System.Exception
                     erPOSTerminal.Add(ex.Message)
                 End Try
-                ' If SysTerminalSetting cannot be read, bGetTerminalRestriction stays False
+                ' If SysTerminalSetting cannot be read, bTerminalOnPOS stays False
                 ' and the sync is skipped. A failed read is treated the same as no matching
                 ' terminal.
                 If dtPOSTerminal IsNot Nothing AndAlso erPOSTerminal.Count = 0 Then
@@ -115,7 +115,7 @@ Public Class SyncGrabFoodOrder
                         ' both sides.
                         If Not IsDBNull(drTerminal("Terminal")) AndAlso
                            String.Equals(drTerminal("Terminal").ToString().Trim(), sAcTerminalID, StringComparison.OrdinalIgnoreCase) Then
-                            bGetTerminalRestriction = True
+                            bTerminalOnPOS = True
                             Exit For
                         End If
                     Next
@@ -124,7 +124,7 @@ Public Class SyncGrabFoodOrder
                     sPOSTerminals = "SysTerminalSetting read failed: " & GrabSyncLogger.OneLine(erPOSTerminal.Text)
                 End If
 
-                If bGetTerminalRestriction = False Then
+                If bTerminalOnPOS = False Then
                     ' if the IsCheckTerminal filter is active and this terminal is not allowed to execute this GrabFoodStoreID, location will not be synced
                     GrabSyncLogger.Log("GrabFood", SyncProcessBatchID,
                                        $"SKIP | ClientSocket={SmartClientEmbeddedDB.Instance().AcClientSocketID} | " &
@@ -136,15 +136,15 @@ Public Class SyncGrabFoodOrder
             End If
 
             GrabSyncLogger.Log("GrabFood", SyncProcessBatchID,
-                               $"START | ClientSocket={SmartClientEmbeddedDB.Instance().AcClientSocketID} UpCounter={sUpCounter} Company={sSaCounter}" &
+                               $"START | ClientSocket={SmartClientEmbeddedDB.Instance().AcClientSocketID} UpCounter={sUpCounter} Company={sUpCounterCompany}" &
                                $" -> GrabFoodStoreID={If(String.IsNullOrEmpty(sGrabFoodStoreID), "(none)", sGrabFoodStoreID)} | POS DB={GrabSyncLogger.DescribePOSDatabase()}")
             If bCanGetTerminalRestriction = False Then
                 GrabSyncLogger.Log("GrabFood", SyncProcessBatchID,
                                    $"WARNING | DynaMod {SmartUpdaterInfo.Instance().DynaModVersionWithHotfix} is older than 2026.2 Build 0000 Hotfix 0006 " &
                                    "(no @IsCheckTerminal on pfGetGrabFoodStoreID) - store terminal assignment ignored, any terminal syncs")
             End If
-            ''The sProc here for the version behind 2026.2 are wrong.sProc name is AddNewUpdateExists at dynamod
-            Dim sProc = If(SmartUpdaterInfo.Instance.POSVersion >= "2026.2 Build 0003", "AddNewUpdateExists", "AddNewUpdateExits")
+            ''The sProcSuffix here for the version behind 2026.2 are wrong.sProcSuffix name is AddNewUpdateExists at dynamod
+            Dim sProcSuffix = If(SmartUpdaterInfo.Instance.POSVersion >= "2026.2 Build 0003", "AddNewUpdateExists", "AddNewUpdateExits")
 
             ' Extra mappings are only logged. sGrabFoodStoreID was already taken from the
             ' first row.
@@ -192,9 +192,9 @@ Public Class SyncGrabFoodOrder
                 _sbScript.AppendLine("BEGIN TRAN POS_GRAB_FOOD_ORDER")
 
                 Dim _sbCmdOrder As New StringBuilder
-                ' The procedure name is the table prefix plus sProc. Items and modifiers use
+                ' The procedure name is the table prefix plus sProcSuffix. Items and modifiers use
                 ' the same suffix, so all three follow the POS version chosen for the header.
-                _sbCmdOrder.Append("Exec dbo.pfSyncAcGrabFoodOrderM" & sProc & " @AcGrabFoodOrderMId#s, @OrderId#s, @ShortOrderNumber#s, @MerchantID#s, @PartnerMerchantID#s, @PaymentType#s, @OrderStatus#s, @GrabOrderState#s, @Cutlery#s, @OrderTime#t ")
+                _sbCmdOrder.Append("Exec dbo.pfSyncAcGrabFoodOrderM" & sProcSuffix & " @AcGrabFoodOrderMId#s, @OrderId#s, @ShortOrderNumber#s, @MerchantID#s, @PartnerMerchantID#s, @PaymentType#s, @OrderStatus#s, @GrabOrderState#s, @Cutlery#s, @OrderTime#t ")
                 _sbCmdOrder.Append(" ,@SubmitTime#t, @CompleteTime#t, @ScheduledTime#t, @CurrencyCode#s, @CurrencySymbol#s, @CurrencyExponent#n, @FeatureFlagOrderAcceptType#s, @FeatureFlagOrderType#s, @FeatureFlagIsMexEditOrder#s, @Subtotal#n ")
                 _sbCmdOrder.Append(" ,@Tax#n, @MerchantChargeFee#n, @GrabFundPromo#n, @MerchantFundPromo#n, @BasketPromo#n, @DeliveryFee#n, @EaterPayment#n, @DineInTableId#s, @DineInEaterCount#n, @ReceiverName#s ")
                 _sbCmdOrder.Append(" ,@ReceiverPhones#s, @ReceiverAddress#s, @ReceiverPostcode#s, @ReceiverLatitude#s, @ReceiverLongitude#s, @ReceiverUnitNumber#s, @ReceiverDeliveryInstruction#s, @ReceiverPoiSource#s, @ReceiverPoiID#s, @AllowChange#s ")
@@ -362,7 +362,7 @@ Public Class SyncGrabFoodOrder
                 End If
                 For Each drDataItem As System.Data.DataRow In dtDataItem.Rows
                     Dim _sbCmdOrderItem = New StringBuilder
-                    _sbCmdOrderItem.Append("Exec dbo.pfSyncAcGrabFoodOrderItem" & sProc & " @AcGrabFoodOrderItemId#s,@AcGrabFoodOrderMId#s,@OrderId#s,@AcGrabFoodItemID#s,@GrabFoodItemID#s,@AcStockID#s,@AcStockUOMID#s,@ItemNo#n,@ItemStatus#s,@OriQuantity#n,@Quantity#n, ")
+                    _sbCmdOrderItem.Append("Exec dbo.pfSyncAcGrabFoodOrderItem" & sProcSuffix & " @AcGrabFoodOrderItemId#s,@AcGrabFoodOrderMId#s,@OrderId#s,@AcGrabFoodItemID#s,@GrabFoodItemID#s,@AcStockID#s,@AcStockUOMID#s,@ItemNo#n,@ItemStatus#s,@OriQuantity#n,@Quantity#n, ")
                     _sbCmdOrderItem.Append("@Price#n,@Tax#n,@Specifications#s ")
                     Dim cmdOrderItem As New SmartSQLClientCommand(_sbCmdOrderItem.ToString())
                     With cmdOrderItem
@@ -416,7 +416,7 @@ Public Class SyncGrabFoodOrder
 
                 For Each drDataItemModifier As System.Data.DataRow In dtDataItemModifier.Rows
                     Dim _sbCmdOrderItemModifier = New StringBuilder
-                    _sbCmdOrderItemModifier.Append("Exec dbo.pfSyncAcGrabFoodOrderItemModifier" & sProc & " @AcGrabFoodOrderItemModifierId#s, @AcGrabFoodOrderMId#s, @OrderId#s, @AcGrabFoodOrderItemId#s, @ItemNo#s, @AcGrabFoodModifierItemId#s, @AcStockID#s, @AcStockUOMID#s, @Quantity#s, @Price#n, @Tax#n ")
+                    _sbCmdOrderItemModifier.Append("Exec dbo.pfSyncAcGrabFoodOrderItemModifier" & sProcSuffix & " @AcGrabFoodOrderItemModifierId#s, @AcGrabFoodOrderMId#s, @OrderId#s, @AcGrabFoodOrderItemId#s, @ItemNo#s, @AcGrabFoodModifierItemId#s, @AcStockID#s, @AcStockUOMID#s, @Quantity#s, @Price#n, @Tax#n ")
                     Dim cmdOrderItemModifier As New SmartSQLClientCommand(_sbCmdOrderItemModifier.ToString())
                     With cmdOrderItemModifier
                         .SetParameter("AcGrabFoodOrderItemModifierId", drDataItemModifier("AcGrabFoodOrderItemModifierId").ToString())
