@@ -264,18 +264,18 @@ Public Class SyncSiteGiantERP
                     ' downloaded rows in memory, not against the database. The key is store,
                     ' company and SGE_Item_ID, and dtMaster must carry all three columns or Select
                     ' throws.
-                    Dim smartCommand3 As New SmartCommand("AcSiteGiantERPStoreID=@AcSiteGiantERPStoreID#s And AcCompanyID=@AcCompanyID#s And SGE_Item_ID=@SGE_Item_ID#n")
-                    smartCommand3.SetParameter("AcSiteGiantERPStoreID", drExists("AcSiteGiantERPStoreID").ToString)
-                    smartCommand3.SetParameter("AcCompanyID", drExists("AcCompanyID").ToString)
-                    smartCommand3.SetParameter("SGE_Item_ID", Convert.ToInt64(drExists("SGE_Item_ID")))
-                    Dim str3 As String = smartCommand3.GenerateScript(smartCommand3.SQL, False)
-                    Dim dr3 As DataRow() = dtMaster.Select(str3)
+                    Dim smartCommandFilter As New SmartCommand("AcSiteGiantERPStoreID=@AcSiteGiantERPStoreID#s And AcCompanyID=@AcCompanyID#s And SGE_Item_ID=@SGE_Item_ID#n")
+                    smartCommandFilter.SetParameter("AcSiteGiantERPStoreID", drExists("AcSiteGiantERPStoreID").ToString)
+                    smartCommandFilter.SetParameter("AcCompanyID", drExists("AcCompanyID").ToString)
+                    smartCommandFilter.SetParameter("SGE_Item_ID", Convert.ToInt64(drExists("SGE_Item_ID")))
+                    Dim strFilter As String = smartCommandFilter.GenerateScript(smartCommandFilter.SQL, False)
+                    Dim drDownloaded As DataRow() = dtMaster.Select(strFilter)
 
                     ' No downloaded row with this key means the row was removed upstream. For
                     ' example, local items 101, 102 and 103 for a store and a download of 101 and
                     ' 103 deletes only 102. An empty download with no error deletes every local
                     ' item row for the company.
-                    If dr3.Length = 0 Then
+                    If drDownloaded.Length = 0 Then
                         Dim dc As New SmartSQLClientCommand("Delete From AcSiteGiantERPItemM Where AcSiteGiantERPStoreID=@AcSiteGiantERPStoreID#s And AcCompanyID=@AcCompanyID#s And SGE_Item_ID=@SGE_Item_ID#n")
 
                         dc.SetParameter("AcSiteGiantERPStoreID", drExists("AcSiteGiantERPStoreID").ToString)
@@ -367,15 +367,15 @@ Public Class SyncSiteGiantERP
 
                     ' Same in-memory match as the item masters, with SGE_Warehouse_ID added to the
                     ' key.
-                    Dim smartCommand3 As New SmartCommand("AcSiteGiantERPStoreID=@AcSiteGiantERPStoreID#s And AcCompanyID=@AcCompanyID#s And SGE_Item_ID=@SGE_Item_ID#n And SGE_Warehouse_ID=@SGE_Warehouse_ID#n")
-                    smartCommand3.SetParameter("AcSiteGiantERPStoreID", drExists("AcSiteGiantERPStoreID").ToString)
-                    smartCommand3.SetParameter("AcCompanyID", drExists("AcCompanyID").ToString)
-                    smartCommand3.SetParameter("SGE_Item_ID", Convert.ToInt64(drExists("SGE_Item_ID")))
-                    smartCommand3.SetParameter("SGE_Warehouse_ID", Convert.ToInt64(drExists("SGE_Warehouse_ID")))
-                    Dim str3 As String = smartCommand3.GenerateScript(smartCommand3.SQL, False)
-                    Dim dr3 As DataRow() = dtMaster.Select(str3)
+                    Dim smartCommandFilter As New SmartCommand("AcSiteGiantERPStoreID=@AcSiteGiantERPStoreID#s And AcCompanyID=@AcCompanyID#s And SGE_Item_ID=@SGE_Item_ID#n And SGE_Warehouse_ID=@SGE_Warehouse_ID#n")
+                    smartCommandFilter.SetParameter("AcSiteGiantERPStoreID", drExists("AcSiteGiantERPStoreID").ToString)
+                    smartCommandFilter.SetParameter("AcCompanyID", drExists("AcCompanyID").ToString)
+                    smartCommandFilter.SetParameter("SGE_Item_ID", Convert.ToInt64(drExists("SGE_Item_ID")))
+                    smartCommandFilter.SetParameter("SGE_Warehouse_ID", Convert.ToInt64(drExists("SGE_Warehouse_ID")))
+                    Dim strFilter As String = smartCommandFilter.GenerateScript(smartCommandFilter.SQL, False)
+                    Dim drDownloaded As DataRow() = dtMaster.Select(strFilter)
 
-                    If dr3.Length = 0 Then
+                    If drDownloaded.Length = 0 Then
                         Dim dc As New SmartSQLClientCommand("Delete From AcSiteGiantERPItemD Where AcSiteGiantERPStoreID=@AcSiteGiantERPStoreID#s And AcCompanyID=@AcCompanyID#s And SGE_Item_ID=@SGE_Item_ID#n And SGE_Warehouse_ID=@SGE_Warehouse_ID#n")
 
                         dc.SetParameter("AcSiteGiantERPStoreID", drExists("AcSiteGiantERPStoreID").ToString)
@@ -478,16 +478,16 @@ Public Class SyncSiteGiantERP
                     Application.DoEvents()
 
                     ' dtMaster must carry store, company and SGE_Product_ID, or Select throws.
-                    Dim smartCommand3 As New SmartCommand("AcSiteGiantERPStoreID=@AcSiteGiantERPStoreID#s And AcCompanyID=@AcCompanyID#s And SGE_Product_ID=@SGE_Product_ID#n")
-                    smartCommand3.SetParameter("AcSiteGiantERPStoreID", drExists("AcSiteGiantERPStoreID").ToString)
-                    smartCommand3.SetParameter("AcCompanyID", drExists("AcCompanyID").ToString)
-                    smartCommand3.SetParameter("SGE_Product_ID", Convert.ToInt64(drExists("SGE_Product_ID")))
-                    Dim str3 As String = smartCommand3.GenerateScript(smartCommand3.SQL, False)
-                    Dim dr3 As DataRow() = dtMaster.Select(str3)
+                    Dim smartCommandFilter As New SmartCommand("AcSiteGiantERPStoreID=@AcSiteGiantERPStoreID#s And AcCompanyID=@AcCompanyID#s And SGE_Product_ID=@SGE_Product_ID#n")
+                    smartCommandFilter.SetParameter("AcSiteGiantERPStoreID", drExists("AcSiteGiantERPStoreID").ToString)
+                    smartCommandFilter.SetParameter("AcCompanyID", drExists("AcCompanyID").ToString)
+                    smartCommandFilter.SetParameter("SGE_Product_ID", Convert.ToInt64(drExists("SGE_Product_ID")))
+                    Dim strFilter As String = smartCommandFilter.GenerateScript(smartCommandFilter.SQL, False)
+                    Dim drDownloaded As DataRow() = dtMaster.Select(strFilter)
 
                     ' An empty download with no error deletes every local product row for the
                     ' company.
-                    If dr3.Length = 0 Then
+                    If drDownloaded.Length = 0 Then
                         Dim dc As New SmartSQLClientCommand("Delete From AcSiteGiantERPProductM Where AcSiteGiantERPStoreID=@AcSiteGiantERPStoreID#s And AcCompanyID=@AcCompanyID#s And SGE_Product_ID=@SGE_Product_ID#n")
 
                         dc.SetParameter("AcSiteGiantERPStoreID", drExists("AcSiteGiantERPStoreID").ToString)
@@ -590,17 +590,17 @@ Public Class SyncSiteGiantERP
 
                     ' Both ids are part of the key, so a local variant survives only if the
                     ' download has the same product and variant pair for that store and company.
-                    Dim smartCommand3 As New SmartCommand("AcSiteGiantERPStoreID=@AcSiteGiantERPStoreID#s And AcCompanyID=@AcCompanyID#s And SGE_Product_ID=@SGE_Product_ID#n And SGE_Product_Variant_ID=@SGE_Product_Variant_ID#n")
-                    smartCommand3.SetParameter("AcSiteGiantERPStoreID", drExists("AcSiteGiantERPStoreID").ToString)
-                    smartCommand3.SetParameter("AcCompanyID", drExists("AcCompanyID").ToString)
-                    smartCommand3.SetParameter("SGE_Product_ID", Convert.ToInt64(drExists("SGE_Product_ID")))
-                    smartCommand3.SetParameter("SGE_Product_Variant_ID", Convert.ToInt64(drExists("SGE_Product_Variant_ID")))
-                    Dim str3 As String = smartCommand3.GenerateScript(smartCommand3.SQL, False)
-                    Dim dr3 As DataRow() = dtMaster.Select(str3)
+                    Dim smartCommandFilter As New SmartCommand("AcSiteGiantERPStoreID=@AcSiteGiantERPStoreID#s And AcCompanyID=@AcCompanyID#s And SGE_Product_ID=@SGE_Product_ID#n And SGE_Product_Variant_ID=@SGE_Product_Variant_ID#n")
+                    smartCommandFilter.SetParameter("AcSiteGiantERPStoreID", drExists("AcSiteGiantERPStoreID").ToString)
+                    smartCommandFilter.SetParameter("AcCompanyID", drExists("AcCompanyID").ToString)
+                    smartCommandFilter.SetParameter("SGE_Product_ID", Convert.ToInt64(drExists("SGE_Product_ID")))
+                    smartCommandFilter.SetParameter("SGE_Product_Variant_ID", Convert.ToInt64(drExists("SGE_Product_Variant_ID")))
+                    Dim strFilter As String = smartCommandFilter.GenerateScript(smartCommandFilter.SQL, False)
+                    Dim drDownloaded As DataRow() = dtMaster.Select(strFilter)
 
                     ' An empty download with no error deletes every local variant row for the
                     ' company.
-                    If dr3.Length = 0 Then
+                    If drDownloaded.Length = 0 Then
                         Dim dc As New SmartSQLClientCommand("Delete From AcSiteGiantERPProductVariant Where AcSiteGiantERPStoreID=@AcSiteGiantERPStoreID#s And AcCompanyID=@AcCompanyID#s And SGE_Product_ID=@SGE_Product_ID#n And SGE_Product_Variant_ID=@SGE_Product_Variant_ID#n")
 
                         dc.SetParameter("AcSiteGiantERPStoreID", drExists("AcSiteGiantERPStoreID").ToString)
