@@ -42,33 +42,33 @@ Public Class SyncPOSLogUserActivity : Inherits SmartSync
         SmartFileLogger.Instance().WriteToLog("Start", $"POS Log User Activity Upload ({SyncProcessBatchID})", "", "")
 
         ' Fetched once, so every row is sent with the same location ID.
-        Dim qUserTerminal As String = SmartSQLClient.Instance().GetPOSCounterUpload()
+        Dim strAcLocationID As String = SmartSQLClient.Instance().GetPOSCounterUpload()
 
         ' Rows go out in ascending RecordID order.
         Dim qry As String = "SELECT * FROM SysLogUserActivity WHERE IsSync = 'N' ORDER BY RecordID "
         Dim scQ As New SmartSQLClientCommand(qry)
-        Dim dtCheckingList As DataTable = scQ.ExecuteDataTable(eRscMaster)
+        Dim dtUserActivity As DataTable = scQ.ExecuteDataTable(eRscMaster)
 
         ' Any error from the select, or one already in the list passed in, skips the whole upload.
         If eRscMaster.Count = 0 Then
             Call InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
-            Call InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtCheckingList.Rows.Count)
-            For Each drCheckingList As DataRow In dtCheckingList.Rows
+            Call InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtUserActivity.Rows.Count)
+            For Each drUserActivity As DataRow In dtUserActivity.Rows
                 Call InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
                 ' Keeps the UI responsive while rows are sent one at a time.
                 Application.DoEvents()
 
                 Dim sqlBuilder = New StringBuilder()
                 Dim sqlCmdHD As New SmartCommand("Exec pfSyncAcPOSSysLogUserActivityInsert @AcLocationID#s, @AcTerminalID#s, @RecordID#n, @TrxDate#t, @TrxType#s, @UserCode#s, @TableName#s, @Description#s, @Trancode#n")
-                sqlCmdHD.SetParameter("AcLocationID", qUserTerminal)
-                sqlCmdHD.SetParameter("AcTerminalID", drCheckingList("Terminal").ToString)
-                sqlCmdHD.SetParameter("RecordID", Convert.ToInt64(drCheckingList("RecordID")))
-                sqlCmdHD.SetParameter("TrxDate", Convert.ToDateTime(drCheckingList("TrxDate")))
-                sqlCmdHD.SetParameter("TrxType", drCheckingList("TrxType").ToString)
-                sqlCmdHD.SetParameter("UserCode", drCheckingList("UserCode").ToString)
-                sqlCmdHD.SetParameter("TableName", drCheckingList("TableName").ToString)
-                sqlCmdHD.SetParameter("Description", drCheckingList("Description").ToString)
-                sqlCmdHD.SetParameter("Trancode", Convert.ToInt64(drCheckingList("Trancode")))
+                sqlCmdHD.SetParameter("AcLocationID", strAcLocationID)
+                sqlCmdHD.SetParameter("AcTerminalID", drUserActivity("Terminal").ToString)
+                sqlCmdHD.SetParameter("RecordID", Convert.ToInt64(drUserActivity("RecordID")))
+                sqlCmdHD.SetParameter("TrxDate", Convert.ToDateTime(drUserActivity("TrxDate")))
+                sqlCmdHD.SetParameter("TrxType", drUserActivity("TrxType").ToString)
+                sqlCmdHD.SetParameter("UserCode", drUserActivity("UserCode").ToString)
+                sqlCmdHD.SetParameter("TableName", drUserActivity("TableName").ToString)
+                sqlCmdHD.SetParameter("Description", drUserActivity("Description").ToString)
+                sqlCmdHD.SetParameter("Trancode", Convert.ToInt64(drUserActivity("Trancode")))
                 sqlBuilder.AppendLine(sqlCmdHD.GenerateScript(False))
 
                 Dim resultInner = New SmartAccErrMsgList
@@ -83,7 +83,7 @@ Public Class SyncPOSLogUserActivity : Inherits SmartSync
                                 .CommandType = Data.CommandType.Text,
                                 .CommandText = "UPDATE SysLogUserActivity SET IsSync = 'Y' WHERE RecordID = @RecordID"}
 
-                            sqlCmdLocal.Parameters.Add("@RecordID", SqlDbType.BigInt).Value = drCheckingList("RecordID")
+                            sqlCmdLocal.Parameters.Add("@RecordID", SqlDbType.BigInt).Value = drUserActivity("RecordID")
 
                             ' Result blocks until the local update finishes, so each row is marked
                             ' before the next one is sent.
