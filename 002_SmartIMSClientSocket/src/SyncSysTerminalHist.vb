@@ -58,13 +58,11 @@ Public Class SyncSysTerminalHist
                 InsertQuery.AppendLine(cm.GenerateScript(cm.SQL, False))
                 Dim erMsg As New SmartAccErrMsgList
                 Dim vErrCountBefore As Integer = eRscMaster.Count
-                Dim Err As Exception
                 Try
                     Dim scCmd As New SmartCommand(InsertQuery.ToString)
                     scCmd.ExecuteNonQueryCommand(eRscMaster)
                 Catch ex As Exception
-                    Err = ex
-                    erMsg.Add(Err.ToString)
+                    erMsg.Add(ex.ToString)
                     eRscMaster.Add(erMsg.Text)
                 End Try
                 ' A row is marked sent only when its own upload added no errors to eRscMaster.
