@@ -94,7 +94,7 @@ Public Class SmartSQLClientCommand
         Dim len As Integer = SqlString.Length
 
         Dim i, j, idxsc, idxec As Integer
-        Dim paramName As Char
+        Dim paramType As Char
 
         Try
             For i = 0 To len - 1
@@ -106,13 +106,13 @@ Public Class SmartSQLClientCommand
                         If SqlString.Substring(j, 1) = startChar Then Exit For
                         If SqlString.Substring(j, 1) = endChar Then
                             idxec = j
-                            paramName = CChar(SqlString.Substring(j + 1, 1))
+                            paramType = CChar(SqlString.Substring(j + 1, 1))
                             Exit For
                         End If
                     Next
                     If idxec <> -1 Then
                         ParamFinal = SqlString.Substring(idxsc + 1, idxec - (idxsc + 1))
-                        SetParameterName(ParamFinal, paramName)
+                        SetParameterName(ParamFinal, paramType)
                     End If
                 End If
             Next
@@ -143,7 +143,7 @@ Public Class SmartSQLClientCommand
 
         Try
             Dim i, j, idxsc, idxec As Integer
-            Dim paramName As Char
+            Dim paramType As Char
             For i = 0 To len - 1
                 Dim subSql As String = tempSql.Substring(i, 1)
                 If tempSql.Substring(i, 1) = Me.StartChar Then
@@ -153,7 +153,7 @@ Public Class SmartSQLClientCommand
                         If tempSql.Substring(j, 1) = Me.StartChar Then Exit For
                         If tempSql.Substring(j, 1) = Me.EndChar Then
                             idxec = j
-                            paramName = CChar(tempSql.Substring(j + 1, 1))
+                            paramType = CChar(tempSql.Substring(j + 1, 1))
                             Exit For
                         End If
                     Next
