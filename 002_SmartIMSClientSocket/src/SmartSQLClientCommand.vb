@@ -188,22 +188,22 @@ Public Class SmartSQLClientCommand
             Dim filter As String = String.Format("ParameterName='{0}'", ParamName)
             drs = Me.DtParameter.Select(filter)
             If drs.Length > 0 Then
-                Dim paramValueOrg As String = ParamValue.Replace("'", "''")
+                Dim paramValueEscaped As String = ParamValue.Replace("'", "''")
                 Select Case drs(0)("Type").ToString
                     Case "s", "S"
-                        drs(0)("value") = String.Format("'{0}'", paramValueOrg)
+                        drs(0)("value") = String.Format("'{0}'", paramValueEscaped)
                     Case "n", "N"
                         drs(0)("value") = ToSqlNumber(ParamValue)
                     Case "d", "D"
                         Dim dt As New DateTime
-                        dt = Date.Parse(paramValueOrg)
+                        dt = Date.Parse(paramValueEscaped)
                         drs(0)("value") = String.Format("'{0}'", dt.ToString("yyyy-MM-dd"))
                     Case "t", "T"
                         Dim dt As New DateTime
-                        dt = Date.Parse(paramValueOrg)
+                        dt = Date.Parse(paramValueEscaped)
                         drs(0)("value") = String.Format("'{0}'", dt.ToString("yyyy-MM-dd HH:mm:ss"))
                     Case Else
-                        drs(0)("value") = String.Format("'{0}'", paramValueOrg)
+                        drs(0)("value") = String.Format("'{0}'", paramValueEscaped)
                 End Select
             Else
                 MessageBox.Show(String.Format("Parameter {0} is not exists in the command.{1}{1}{2}", ParamName, vbCrLf, Me.SQL), "Command Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
