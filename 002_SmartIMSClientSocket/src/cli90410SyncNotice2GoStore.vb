@@ -19,10 +19,10 @@ Public Class cli90410SyncNotice2GoStore
     ''' AcClientSocketSyncID are read as they stand at that moment.
     ''' </summary>
     Private Sub DoSyncJob()
-        Dim nSynchronizedData As New SyncNotice2GoStore(ProcessIsDownloadAll)
-        nSynchronizedData.SyncProcessBatchID = SyncProcessBatchID
-        nSynchronizedData.AcClientSocketSyncID = AcClientSocketSyncID
-        nSynchronizedData.SynchronizeData(Me.pbarMaster, Me.ProcessLog)
+        Dim oSyncNotice2GoStore As New SyncNotice2GoStore(ProcessIsDownloadAll)
+        oSyncNotice2GoStore.SyncProcessBatchID = SyncProcessBatchID
+        oSyncNotice2GoStore.AcClientSocketSyncID = AcClientSocketSyncID
+        oSyncNotice2GoStore.SynchronizeData(Me.pbarMaster, Me.ProcessLog)
     End Sub
 
 

@@ -19,11 +19,11 @@ Public Class cli90470SyncGrabFoodMenuBatch
     ''' AcClientSocketSyncID are read as they stand at that moment.
     ''' </summary>
     Private Sub DoSyncJob()
-        Dim nSynchronizedData As New SyncGrabFoodMenuBatchInfo(ProcessIsDownloadAll)
-        nSynchronizedData.SyncProcessBatchID = SyncProcessBatchID
-        nSynchronizedData.AcClientSocketSyncID = AcClientSocketSyncID
+        Dim oSyncGrabFoodMenuBatch As New SyncGrabFoodMenuBatchInfo(ProcessIsDownloadAll)
+        oSyncGrabFoodMenuBatch.SyncProcessBatchID = SyncProcessBatchID
+        oSyncGrabFoodMenuBatch.AcClientSocketSyncID = AcClientSocketSyncID
         ' The status label goes in with the bar, and the designer makes it visible for this panel.
-        nSynchronizedData.SynchronizeData(Me.pbarMaster, Me.lblProgressStatus, Me.ProcessLog)
+        oSyncGrabFoodMenuBatch.SynchronizeData(Me.pbarMaster, Me.lblProgressStatus, Me.ProcessLog)
     End Sub
 
 
