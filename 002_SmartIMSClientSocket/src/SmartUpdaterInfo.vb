@@ -605,25 +605,25 @@ Public Class SmartUpdaterInfo
     ''' denied, and that exception reaches the caller.
     ''' </summary>
     Public Shared Sub KillSmartUpdater()
-        Dim ByProcessName() As Process
+        Dim Processes() As Process
         Dim ProcessInstance As Process
 
-        ByProcessName = Process.GetProcessesByName("SmartUpdater")
+        Processes = Process.GetProcessesByName("SmartUpdater")
         ProcessInstance = New Process
 
-        For Each P As Process In ByProcessName
+        For Each P As Process In Processes
             P.Kill()
             P.WaitForExit()
         Next
     End Sub
     Public Shared Sub Kill_EKAG20NT()
-        Dim ByProcessName() As Process
+        Dim Processes() As Process
         Dim ProcessInstance As Process
 
-        ByProcessName = Process.GetProcessesByName("Ekag20nt")
+        Processes = Process.GetProcessesByName("Ekag20nt")
         ProcessInstance = New Process
 
-        For Each P As Process In ByProcessName
+        For Each P As Process In Processes
             P.Kill()
             P.WaitForExit()
         Next
@@ -813,7 +813,7 @@ Public Class SmartUpdaterInfo
     ''' </summary>
     Public Shared Sub DoSwitch_x86_x64()
 
-        Dim ByProcessName() As Process
+        Dim Processes() As Process
         Dim ProcessInstance As Process
         Dim zipFileName As String = String.Empty
         Dim existingApplicationDirectory As String = String.Empty
@@ -821,10 +821,10 @@ Public Class SmartUpdaterInfo
         Dim existingBuildString As String = String.Empty
         Dim changeBuildString As String = String.Empty
 
-        ByProcessName = Process.GetProcessesByName("SmartSwitcherX")
+        Processes = Process.GetProcessesByName("SmartSwitcherX")
         ProcessInstance = New Process
 
-        For Each P As Process In ByProcessName
+        For Each P As Process In Processes
             P.Kill()
             P.WaitForExit()
         Next
