@@ -2481,8 +2481,8 @@ Public Class SmartSQLClient
             objSQLStringBuilder.AppendLine("End")
 
             ' All three steps go to the server as one batch.
-            Dim objCreatePocol As New SmartSQLClientCommand(objSQLStringBuilder.ToString)
-            objCreatePocol.ExecuteNonQueryCommand()
+            Dim objSQLCommandCREATE As New SmartSQLClientCommand(objSQLStringBuilder.ToString)
+            objSQLCommandCREATE.ExecuteNonQueryCommand()
         Catch ex As Exception
 
         End Try
@@ -2566,8 +2566,8 @@ Public Class SmartSQLClient
             objSQLStringBuilder.AppendLine("END")
             objSQLStringBuilder.AppendLine("")
 
-            Dim objCreatePocol As New SmartSQLClientCommand(objSQLStringBuilder.ToString)
-            objCreatePocol.ExecuteNonQueryCommand()
+            Dim objSQLCommandCREATE As New SmartSQLClientCommand(objSQLStringBuilder.ToString)
+            objSQLCommandCREATE.ExecuteNonQueryCommand()
         Catch ex As Exception
 
         End Try
@@ -2586,8 +2586,8 @@ Public Class SmartSQLClient
             objSQLStringBuilder.AppendLine("Add IsSync nvarchar(1) NULL DEFAULT 'N'")
             objSQLStringBuilder.AppendLine("END")
 
-            Dim objAlterPocol As New SmartSQLClientCommand(objSQLStringBuilder.ToString)
-            objAlterPocol.ExecuteNonQueryCommand()
+            Dim objSQLCommandALTER As New SmartSQLClientCommand(objSQLStringBuilder.ToString)
+            objSQLCommandALTER.ExecuteNonQueryCommand()
         Catch ex As Exception
 
         End Try
