@@ -288,7 +288,7 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
                 Application.DoEvents()
             End If
         Finally
-            ' Whatever path was taken, the timer ends up enabled, because step 321 turns it off
+            ' Whatever path was taken, the timer ends up enabled, because the run turns it off
             ' for the length of a run.
             If Not tmrMaster.Enabled Then
                 tmrMaster.Enabled = True
