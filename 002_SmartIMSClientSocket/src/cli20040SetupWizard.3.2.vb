@@ -26,14 +26,14 @@ Partial Public Class cli20040SetupWizard
             'Start Perfrom Login
             Me.PerformLogin()
 
-            Dim dtError As New SmartAccErrMsgList
+            Dim errList As New SmartAccErrMsgList
             Dim cmd As New SmartCommand("Select AcClientSocketID From AcClientSocket WHERE AcClientSocketID=@AcClientSocketID#s")
             cmd.SetParameter("AcClientSocketID", SmartClientEmbeddedDB.Instance.AcClientSocketID)
-            Dim dt As DataTable = cmd.ExecuteDataTable(dtError)
+            Dim dt As DataTable = cmd.ExecuteDataTable(errList)
 
             ' An unregistered socket stops here, before either database is changed.
             If dt.Rows.Count = 0 Then
-                MessageBox.Show("Client Socket ID not found in server, please make sure the client socket is register properly." & vbCrLf & dtError.Text, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show("Client Socket ID not found in server, please make sure the client socket is register properly." & vbCrLf & errList.Text, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
 
@@ -41,21 +41,21 @@ Partial Public Class cli20040SetupWizard
             Dim cmdUpdateClientSocket As New SmartCommand("Update AcClientSocket Set ParentServerPort=@ParentServerPort#s, EditDate=GETDATE() Where AcClientSocketID=@AcClientSocketID#s")
             cmdUpdateClientSocket.SetParameter("ParentServerPort", txtClientSocketPort.Text)
             cmdUpdateClientSocket.SetParameter("AcClientSocketID", SmartClientEmbeddedDB.Instance.AcClientSocketID)
-            cmdUpdateClientSocket.ExecuteNonQueryCommand(dtError)
+            cmdUpdateClientSocket.ExecuteNonQueryCommand(errList)
 
             'POS Database Table: SysSetting
             Dim cmdAddColumn As New SmartSQLClientCommand("IF COL_LENGTH('SysSetting','POSServerPort') IS NULL BEGIN ALTER TABLE SysSetting ADD POSServerPort INT END")
-            cmdAddColumn.ExecuteNonQueryCommand(dtError)
+            cmdAddColumn.ExecuteNonQueryCommand(errList)
 
             ' There is no WHERE clause, so every SysSetting row gets the same port.
             Dim cmdUpdateSysSetting As New SmartSQLClientCommand("Update SysSetting Set POSServerPort=@POSServerPort#s")
             cmdUpdateSysSetting.SetParameter("POSServerPort", txtClientSocketPort.Text)
-            cmdUpdateSysSetting.ExecuteNonQueryCommand(dtError)
+            cmdUpdateSysSetting.ExecuteNonQueryCommand(errList)
 
-            ' dtError collects failures from all three commands. A failed server update does not
+            ' errList collects failures from all three commands. A failed server update does not
             ' stop the POS commands, but any error skips the local writes below.
-            If dtError.Count > 0 Then
-                MessageBox.Show("Error Updating POS Database Setting, please make sure the Server and POS connection is valid." & vbCrLf & dtError.Text, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            If errList.Count > 0 Then
+                MessageBox.Show("Error Updating POS Database Setting, please make sure the Server and POS connection is valid." & vbCrLf & errList.Text, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
 
