@@ -35,11 +35,11 @@ Partial Public Class SyncPOSDataBackup
             With sbSQLX
                 .AppendLine("Exec pfSyncPOS_AcCSMRazerDirectPaymentLinkAddNewUpdateExists ")
                 Dim intX As Integer = 1
-                For Each dtParamX In dtParams.Select("", "ORDINAL_POSITION")
+                For Each drParam In dtParams.Select("", "ORDINAL_POSITION")
                     If intX = 1 Then
-                        .Append(String.Format("{0}", dtParamX.Item("SmartCommandParam").ToString))
+                        .Append(String.Format("{0}", drParam.Item("SmartCommandParam").ToString))
                     Else
-                        .Append(String.Format(",{0}", dtParamX.Item("SmartCommandParam").ToString))
+                        .Append(String.Format(",{0}", drParam.Item("SmartCommandParam").ToString))
                     End If
                     intX += 1
                 Next
@@ -48,9 +48,9 @@ Partial Public Class SyncPOSDataBackup
             Dim sbSQL As New System.Text.StringBuilder
             Dim cmd As New SmartCommand(sbSQLX.ToString)
             With cmd
-                For Each dtParamX In dtParams.Select("", "ORDINAL_POSITION")
-                    Dim strParamName As String = dtParamX.Item("PARAMETER_NAME_ONLY").ToString
-                    If dr.Table.Columns.IndexOf(dtParamX.Item("PARAMETER_NAME_ONLY").ToString) >= 0 Then
+                For Each drParam In dtParams.Select("", "ORDINAL_POSITION")
+                    Dim strParamName As String = drParam.Item("PARAMETER_NAME_ONLY").ToString
+                    If dr.Table.Columns.IndexOf(drParam.Item("PARAMETER_NAME_ONLY").ToString) >= 0 Then
                         .SetParameter(strParamName, dr.Item(strParamName))
                     End If
                 Next
@@ -114,11 +114,11 @@ Partial Public Class SyncPOSDataBackup
             With sbSQLX
                 .AppendLine("Exec pfSyncPOS_AcCSMRazerMerchantServicesAddNewUpdateExists ")
                 Dim intX As Integer = 1
-                For Each dtParamX In dtParams.Select("", "ORDINAL_POSITION")
+                For Each drParam In dtParams.Select("", "ORDINAL_POSITION")
                     If intX = 1 Then
-                        .Append(String.Format("{0}", dtParamX.Item("SmartCommandParam").ToString))
+                        .Append(String.Format("{0}", drParam.Item("SmartCommandParam").ToString))
                     Else
-                        .Append(String.Format(",{0}", dtParamX.Item("SmartCommandParam").ToString))
+                        .Append(String.Format(",{0}", drParam.Item("SmartCommandParam").ToString))
                     End If
                     intX += 1
                 Next
@@ -127,9 +127,9 @@ Partial Public Class SyncPOSDataBackup
             Dim sbSQL As New System.Text.StringBuilder
             Dim cmd As New SmartCommand(sbSQLX.ToString)
             With cmd
-                For Each dtParamX In dtParams.Select("", "ORDINAL_POSITION")
-                    Dim strParamName As String = dtParamX.Item("PARAMETER_NAME_ONLY").ToString
-                    If dr.Table.Columns.IndexOf(dtParamX.Item("PARAMETER_NAME_ONLY").ToString) >= 0 Then
+                For Each drParam In dtParams.Select("", "ORDINAL_POSITION")
+                    Dim strParamName As String = drParam.Item("PARAMETER_NAME_ONLY").ToString
+                    If dr.Table.Columns.IndexOf(drParam.Item("PARAMETER_NAME_ONLY").ToString) >= 0 Then
                         .SetParameter(strParamName, dr.Item(strParamName))
                     End If
                 Next
@@ -193,11 +193,11 @@ Partial Public Class SyncPOSDataBackup
             With sbSQLX
                 .AppendLine("Exec pfSyncPOS_AcCSMSurveyResultAddNewUpdateExists ")
                 Dim intX As Integer = 1
-                For Each dtParamX In dtParams.Select("", "ORDINAL_POSITION")
+                For Each drParam In dtParams.Select("", "ORDINAL_POSITION")
                     If intX = 1 Then
-                        .Append(String.Format("{0}", dtParamX.Item("SmartCommandParam").ToString))
+                        .Append(String.Format("{0}", drParam.Item("SmartCommandParam").ToString))
                     Else
-                        .Append(String.Format(",{0}", dtParamX.Item("SmartCommandParam").ToString))
+                        .Append(String.Format(",{0}", drParam.Item("SmartCommandParam").ToString))
                     End If
                     intX += 1
                 Next
@@ -206,9 +206,9 @@ Partial Public Class SyncPOSDataBackup
             Dim sbSQL As New System.Text.StringBuilder
             Dim cmd As New SmartCommand(sbSQLX.ToString)
             With cmd
-                For Each dtParamX In dtParams.Select("", "ORDINAL_POSITION")
-                    Dim strParamName As String = dtParamX.Item("PARAMETER_NAME_ONLY").ToString
-                    If dr.Table.Columns.IndexOf(dtParamX.Item("PARAMETER_NAME_ONLY").ToString) >= 0 Then
+                For Each drParam In dtParams.Select("", "ORDINAL_POSITION")
+                    Dim strParamName As String = drParam.Item("PARAMETER_NAME_ONLY").ToString
+                    If dr.Table.Columns.IndexOf(drParam.Item("PARAMETER_NAME_ONLY").ToString) >= 0 Then
                         .SetParameter(strParamName, dr.Item(strParamName))
                     End If
                 Next
@@ -273,11 +273,11 @@ Partial Public Class SyncPOSDataBackup
             With sbSQLX
                 .AppendLine("Exec pfSyncPOS_AcDeliveryOrderStatusHistoryAddNewUpdateExists ")
                 Dim intX As Integer = 1
-                For Each dtParamX In dtParams.Select("", "ORDINAL_POSITION")
+                For Each drParam In dtParams.Select("", "ORDINAL_POSITION")
                     If intX = 1 Then
-                        .Append(String.Format("{0}", dtParamX.Item("SmartCommandParam").ToString))
+                        .Append(String.Format("{0}", drParam.Item("SmartCommandParam").ToString))
                     Else
-                        .Append(String.Format(",{0}", dtParamX.Item("SmartCommandParam").ToString))
+                        .Append(String.Format(",{0}", drParam.Item("SmartCommandParam").ToString))
                     End If
                     intX += 1
                 Next
@@ -286,9 +286,9 @@ Partial Public Class SyncPOSDataBackup
             Dim sbSQL As New System.Text.StringBuilder
             Dim cmd As New SmartCommand(sbSQLX.ToString)
             With cmd
-                For Each dtParamX In dtParams.Select("", "ORDINAL_POSITION")
-                    Dim strParamName As String = dtParamX.Item("PARAMETER_NAME_ONLY").ToString
-                    If dr.Table.Columns.IndexOf(dtParamX.Item("PARAMETER_NAME_ONLY").ToString) >= 0 Then
+                For Each drParam In dtParams.Select("", "ORDINAL_POSITION")
+                    Dim strParamName As String = drParam.Item("PARAMETER_NAME_ONLY").ToString
+                    If dr.Table.Columns.IndexOf(drParam.Item("PARAMETER_NAME_ONLY").ToString) >= 0 Then
                         .SetParameter(strParamName, dr.Item(strParamName))
                     End If
                 Next
@@ -352,11 +352,11 @@ Partial Public Class SyncPOSDataBackup
             With sbSQLX
                 .AppendLine("Exec pfSyncPOS_AcHomeDeliveryServiceDocNoAddNewUpdateExists ")
                 Dim intX As Integer = 1
-                For Each dtParamX In dtParams.Select("", "ORDINAL_POSITION")
+                For Each drParam In dtParams.Select("", "ORDINAL_POSITION")
                     If intX = 1 Then
-                        .Append(String.Format("{0}", dtParamX.Item("SmartCommandParam").ToString))
+                        .Append(String.Format("{0}", drParam.Item("SmartCommandParam").ToString))
                     Else
-                        .Append(String.Format(",{0}", dtParamX.Item("SmartCommandParam").ToString))
+                        .Append(String.Format(",{0}", drParam.Item("SmartCommandParam").ToString))
                     End If
                     intX += 1
                 Next
@@ -365,9 +365,9 @@ Partial Public Class SyncPOSDataBackup
             Dim sbSQL As New System.Text.StringBuilder
             Dim cmd As New SmartCommand(sbSQLX.ToString)
             With cmd
-                For Each dtParamX In dtParams.Select("", "ORDINAL_POSITION")
-                    Dim strParamName As String = dtParamX.Item("PARAMETER_NAME_ONLY").ToString
-                    If dr.Table.Columns.IndexOf(dtParamX.Item("PARAMETER_NAME_ONLY").ToString) >= 0 Then
+                For Each drParam In dtParams.Select("", "ORDINAL_POSITION")
+                    Dim strParamName As String = drParam.Item("PARAMETER_NAME_ONLY").ToString
+                    If dr.Table.Columns.IndexOf(drParam.Item("PARAMETER_NAME_ONLY").ToString) >= 0 Then
                         .SetParameter(strParamName, dr.Item(strParamName))
                     End If
                 Next
