@@ -182,10 +182,10 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
                 Me.ProcessLogDetail = String.Format("Failed. {0}{1}", vbCrLf, ex)
                 Me.ProcessStatus = ProcessStatusEnum.Failed
                 Me.InvokeIfRequired_btnProcessState_SetImageIndex(btnProcessState, 1)
-                Dim exToString As String = ex.Message
-                SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, exToString),
+                Dim exMessage As String = ex.Message
+                SmartFileLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, exMessage),
                   String.Format("Task: {0} ({1})", Me.AcClientSocketSyncID, FSyncProcessBatchID), "", "")
-                SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, exToString),
+                SmartDBLogger.Instance.WriteToLog(String.Format("Task Completed with Error {0} - {1}", Me.AcClientSocketSyncID, exMessage),
                   String.Format("Task: {0}", Me.AcClientSocketSyncID),
                   Me.AcClientSocketSyncID, Me.SyncProcessBatchID, True)
               Finally
@@ -675,8 +675,8 @@ Public Class SmartSyncControlBaseUploadPOSDataBackup
     ' This goes negative once the run is overdue and stays so while another control holds the
     ' semaphore. For example, 2.4 s past due shows "Running in: -2 sec".
     Dim FDifference As TimeSpan = Me.ProcessNextRunTime - Now
-    Dim FCurrentTimeString As String = String.Format("Running in: {0} sec", FDifference.TotalSeconds.ToString("n0"))
-    Me.InvokeIfRequired_Label(lblCountDownToRun, FCurrentTimeString)
+    Dim strCountDownText As String = String.Format("Running in: {0} sec", FDifference.TotalSeconds.ToString("n0"))
+    Me.InvokeIfRequired_Label(lblCountDownToRun, strCountDownText)
     If Me.ProcessIsRunning = True Then
       Me.InvokeIfRequired_Label(lblSemaphoreSlimCurrentCount, String.Format("{0}/{1}", semaphoreSlim.CurrentCount.ToString, "Y"))
     Else
