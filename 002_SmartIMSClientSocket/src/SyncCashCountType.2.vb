@@ -54,8 +54,8 @@ Public Class SyncCashCountType
             End Using
         Next
 
-        Dim vCmdServer As SmartSQLClientCommand = New SmartSQLClientCommand("Select AcCashCountTypeCode From AcCashCountType")
-        Dim dtClientData = vCmdServer.ExecuteDataTable(eRscMaster)
+        Dim vCmdClient As SmartSQLClientCommand = New SmartSQLClientCommand("Select AcCashCountTypeCode From AcCashCountType")
+        Dim dtClientData = vCmdClient.ExecuteDataTable(eRscMaster)
         ' Local types are deleted only while no error is recorded, so a failed local read does not
         ' lead to deletions.
         If eRscMaster.Count = 0 Then
