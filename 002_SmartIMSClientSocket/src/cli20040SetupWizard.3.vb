@@ -239,23 +239,17 @@ Partial Public Class cli20040SetupWizard
     End Sub
 
     Private Function VerifyStep1() As Boolean
-        Dim blnResult As Boolean = False
-        blnResult = Me.PerformLogin()
-        Return blnResult
+        Return Me.PerformLogin()
     End Function
 
     Private Function VerifyStep2() As Boolean
-        Dim blnResult As Boolean = False
-        blnResult = Me.TestPOSDatabaseConnection()
-        Return blnResult
+        Return Me.TestPOSDatabaseConnection()
     End Function
 
     Private Function VerifyStep3() As Boolean
-        Dim blnResult As Boolean = False
         ' This checks only that the embedded database holds an ID. It does not look the ID up on
         ' the server.
-        blnResult = SmartClientEmbeddedDB.Instance().AcClientSocketID <> String.Empty
-        Return blnResult
+        Return SmartClientEmbeddedDB.Instance().AcClientSocketID <> String.Empty
     End Function
 
     Private Sub btnVerify_Click(sender As Object, e As EventArgs) Handles btnVerify.Click
