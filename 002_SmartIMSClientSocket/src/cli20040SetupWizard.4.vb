@@ -127,10 +127,10 @@ Partial Public Class cli20040SetupWizard
                     Try
 
                         Dim sp As New SmartSQLClientCommand("Update SysSetting Set DownHost=@DownHost#s, Downport=@Downport#s, DownDbName=@DownDbName#s, DownUserName=@DownUserName#s, DownPassword=@DownPassword#s, DownCounter=@DownCounter#s, UpCounter=@UpCounter#s")
-                        Dim GetUrl As String = String.Format("{1}://{0}", SmartClientEmbeddedDB.Instance().AcServerIPHost, SmartClientEmbeddedDB.Instance().AcServerProtocol)
+                        Dim strDownHostUrl As String = String.Format("{1}://{0}", SmartClientEmbeddedDB.Instance().AcServerIPHost, SmartClientEmbeddedDB.Instance().AcServerProtocol)
                         Dim sec As New SmartAccSecurity(SmartAccSecureKey.SmartTripleDesKey(), SmartAccSecureKey.SmartTripleDesIV())
 
-                        sp.SetParameter("DownHost", GetUrl)
+                        sp.SetParameter("DownHost", strDownHostUrl)
                         sp.SetParameter("Downport", SmartClientEmbeddedDB.Instance().AcServerPort)
                         sp.SetParameter("DownDbName", SmartClientEmbeddedDB.Instance().LastDatabaseName)
                         sp.SetParameter("DownUserName", SmartClientEmbeddedDB.Instance().LastUserName)
