@@ -407,9 +407,9 @@ Public Class cli00000
                                 SmartConnectionLib.Instance.SmartLoginService.Logout()
                                 Exit Sub
                             End If
-                            Dim sLogFile As String = dr.Item("IsEnableLogFile").ToString
+                            Dim sEnableLogFile As String = dr.Item("IsEnableLogFile").ToString
                             Dim sSyncManagerName As String = dr.Item("SyncManagerName").ToString
-                            SmartClientEmbeddedDB.Instance.WritePropertyServerConnectionSetting(sLogFile, sSyncManagerName)
+                            SmartClientEmbeddedDB.Instance.WritePropertyServerConnectionSetting(sEnableLogFile, sSyncManagerName)
                             SmartClientEmbeddedDB.Instance.RefreshProperty()
                             If Not sSyncManagerName = "cli40040DownloadUpload" Then
                                 Exit Sub
