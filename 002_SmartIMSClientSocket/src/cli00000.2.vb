@@ -671,9 +671,9 @@ Public Class cli00000
     ''' Application.Exit closes the forms and then returns, so DoSwitch_x86_x64 still runs after it.
     ''' </summary>
     Private Sub biSwitch_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles biSwitch.ItemClick
-        Dim errorMessage As String = String.Empty
-        errorMessage = "Are you sure you want to switch from 64bit to 32bit version?"
-        If MessageBox.Show(errorMessage, "Confirmation", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.Yes Then
+        Dim strMessage As String = String.Empty
+        strMessage = "Are you sure you want to switch from 64bit to 32bit version?"
+        If MessageBox.Show(strMessage, "Confirmation", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.Yes Then
             Try
                 CloseApplication()
                 SmartUpdaterInfo.DoSwitch_x86_x64()
