@@ -733,14 +733,14 @@ Inherits SmartSync
             ' Upsert keyed on Code: insert when missing, otherwise overwrite the description and
             ' audit fields. Local brands missing from the server are never deleted. Dates are
             ' passed as the cell's ToString text under the #t marker.
-            Dim CmdAcBrandWriteAcPymtCat As New SmartSQLClientCommand("If Not Exists (Select 1 From AcBrand Where Code = @AcStockBrandID#s) Begin Insert Into AcBrand(Code,Description,CreateBy,CreateDate,EditBy,EditDate)Select @AcStockBrandID#s,@AcStockBrandDesc#s,@CreateBy#s,@CreateDate#t,@EditBy#s,@EditDate#tEnd Else Begin Update AcBrand Set Description=@AcStockBrandDesc#s,CreateBy=@CreateBy#s,CreateDate=@CreateDate#t,EditBy=@EditBy#s,EditDate=@EditDate#t Where Code=@AcStockBrandID#s End")
-            CmdAcBrandWriteAcPymtCat.SetParameter("AcStockBrandID", drAcBrand("AcStockBrandID").ToString)
-            CmdAcBrandWriteAcPymtCat.SetParameter("AcStockBrandDesc", drAcBrand("AcStockBrandDesc").ToString)
-            CmdAcBrandWriteAcPymtCat.SetParameter("CreateBy", drAcBrand("CreateBy").ToString)
-            CmdAcBrandWriteAcPymtCat.SetParameter("CreateDate", drAcBrand("CreateDate").ToString)
-            CmdAcBrandWriteAcPymtCat.SetParameter("EditBy", drAcBrand("EditBy").ToString)
-            CmdAcBrandWriteAcPymtCat.SetParameter("EditDate", drAcBrand("EditDate").ToString)
-            CmdAcBrandWriteAcPymtCat.ExecuteNonQueryCommandAsync(eRscMaster)
+            Dim CmdAcBrandCmdWriteAcBrand As New SmartSQLClientCommand("If Not Exists (Select 1 From AcBrand Where Code = @AcStockBrandID#s) Begin Insert Into AcBrand(Code,Description,CreateBy,CreateDate,EditBy,EditDate)Select @AcStockBrandID#s,@AcStockBrandDesc#s,@CreateBy#s,@CreateDate#t,@EditBy#s,@EditDate#tEnd Else Begin Update AcBrand Set Description=@AcStockBrandDesc#s,CreateBy=@CreateBy#s,CreateDate=@CreateDate#t,EditBy=@EditBy#s,EditDate=@EditDate#t Where Code=@AcStockBrandID#s End")
+            CmdAcBrandCmdWriteAcBrand.SetParameter("AcStockBrandID", drAcBrand("AcStockBrandID").ToString)
+            CmdAcBrandCmdWriteAcBrand.SetParameter("AcStockBrandDesc", drAcBrand("AcStockBrandDesc").ToString)
+            CmdAcBrandCmdWriteAcBrand.SetParameter("CreateBy", drAcBrand("CreateBy").ToString)
+            CmdAcBrandCmdWriteAcBrand.SetParameter("CreateDate", drAcBrand("CreateDate").ToString)
+            CmdAcBrandCmdWriteAcBrand.SetParameter("EditBy", drAcBrand("EditBy").ToString)
+            CmdAcBrandCmdWriteAcBrand.SetParameter("EditDate", drAcBrand("EditDate").ToString)
+            CmdAcBrandCmdWriteAcBrand.ExecuteNonQueryCommandAsync(eRscMaster)
         Next
 
         'Stock Color.
