@@ -81,13 +81,13 @@ Inherits SmartSync
         Get
             Dim fileInfo As SmartIMSLibrary.TFileInfo = Me(FTargetDownloadFileID + ".zip")
             If fileInfo Is Nothing Then Return 0
-            Dim megabyts As Integer = CInt(fileInfo.Size \ Me.ChunkSize)
+            Dim chunkTotal As Integer = CInt(fileInfo.Size \ Me.ChunkSize)
             If fileInfo.Size Mod Me.ChunkSize <> 0 Then
-                megabyts = megabyts + 1
+                chunkTotal = chunkTotal + 1
             End If
-            FMyUI.pbarMaster.Properties.Maximum = megabyts
-            AsyncOpsCount = megabyts
-            Return megabyts
+            FMyUI.pbarMaster.Properties.Maximum = chunkTotal
+            AsyncOpsCount = chunkTotal
+            Return chunkTotal
         End Get
     End Property
 
