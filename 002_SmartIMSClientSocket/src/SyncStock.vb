@@ -1902,14 +1902,14 @@ Inherits SmartSync
 
         SmartFileLogger.Instance.WriteToLog("Start", String.Format("{0} ({1})", "Stock UOM Updater Download", SyncProcessBatchID), "", "")
 
-        Dim strOldWay As New SmartCommand("EXEC pfSyncAcStockUomUpdaterMSelectAll_IsRecordExistsForDownload @AcClientSocketID#s")
-        strOldWay.SetParameter("AcClientSocketID", AcClientSocketID)
-        Dim dtOldWay As DataTable = strOldWay.ExecuteDataTable(erscMaster)
+        Dim CmdCheckAcStockUomUpdaterM As New SmartCommand("EXEC pfSyncAcStockUomUpdaterMSelectAll_IsRecordExistsForDownload @AcClientSocketID#s")
+        CmdCheckAcStockUomUpdaterM.SetParameter("AcClientSocketID", AcClientSocketID)
+        Dim dtCheckAcStockUomUpdaterM As DataTable = CmdCheckAcStockUomUpdaterM.ExecuteDataTable(erscMaster)
         Dim IsExistsRecordForDownload As Boolean = False
-        If dtOldWay.Rows.Count > 0 Then
+        If dtCheckAcStockUomUpdaterM.Rows.Count > 0 Then
             ' Item returns Object, and Equals dispatches to String.Equals. The test is an exact,
             ' case-sensitive match on "Y", and DBNull gives False.
-            IsExistsRecordForDownload = dtOldWay.Rows(0).Item("IsRecordExistsForDownload").Equals("Y")
+            IsExistsRecordForDownload = dtCheckAcStockUomUpdaterM.Rows(0).Item("IsRecordExistsForDownload").Equals("Y")
         End If
 
         If IsExistsRecordForDownload Then
