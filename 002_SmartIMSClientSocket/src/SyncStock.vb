@@ -81,7 +81,7 @@ Inherits SmartSync
         Get
             Dim fileInfo As SmartIMSLibrary.TFileInfo = Me(FTargetDownloadFileID + ".zip")
             If fileInfo Is Nothing Then Return 0
-            Dim chunkTotal As Integer = CInt(fileInfo.Size \ Me.ChunkSize)
+            Dim chunkTotal As Integer = fileInfo.Size \ Me.ChunkSize
             If fileInfo.Size Mod Me.ChunkSize <> 0 Then
                 chunkTotal = chunkTotal + 1
             End If
