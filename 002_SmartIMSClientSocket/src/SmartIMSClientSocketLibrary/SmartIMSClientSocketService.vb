@@ -124,7 +124,7 @@ Public Class SmartIMSClientSocketService
             Using cmd As IDbCommand = Connection.NewCommand(aSQLText, CommandType.Text)
                 cmd.CommandTimeout = 6000
 
-                Using rd As IDataReader = DirectCast(cmd.ExecuteReader(), IDataReader)
+                Using rd As IDataReader = cmd.ExecuteReader()
                     res = New Binary()
                     ServiceDataStreamer.InitializeStreamer(res, StreamerInitialization.Write Or StreamerInitialization.Specialized)
                     Try
