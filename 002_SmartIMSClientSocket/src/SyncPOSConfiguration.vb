@@ -66,15 +66,13 @@ Public Class SyncPOSConfiguration
                     ' single script at the end. Nothing is written until every row has been
                     ' scripted, and a failure anywhere in the script is reported once, through er.
                     Dim sb As New StringBuilder
-                    ' The loop variable is named drSS but iterates the AcPOSCfgAcDefAcc rows in
-                    ' dtAA.
-                    For Each drSS As DataRow In dtAA.Rows
+                    For Each drAA As DataRow In dtAA.Rows
                         ' This runs through SmartSQLClientCommand, the command type the upload
                         ' path uses to read the local tables, while the AcPOSCfg tables above are
                         ' read with SmartCommand.
                         Dim cmdSyncAcDefAcc As New SmartSQLClientCommand("Exec pfSyncAcDefAccUpdateOnly @DefaultCardId#s,@DefaultCardGroup#s")
-                        cmdSyncAcDefAcc.SetParameter("DefaultCardId", drSS("DefaultCardId").ToString)
-                        cmdSyncAcDefAcc.SetParameter("DefaultCardGroup", drSS("DefaultCardGroup").ToString)
+                        cmdSyncAcDefAcc.SetParameter("DefaultCardId", drAA("DefaultCardId").ToString)
+                        cmdSyncAcDefAcc.SetParameter("DefaultCardGroup", drAA("DefaultCardGroup").ToString)
 
                         ' GenerateScript puts the parameter values into the SQL text, which is
                         ' what lets the statements be joined into one script. The per-row command
