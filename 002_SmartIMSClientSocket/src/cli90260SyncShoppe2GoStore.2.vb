@@ -16,10 +16,10 @@ Public Class cli90260SyncShoppe2GoStore
     Private Sub DoSyncJob()
 
         ' Built anew each run, so current batch and download-all values apply.
-        Dim SynchFunction As New SyncShoppe2GoStore(Me.ProcessIsDownloadAll)
-        SynchFunction.SyncProcessBatchID = Me.SyncProcessBatchID
-        SynchFunction.AcClientSocketSyncID = Me.AcClientSocketSyncID
-        SynchFunction.SynchronizeData(Me.pbarMaster, Me.ProcessLog)
+        Dim oSyncShoppe2GoStore As New SyncShoppe2GoStore(Me.ProcessIsDownloadAll)
+        oSyncShoppe2GoStore.SyncProcessBatchID = Me.SyncProcessBatchID
+        oSyncShoppe2GoStore.AcClientSocketSyncID = Me.AcClientSocketSyncID
+        oSyncShoppe2GoStore.SynchronizeData(Me.pbarMaster, Me.ProcessLog)
 
     End Sub
 

@@ -15,12 +15,12 @@ Public Class cli90270SyncPOSUpdate
 
     Private Sub DoSyncJob()
 
-        Dim SynchFunction As New SyncPOSUpdate(Me.ProcessIsDownloadAll)
-        SynchFunction.SyncProcessBatchID = Me.SyncProcessBatchID
-        SynchFunction.AcClientSocketSyncID = Me.AcClientSocketSyncID
+        Dim oSyncProcess As New SyncPOSUpdate(Me.ProcessIsDownloadAll)
+        oSyncProcess.SyncProcessBatchID = Me.SyncProcessBatchID
+        oSyncProcess.AcClientSocketSyncID = Me.AcClientSocketSyncID
         ' Passes the file labels and bar so download size, progress, speed and time show on this
         ' panel.
-        SynchFunction.SynchronizeData(Me.pbarMaster, Me.lblProgressStatus, Me.ProcessLog, Me.pbarFileDownloadProgress, Me.lblFileSizeValue, Me.lblFileReceivedValue, Me.lblFileRemainingValue, Me.lblFileDownloadSpeedValue, Me.lblFileEstimatedTimeValue)
+        oSyncProcess.SynchronizeData(Me.pbarMaster, Me.lblProgressStatus, Me.ProcessLog, Me.pbarFileDownloadProgress, Me.lblFileSizeValue, Me.lblFileReceivedValue, Me.lblFileRemainingValue, Me.lblFileDownloadSpeedValue, Me.lblFileEstimatedTimeValue)
 
     End Sub
 

@@ -19,11 +19,11 @@ Public Class cli90400SyncINCardCouponBatch
     ''' AcClientSocketSyncID are read as they stand at that moment.
     ''' </summary>
     Private Sub DoSyncJob()
-        Dim nSynchronizedData As New SyncINCardCouponBatch(ProcessIsDownloadAll)
-        nSynchronizedData.SyncProcessBatchID = SyncProcessBatchID
-        nSynchronizedData.AcClientSocketSyncID = AcClientSocketSyncID
+        Dim oSyncINCardCouponBatch As New SyncINCardCouponBatch(ProcessIsDownloadAll)
+        oSyncINCardCouponBatch.SyncProcessBatchID = SyncProcessBatchID
+        oSyncINCardCouponBatch.AcClientSocketSyncID = AcClientSocketSyncID
         ' The status label goes in with the bar, and the designer makes it visible for this panel.
-        nSynchronizedData.SynchronizeData(Me.pbarMaster, Me.lblProgressStatus, Me.ProcessLog)
+        oSyncINCardCouponBatch.SynchronizeData(Me.pbarMaster, Me.lblProgressStatus, Me.ProcessLog)
     End Sub
 
 

@@ -19,10 +19,10 @@ Public Class cli90420SyncPosEReceipt
     ''' AcClientSocketSyncID are read as they stand at that moment.
     ''' </summary>
     Private Sub DoSyncJob()
-        Dim nSynchronizedData As New SyncPOSEReceipt(ProcessIsDownloadAll)
-        nSynchronizedData.SyncProcessBatchID = SyncProcessBatchID
-        nSynchronizedData.AcClientSocketSyncID = AcClientSocketSyncID
-        nSynchronizedData.SynchronizeData(Me.pbarMaster, Me.ProcessLog)
+        Dim oSyncPOSEReceipt As New SyncPOSEReceipt(ProcessIsDownloadAll)
+        oSyncPOSEReceipt.SyncProcessBatchID = SyncProcessBatchID
+        oSyncPOSEReceipt.AcClientSocketSyncID = AcClientSocketSyncID
+        oSyncPOSEReceipt.SynchronizeData(Me.pbarMaster, Me.ProcessLog)
     End Sub
 
 
