@@ -94,7 +94,7 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
     Protected Overrides Sub DoSyncTask()
         Try
             ' Auto-run being off blocks only timer-driven runs. Any other trigger method still
-            ' runs, and 372/384 reset the method to Auto afterwards.
+            ' runs, and the Finally blocks reset the method to Auto afterwards.
             If (ProcessAutoRunEnabled Or ProcessTriggerMethod <> ProcessTriggerMethodEnum.Auto) Then 'LTE 1.4.3 Previously if auto run enabled is N then there is no process previously
                 If Now >= ProcessNextRunTime Then 'LTE 1.4.3
                     ' The batch ID is the first 8 characters of a new GUID, such as "3f2a9c1b". It
@@ -103,7 +103,7 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
                     Dim SR As New SmartConnectionServerLib(SmartConnectionLib.Instance.ServerURL, SmartConnectionLib.Instance.ServiceName,
                                                        SmartClientEmbeddedDB.Instance.LastUserName, SmartClientEmbeddedDB.Instance.LastPassword,
                                                        SmartClientEmbeddedDB.Instance.LastDatabaseName)
-                    ' This file log line is written on every attempt. The database log at 296 is
+                    ' This file log line is written on every attempt. The database log below is
                     ' written only after login and the SQL connection both succeed.
                     SmartFileLogger.Instance.WriteToLog(String.Format("Task Init {0}", AcClientSocketSyncID), String.Format("Task: {0} ({1})", AcClientSocketSyncID, SyncProcessBatchID), "", "")
                     Dim IsSQLClientConnectionValid As Boolean = SmartSQLClient.Instance.CheckConnectionIsOpen()
@@ -123,8 +123,8 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
                                 ProcessLogDetail = String.Empty
                                 ProcessLog = New SmartAccErrMsgList
                                 ' The timer is stopped for the length of the run so no more ticks
-                                ' queue on the semaphore meanwhile. It is switched back on at 342,
-                                ' 388 and in the outer Finally, so every exit path restarts it.
+                                ' queue on the semaphore meanwhile. It is switched back on in the
+                                ' Finally blocks below, so every exit path restarts it.
                                 tmrMaster.Enabled = False
 
                                 SetProcessStart("")
