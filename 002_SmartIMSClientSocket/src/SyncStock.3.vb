@@ -649,70 +649,70 @@ GetStockCategory:
         Application.DoEvents()
         ' Brands, colours and sizes are fetched as whole tables every time and upserted by
         ' Code, so rows deleted on the server stay on the client.
-        Dim Cmd As New SmartCommand("Select * From AcStockBrand")
-        Dim dtr As DataTable = Cmd.ExecuteDataTable(eRscMaster)
+        Dim CmdAcBrand As New SmartCommand("Select * From AcStockBrand")
+        Dim dtAcBrand As DataTable = CmdAcBrand.ExecuteDataTable(eRscMaster)
         Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
-        Me.InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtr.Rows.Count)
+        Me.InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtAcBrand.Rows.Count)
 
         Me.InvokeIfRequired_lblProgressStatus(lblProgressStatus, String.Format("Applying stock brand..."))
         Application.DoEvents()
-        For Each xRow As DataRow In dtr.Rows
+        For Each xRow As DataRow In dtAcBrand.Rows
             Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             Application.DoEvents()
             ' A missing brand is inserted, and an existing one is overwritten with the server
             ' values.
-            Dim xxCmd As New SmartSQLClientCommand("If Not Exists (Select 1 From AcBrand Where Code = @AcStockBrandID#s) Begin Insert Into AcBrand(Code,Description,CreateBy,CreateDate,EditBy,EditDate)Select @AcStockBrandID#s,@AcStockBrandDesc#s,@CreateBy#s,@CreateDate#t,@EditBy#s,@EditDate#tEnd Else Begin Update AcBrand Set Description=@AcStockBrandDesc#s,CreateBy=@CreateBy#s,CreateDate=@CreateDate#t,EditBy=@EditBy#s,EditDate=@EditDate#t Where Code=@AcStockBrandID#s End")
-            xxCmd.SetParameter("AcStockBrandID", xRow("AcStockBrandID").ToString)
-            xxCmd.SetParameter("AcStockBrandDesc", xRow("AcStockBrandDesc").ToString)
-            xxCmd.SetParameter("CreateBy", xRow("CreateBy").ToString)
-            xxCmd.SetParameter("CreateDate", xRow("CreateDate").ToString)
-            xxCmd.SetParameter("EditBy", xRow("EditBy").ToString)
-            xxCmd.SetParameter("EditDate", xRow("EditDate").ToString)
-            xxCmd.ExecuteNonQueryCommandAsync(eRscMaster)
+            Dim CmdAcBrandCmdWriteAcBrand As New SmartSQLClientCommand("If Not Exists (Select 1 From AcBrand Where Code = @AcStockBrandID#s) Begin Insert Into AcBrand(Code,Description,CreateBy,CreateDate,EditBy,EditDate)Select @AcStockBrandID#s,@AcStockBrandDesc#s,@CreateBy#s,@CreateDate#t,@EditBy#s,@EditDate#tEnd Else Begin Update AcBrand Set Description=@AcStockBrandDesc#s,CreateBy=@CreateBy#s,CreateDate=@CreateDate#t,EditBy=@EditBy#s,EditDate=@EditDate#t Where Code=@AcStockBrandID#s End")
+            CmdAcBrandCmdWriteAcBrand.SetParameter("AcStockBrandID", xRow("AcStockBrandID").ToString)
+            CmdAcBrandCmdWriteAcBrand.SetParameter("AcStockBrandDesc", xRow("AcStockBrandDesc").ToString)
+            CmdAcBrandCmdWriteAcBrand.SetParameter("CreateBy", xRow("CreateBy").ToString)
+            CmdAcBrandCmdWriteAcBrand.SetParameter("CreateDate", xRow("CreateDate").ToString)
+            CmdAcBrandCmdWriteAcBrand.SetParameter("EditBy", xRow("EditBy").ToString)
+            CmdAcBrandCmdWriteAcBrand.SetParameter("EditDate", xRow("EditDate").ToString)
+            CmdAcBrandCmdWriteAcBrand.ExecuteNonQueryCommandAsync(eRscMaster)
         Next
 
         Me.InvokeIfRequired_lblProgressStatus(lblProgressStatus, String.Format("Get stock color..."))
         Application.DoEvents()
-        Dim Cmdr As New SmartCommand("Select * From AcStockColor")
-        Dim dtrr As DataTable = Cmdr.ExecuteDataTable(eRscMaster)
+        Dim CmdAcColor As New SmartCommand("Select * From AcStockColor")
+        Dim dtAcColor As DataTable = CmdAcColor.ExecuteDataTable(eRscMaster)
         Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
-        Me.InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtrr.Rows.Count)
+        Me.InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtAcColor.Rows.Count)
 
         Me.InvokeIfRequired_lblProgressStatus(lblProgressStatus, String.Format("Applying stock color..."))
         Application.DoEvents()
-        For Each xRow As DataRow In dtrr.Rows
+        For Each xRow As DataRow In dtAcColor.Rows
             Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             Application.DoEvents()
-            Dim xxCmd As New SmartSQLClientCommand("If Not Exists (Select 1 From AcColour Where Code = @AcStockColorID#s) Begin Insert Into AcColour(Code,Description,CreateBy,CreateDate,EditBy,EditDate)Select @AcStockColorID#s,@AcStockColorDesc#s,@CreateBy#s,@CreateDate#t,@EditBy#s,@EditDate#tEnd Else Begin Update AcColour Set Description=@AcStockColorDesc#s,CreateBy=@CreateBy#s,CreateDate=@CreateDate#t,EditBy=@EditBy#s,EditDate=@EditDate#t Where Code=@AcStockColorID#s End")
-            xxCmd.SetParameter("AcStockColorID", xRow("AcStockColorID").ToString)
-            xxCmd.SetParameter("AcStockColorDesc", xRow("AcStockColorDesc").ToString)
-            xxCmd.SetParameter("CreateBy", xRow("CreateBy").ToString)
-            xxCmd.SetParameter("CreateDate", xRow("CreateDate").ToString)
-            xxCmd.SetParameter("EditBy", xRow("EditBy").ToString)
-            xxCmd.SetParameter("EditDate", xRow("EditDate").ToString)
-            xxCmd.ExecuteNonQueryCommandAsync(eRscMaster)
+            Dim CmdAcColorCmdWriteAcColour As New SmartSQLClientCommand("If Not Exists (Select 1 From AcColour Where Code = @AcStockColorID#s) Begin Insert Into AcColour(Code,Description,CreateBy,CreateDate,EditBy,EditDate)Select @AcStockColorID#s,@AcStockColorDesc#s,@CreateBy#s,@CreateDate#t,@EditBy#s,@EditDate#tEnd Else Begin Update AcColour Set Description=@AcStockColorDesc#s,CreateBy=@CreateBy#s,CreateDate=@CreateDate#t,EditBy=@EditBy#s,EditDate=@EditDate#t Where Code=@AcStockColorID#s End")
+            CmdAcColorCmdWriteAcColour.SetParameter("AcStockColorID", xRow("AcStockColorID").ToString)
+            CmdAcColorCmdWriteAcColour.SetParameter("AcStockColorDesc", xRow("AcStockColorDesc").ToString)
+            CmdAcColorCmdWriteAcColour.SetParameter("CreateBy", xRow("CreateBy").ToString)
+            CmdAcColorCmdWriteAcColour.SetParameter("CreateDate", xRow("CreateDate").ToString)
+            CmdAcColorCmdWriteAcColour.SetParameter("EditBy", xRow("EditBy").ToString)
+            CmdAcColorCmdWriteAcColour.SetParameter("EditDate", xRow("EditDate").ToString)
+            CmdAcColorCmdWriteAcColour.ExecuteNonQueryCommandAsync(eRscMaster)
         Next
 
         Me.InvokeIfRequired_lblProgressStatus(lblProgressStatus, String.Format("Get stock size..."))
         Application.DoEvents()
-        Dim Cmdrr As New SmartCommand("Select * From AcStockSize")
-        Dim dtrrr As DataTable = Cmdrr.ExecuteDataTable(eRscMaster)
+        Dim CmdAcSize As New SmartCommand("Select * From AcStockSize")
+        Dim dtAcSize As DataTable = CmdAcSize.ExecuteDataTable(eRscMaster)
         Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
-        Me.InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtrrr.Rows.Count)
+        Me.InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtAcSize.Rows.Count)
 
         Me.InvokeIfRequired_lblProgressStatus(lblProgressStatus, String.Format("Applying stock size..."))
         Application.DoEvents()
-        For Each xRow As DataRow In dtrrr.Rows
+        For Each xRow As DataRow In dtAcSize.Rows
             Me.InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
             Application.DoEvents()
-            Dim xxCmd As New SmartSQLClientCommand("If Not Exists (Select 1 From AcSize Where Code = @AcStockSizeID#s) Begin Insert Into AcSize(Code,Description,CreateBy,CreateDate,EditBy,EditDate)Select @AcStockSizeID#s,@AcStockSizeDesc#s,@CreateBy#s,@CreateDate#t,@EditBy#s,@EditDate#tEnd Else Begin Update AcSize Set Description=@AcStockSizeDesc#s,CreateBy=@CreateBy#s,CreateDate=@CreateDate#t,EditBy=@EditBy#s,EditDate=@EditDate#t Where Code=@AcStockSizeID#s End")
-            xxCmd.SetParameter("AcStockSizeID", xRow("AcStockSizeID").ToString)
-            xxCmd.SetParameter("AcStockSizeDesc", xRow("AcStockSizeDesc").ToString)
-            xxCmd.SetParameter("CreateBy", xRow("CreateBy").ToString)
-            xxCmd.SetParameter("CreateDate", xRow("CreateDate").ToString)
-            xxCmd.SetParameter("EditBy", xRow("EditBy").ToString)
-            xxCmd.SetParameter("EditDate", xRow("EditDate").ToString)
-            xxCmd.ExecuteNonQueryCommandAsync(eRscMaster)
+            Dim CmdAcSizeCmdWriteAcSize As New SmartSQLClientCommand("If Not Exists (Select 1 From AcSize Where Code = @AcStockSizeID#s) Begin Insert Into AcSize(Code,Description,CreateBy,CreateDate,EditBy,EditDate)Select @AcStockSizeID#s,@AcStockSizeDesc#s,@CreateBy#s,@CreateDate#t,@EditBy#s,@EditDate#tEnd Else Begin Update AcSize Set Description=@AcStockSizeDesc#s,CreateBy=@CreateBy#s,CreateDate=@CreateDate#t,EditBy=@EditBy#s,EditDate=@EditDate#t Where Code=@AcStockSizeID#s End")
+            CmdAcSizeCmdWriteAcSize.SetParameter("AcStockSizeID", xRow("AcStockSizeID").ToString)
+            CmdAcSizeCmdWriteAcSize.SetParameter("AcStockSizeDesc", xRow("AcStockSizeDesc").ToString)
+            CmdAcSizeCmdWriteAcSize.SetParameter("CreateBy", xRow("CreateBy").ToString)
+            CmdAcSizeCmdWriteAcSize.SetParameter("CreateDate", xRow("CreateDate").ToString)
+            CmdAcSizeCmdWriteAcSize.SetParameter("EditBy", xRow("EditBy").ToString)
+            CmdAcSizeCmdWriteAcSize.SetParameter("EditDate", xRow("EditDate").ToString)
+            CmdAcSizeCmdWriteAcSize.ExecuteNonQueryCommandAsync(eRscMaster)
         Next
 
 
