@@ -603,11 +603,11 @@ Public Class SyncPOSUser
             Dim dtGetExistAcPersonal As DataTable = cmdGetExistAcPersonal.ExecuteDataTable(eRscMaster)
             If eRscMaster.Count = 0 Then
                 For Each rowGEAP As DataRow In dtGetExistAcPersonal.Rows
-                    Dim cmdDeleteHog As New SmartCommand("Code=@Code#s")
-                    cmdDeleteHog.SetParameter("Code", rowGEAP("Code").ToString)
+                    Dim cmdCodeFilter As New SmartCommand("Code=@Code#s")
+                    cmdCodeFilter.SetParameter("Code", rowGEAP("Code").ToString)
                     ' SmartCommand is used only to render the filter text "Code=..." with the
                     ' value filled in. Nothing is executed on either database here.
-                    If dtPosCounterSyncData.Select(cmdDeleteHog.GenerateScript(cmdDeleteHog.SQL)).Length = 0 Then
+                    If dtPosCounterSyncData.Select(cmdCodeFilter.GenerateScript(cmdCodeFilter.SQL)).Length = 0 Then
                         ' Each user's rights are deleted before the user, inside one batch that
                         ' runs once for all users.
                         Dim cmdDelete As New SmartCommand("DELETE FROM SysModuleUser Where UserCode=@Code#s ; DELETE FROM AcPersonal WHERE Code=@Code#s")
