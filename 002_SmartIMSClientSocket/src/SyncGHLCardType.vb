@@ -39,17 +39,17 @@ Public Class SyncGHLCardType
         Next
 
 
-        Dim objServer As New SmartSQLClientCommand("Select GHLCardTypeID From AcGHLCardType")
-        Dim dtServerDataAcGHLCardType As DataTable
-        dtServerDataAcGHLCardType = objServer.ExecuteDataTable(eRscMaster)
+        Dim cmdGetLocalData As New SmartSQLClientCommand("Select GHLCardTypeID From AcGHLCardType")
+        Dim dtLocalData As DataTable
+        dtLocalData = cmdGetLocalData.ExecuteDataTable(eRscMaster)
 
         ' Deletion runs only when no error is recorded, so a failed download cannot empty the
         ' local table.
         If eRscMaster.Count = 0 Then
             InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, 0)
-            InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtServerDataAcGHLCardType.Rows.Count)
+            InvokeIfRequired_pbarMaster_SetMaximum(pbarMaster, dtLocalData.Rows.Count)
 
-            For Each dr As DataRow In dtServerDataAcGHLCardType.Rows
+            For Each dr As DataRow In dtLocalData.Rows
                 InvokeIfRequired_pbarMaster_SetPosition(pbarMaster, pbarMaster.Position + 1)
                 System.Windows.Forms.Application.DoEvents()
 
