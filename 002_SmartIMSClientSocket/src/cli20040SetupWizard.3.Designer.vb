@@ -1,4 +1,0 @@
-Partial Class cli20040SetupWizard
-    Inherits SmartIMSClientSocket.smartScreenBase
-
-End Class
