@@ -63,7 +63,7 @@ Partial Public Class SyncStockPromotion
                 ' This rounds up so a partial last chunk is still fetched. For example, a file of
                 ' 200000 bytes with 65536-byte chunks gives 3 whole chunks and 3392 bytes left
                 ' over, so 4 chunks.
-                Dim vChunkCount As Integer = CInt(vFileInfo.Size \ Me.ChunkSize)
+                Dim vChunkCount As Integer = vFileInfo.Size \ Me.ChunkSize
                 If vFileInfo.Size Mod Me.ChunkSize <> 0 Then vChunkCount += 1
                 ' Reading this property also sets the progress bar maximum and resets
                 ' AsyncOpsCount. Each read does that again and calls GetFileList again.
