@@ -345,7 +345,7 @@ Public Class SmartSyncControlBaseUploadXilnexSalesSubmit
                 ProcessAutoRunInMinute = 30 ' run every half hour
             End If
 
-            ProcessTriggerMethod = 0
+            ProcessTriggerMethod = ProcessTriggerMethodEnum.Auto
 
             If Not dtSetting Is Nothing Then
 
