@@ -100,6 +100,7 @@ Public Class cli20060RestoreWizard
         Dim lcDtResultM As DataTable = lcCmdM.ExecuteDataTable()
 
         dsMaster.Tables(FTableAcRestoreProcessM).Clear()
+        dsMaster.Tables(FTableAcRestoreProcessM).Merge(lcDtResultM)
         ' Merge adds any columns it does not find, so the header's columns (AcRestoreProcessMID,
         ' ProcessMessage, ProcessLog) become columns of the AcRestoreProcessD table. The Clear
         ' below drops the rows but keeps those columns, and DoUpdate_AcRestoreProcessM reads them

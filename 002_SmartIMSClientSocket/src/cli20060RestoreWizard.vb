@@ -102,6 +102,7 @@ Public Class cli20060RestoreWizard
         Dim dtAcRestoreProcessM As DataTable = oCmdAcRestoreProcessM.ExecuteDataTable
 
         dsMaster.Tables(FTableAcRestoreProcessM).Clear()
+        Me.dsMaster.Tables(FTableAcRestoreProcessM).Merge(dtAcRestoreProcessM)
 
         ' Merging into the detail table adds the header's extra columns, such as ProcessMessage
         ' and ProcessLog, to it, because Merge adds missing columns by default.
