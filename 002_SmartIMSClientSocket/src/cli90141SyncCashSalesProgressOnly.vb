@@ -13,9 +13,11 @@ Public Class cli90141SyncCashSalesProgressOnly
         ' begins.
         Application.DoEvents()
 
-        ' No batch or sync ID is set on this worker. Its log replaces ProcessLog once the run
-        ' returns.
+        ' The worker takes this panel's batch and sync IDs. Its log replaces ProcessLog once the
+        ' run returns.
         Dim sync As New SyncCashSales(ProcessIsDownloadAll)
+        sync.SyncProcessBatchID = SyncProcessBatchID
+        sync.AcClientSocketSyncID = AcClientSocketSyncID
         sync.SynchronizeData(pbarMaster, lblProgressStatus, ProcessLog)
         ProcessLog = sync.ProcessLog
     End Sub
