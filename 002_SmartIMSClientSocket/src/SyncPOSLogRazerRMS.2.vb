@@ -47,15 +47,19 @@ Public Class SyncPOSLogRazerRMS
                     ' Each uploaded row carries this counter's location so the head office can
                     ' tell counters apart.
                     SCExec.SetParameter("AcLocationID", POSCounterUpload)
-                    ' These conversions run before the Try. A null RecordID or RequestTime throws
-                    ' out of SynchronizeData and ends the whole upload, unlike the per-row errors
-                    ' caught below.
+                    ' This conversion runs before the Try. A null RecordID throws out of
+                    ' SynchronizeData and ends the whole upload, unlike the per-row errors caught
+                    ' below.
                     SCExec.SetParameter("RecordID", Convert.ToInt64(drToSync("RecordID")))
                     SCExec.SetParameter("DocumentNo", drToSync("DocumentNo").ToString)
                     SCExec.SetParameter("MessageType", drToSync("MessageType").ToString)
                     SCExec.SetParameter("RequestHexString", drToSync("RequestHexString").ToString)
                     SCExec.SetParameter("AcPersonalID", drToSync("UserCode").ToString)
-                    SCExec.SetParameter("RequestTime", Convert.ToDateTime(drToSync("RequestTime")))
+                    Dim dtRequestTime As New Date(3000, 1, 1)
+                    If Not IsDBNull(drToSync("RequestTime")) Then
+                        dtRequestTime = Convert.ToDateTime(drToSync("RequestTime"))
+                    End If
+                    SCExec.SetParameter("RequestTime", dtRequestTime)
                     SCExec.SetParameter("ServiceType", drToSync("ServiceType").ToString)
 
                     sb.AppendLine(SCExec.GenerateScript(False))

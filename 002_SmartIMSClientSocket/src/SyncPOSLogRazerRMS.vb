@@ -39,7 +39,11 @@ Public Class SyncPOSLogRazerRMS
                     .SetParameter("MessageType", dr("MessageType").ToString)
                     .SetParameter("RequestHexString", dr("RequestHexString").ToString)
                     .SetParameter("AcPersonalID", dr("UserCode").ToString)
-                    .SetParameter("RequestTime", Convert.ToDateTime(dr("RequestTime")))
+                    Dim _RequestTime As DateTime = New DateTime(3000, 1, 1)
+                    If Not IsDBNull(dr("RequestTime")) Then
+                        _RequestTime = Convert.ToDateTime(dr("RequestTime"))
+                    End If
+                    .SetParameter("RequestTime", _RequestTime)
                     .SetParameter("ServiceType", dr("ServiceType").ToString)
                 End With
 
