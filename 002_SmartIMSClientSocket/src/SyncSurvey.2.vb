@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Downloads survey master data for this point-of-sale site and removes local rows whose IDs were
-''' not in what was fetched. Every step adds its failures to one shared error list and carries on,
-''' so one bad row doesn't stop the rest.
+''' not in what was fetched (campaigns only on a full download). Every step adds its failures to
+''' one shared error list and carries on, so one bad row doesn't stop the rest.
 ''' </summary>
 Public Class SyncSurvey
     Inherits SmartSync
@@ -98,10 +98,11 @@ Public Class SyncSurvey
         Dim cmDel As New SmartSQLClientCommand("SELECT AcSurveyCampaignID FROM AcSurveyCampaign")
         Dim dtDel As DataTable = cmDel.ExecuteDataTable(eRscMaster)
 
-        ' Deletion is decided by comparing local IDs with the fetched table. After any error
+        ' Deletion is decided by comparing local IDs with the fetched table, so it runs only on a
+        ' full download: an update-only fetch lacks every unchanged campaign. After any error
         ' recorded so far, that table may be incomplete and could wrongly condemn rows, so the
         ' whole pass is skipped.
-        If eRscMaster.Count = 0 Then
+        If eRscMaster.Count = 0 And FIsFreshDownloadAll = True Then
             For Each rowDel As DataRow In dtDel.Rows
                 Dim sc As New SmartCommand("AcSurveyCampaignID = @AcSurveyCampaignID#s")
                 sc.SetParameter("AcSurveyCampaignID", rowDel("AcSurveyCampaignID").ToString())

@@ -1,8 +1,8 @@
 ''' <summary>
 ''' Copies survey setup one table at a time. Each row read by SmartCommand is written through its
 ''' own pfSync...AddNewUpdateExists procedure, then local IDs missing from what was read are deleted
-''' in one batch. Every step adds to the same error list, so one failure affects the cleanup of
-''' every later step.
+''' in one batch (campaigns only on a full download). Every step adds to the same error list, so
+''' one failure affects the cleanup of every later step.
 ''' </summary>
 Public Class SyncSurvey
     Inherits SmartSync
@@ -33,9 +33,9 @@ Public Class SyncSurvey
         Call POSSurveyTemplateM(pbarMaster, eRscMaster)
         Call POSSurveyCampaignLocationAs(pbarMaster, eRscMaster)
 
-        ' This result is both the set of campaigns written and the reference list for the campaign
-        ' cleanup below. Anything it leaves out, whether by date window, location or IsUpdateOnly,
-        ' is treated as gone.
+        ' This result is both the set of campaigns written and, on a full download, the reference
+        ' list for the campaign cleanup below. Anything it then leaves out, whether by date window
+        ' or location, is treated as gone.
         Dim oDatSurveyCampaign As SmartCommand = New SmartCommand("Exec pfSyncAcSurveyCampaignSelect @AcLocationID#s, @DateStart#d, @DateEnd#d, @AcClientSocketID#s, @IsUpdateOnly#s")
         oDatSurveyCampaign.SetParameter("AcLocationID", POSCounterUpload)
         oDatSurveyCampaign.SetParameter("DateStart", datStart)
@@ -99,8 +99,9 @@ Public Class SyncSurvey
         Dim dtbSurveyCampaign2 As DataTable = oDatSurveyCampaign2.ExecuteDataTable(eRscMaster)
         ' Skipped whenever eRscMaster holds any error, including errors from the question,
         ' template and location steps, since they share the list. Local rows are deleted only when
-        ' every read and write so far in this run reported no error.
-        If eRscMaster.Count = 0 Then
+        ' every read and write so far in this run reported no error, and only on a full download,
+        ' since an update-only fetch lacks every unchanged campaign.
+        If eRscMaster.Count = 0 And FIsFreshDownloadAll = True Then
             Dim iSurveyCampaign2 As DataRow
             For Each iSurveyCampaign2 In dtbSurveyCampaign2.Rows
                 Dim oDatSurveyCampaign3 As SmartCommand = New SmartCommand("AcSurveyCampaignID = @AcSurveyCampaignID#s")
@@ -109,7 +110,7 @@ Public Class SyncSurvey
                 ' on the table. An ID differing only in letter case counts as present and is kept.
                 Dim drSurveyCampaign As DataRow() = dtbSurveyCampaign.Select(oDatSurveyCampaign3.GenerateScript(oDatSurveyCampaign3.SQL, False))
                 ' Comparison is against the windowed result, so a local campaign outside the date
-                ' window or not returned for this IsUpdateOnly value is deleted.
+                ' window is deleted.
                 If drSurveyCampaign.Length = 0 Then
                     Dim oCmdSurveyCampaign As SmartCommand = New SmartCommand("DELETE FROM AcSurveyCampaign WHERE AcSurveyCampaignID = @AcSurveyCampaignID#s")
                     oCmdSurveyCampaign.SetParameter("AcSurveyCampaignID", iSurveyCampaign2.Item("AcSurveyCampaignID").ToString)
