@@ -243,6 +243,19 @@ Public Class StartTests
             Directory.Delete(vFolder, True)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub Command_RowOverload_TakesTheNamedColumnsValue()
+        Dim vTable As New DataTable()
+        vTable.Columns.Add("Qty", GetType(Decimal))
+        vTable.Columns.Add("Note", GetType(String))
+        Dim vRow As DataRow = vTable.Rows.Add(12.5D, "x")
+        Dim vCommand As New SmartCommand("EXEC p @Qty#n, @Note#s")
+        vCommand.SetParameter("Qty", vRow)
+        vCommand.SetParameter("Note", vRow)
+
+        Assert.Equal("EXEC p 12.5, 'x'", vCommand.GenerateScript())
+    End Sub
 #End Region
 
 End Class
