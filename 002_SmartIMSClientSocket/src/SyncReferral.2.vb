@@ -7,7 +7,7 @@ Public Class SyncReferral
     Inherits SmartSync
 
     ''' <summary>
-    ''' DownloadAll only changes the IsUpdateOnly flag on the referral fetch. The group, UD group
+    ''' DownloadAll only changes the IsUpdateOnly flag on the referral fetch and lets its deletes run. The group, UD group
     ''' and location stages always read their source tables the same way.
     ''' </summary>
     Public Sub New(DownloadAll As Boolean)
@@ -111,8 +111,9 @@ Public Class SyncReferral
         Dim sCmdTarget As New SmartSQLClientCommand("SELECT AcReferralID FROM AcReferral")
         Dim dtTarget As DataTable = sCmdTarget.ExecuteDataTable(eRscMaster)
         ' Deletes run only when the list holds no error at all, including errors from the earlier
-        ' stages and from the two reads above.
-        If eRscMaster.Count = 0 Then
+        ' stages and from the two reads above, and only on a full download, since an update-only
+        ' dt lacks every unchanged referral.
+        If eRscMaster.Count = 0 And FIsFreshDownloadAll Then
             For Each drTarget As DataRow In dtTarget.Rows
                 Dim sCmd1 As New SmartCommand("AcReferralID = @AcReferralID#s")
                 sCmd1.SetParameter("AcReferralID", drTarget.Item("AcReferralID").ToString)

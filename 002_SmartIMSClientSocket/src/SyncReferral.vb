@@ -118,8 +118,9 @@ Public Class SyncReferral : Inherits SmartSync
         ' Deletion runs only if no error has been recorded so far. That includes errors from the
         ' three sub-syncs, because they fill the same list by reference. After a failed or partial
         ' download, the download table would lack rows that still exist on the server, and every
-        ' local row missing from it would be deleted.
-        If eRscMaster.Count = 0 Then
+        ' local row missing from it would be deleted. An update-only download lacks every unchanged
+        ' referral, so deletion also waits for a full download.
+        If eRscMaster.Count = 0 And FIsFreshDownloadAll = True Then
             For Each drRow As DataRow In dtbCurrentPOSData.Rows
                 Dim cmmCheckData As New SmartCommand("AcReferralID = @AcReferralID#s")
                 cmmCheckData.SetParameter("AcReferralID", drRow.Item("AcReferralID").ToString)
