@@ -75,7 +75,7 @@ Public Class SyncPOSUpdate
                         AcClientSocketPOSUpdateMID = drSelectCheckIsUpdateProcess("AcClientSocketPOSUpdateMID").ToString()
                     End If
                     If iCount > 1 Then
-                        Dim sql As String = "UPDATE AcClientSocketPOSUpdateD SET IsUpdateProcessComplete = 'Y', ProcessStage = 'Skipped', ProcessLog='Skipped due to old request.' WHERE AcClientSocketPOSUpdateDID <> @AcClientSocketPOSUpdateDID#s"
+                        Dim sql As String = "UPDATE AcClientSocketPOSUpdateD SET IsUpdateProcessComplete = 'Y', ProcessStage = 'Skipped', ProcessLog='Skipped due to old request.' WHERE AcClientSocketPOSUpdateDID = @AcClientSocketPOSUpdateDID#s"
 
                         Dim oCmdUpdateStage As New SmartCommand(sql)
                         oCmdUpdateStage.SetParameter("AcClientSocketPOSUpdateDID", AcClientSocketPOSUpdateDID)
@@ -972,7 +972,7 @@ Public Class SyncPOSUpdate
                         AcClientSocketPOSUpdateMID = drSelectCheckIsUpdateProcess("AcClientSocketPOSUpdateMID").ToString()
                     End If
                     If iCount > 1 Then
-                        Dim sql As String = "UPDATE AcClientSocketPOSUpdateD SET IsUpdateProcessComplete = 'Y', ProcessStage = 'Skipped', ProcessLog='Skipped due to old request.' WHERE AcClientSocketPOSUpdateDID <> @AcClientSocketPOSUpdateDID#s"
+                        Dim sql As String = "UPDATE AcClientSocketPOSUpdateD SET IsUpdateProcessComplete = 'Y', ProcessStage = 'Skipped', ProcessLog='Skipped due to old request.' WHERE AcClientSocketPOSUpdateDID = @AcClientSocketPOSUpdateDID#s"
 
                         Dim oCmdUpdateStage As New SmartCommand(sql)
                         oCmdUpdateStage.SetParameter("AcClientSocketPOSUpdateDID", AcClientSocketPOSUpdateDID)

@@ -83,7 +83,7 @@ Public Class SyncPOSUpdate : Inherits SmartSync
                     End If
 
                     If i > 1 Then
-                        Dim strSQL As String = "UPDATE AcClientSocketPOSUpdateD SET IsUpdateProcessComplete = 'Y', ProcessStage = 'Skipped', ProcessLog='Skipped due to old request.' WHERE AcClientSocketPOSUpdateDID <> @AcClientSocketPOSUpdateDID#s"
+                        Dim strSQL As String = "UPDATE AcClientSocketPOSUpdateD SET IsUpdateProcessComplete = 'Y', ProcessStage = 'Skipped', ProcessLog='Skipped due to old request.' WHERE AcClientSocketPOSUpdateDID = @AcClientSocketPOSUpdateDID#s"
                         Dim cmdSkip As SmartCommand = New SmartCommand(strSQL)
                         cmdSkip.SetParameter("AcClientSocketPOSUpdateDID", strAcClientSocketPOSUpdateDID)
                         cmdSkip.ExecuteNonQueryCommand(eRscMaster)
@@ -780,7 +780,7 @@ Public Class SyncPOSUpdate : Inherits SmartSync
                     End If
 
                     If i > 1 Then
-                        Dim strSQL As String = "UPDATE AcClientSocketPOSUpdateD SET IsUpdateProcessComplete = 'Y', ProcessStage = 'Skipped', ProcessLog='Skipped due to old request.' WHERE AcClientSocketPOSUpdateDID <> @AcClientSocketPOSUpdateDID#s"
+                        Dim strSQL As String = "UPDATE AcClientSocketPOSUpdateD SET IsUpdateProcessComplete = 'Y', ProcessStage = 'Skipped', ProcessLog='Skipped due to old request.' WHERE AcClientSocketPOSUpdateDID = @AcClientSocketPOSUpdateDID#s"
                         Dim cmdSkip As SmartCommand = New SmartCommand(strSQL)
                         cmdSkip.SetParameter("AcClientSocketPOSUpdateDID", strAcClientSocketPOSUpdateDID)
                         cmdSkip.ExecuteNonQueryCommand(eRscMaster)
