@@ -506,8 +506,8 @@ Public Class SyncPOSUpdate
 
                         Dim oCmdStep4Result As New SmartCommand(sqlStep4Result)
                         oCmdStep4Result.SetParameter("AcClientSocketPOSUpdateDID", AcClientSocketPOSUpdateDID)
-                        oCmdStep4Result.SetParameter("POSUpdateStartTime", Convert.ToDateTime(drResult("POSUpdateStartTime")))
-                        oCmdStep4Result.SetParameter("POSUpdateEndTime", Convert.ToDateTime(drResult("POSUpdateEndTime")))
+                        oCmdStep4Result.SetParameter("POSUpdateStartTime", drResult("POSUpdateStartTime"))
+                        oCmdStep4Result.SetParameter("POSUpdateEndTime", drResult("POSUpdateEndTime"))
                         oCmdStep4Result.SetParameter("IsPOSUpdateComplete", drResult("IsPOSUpdateComplete").ToString())
                         oCmdStep4Result.SetParameter("POSUpdateProcessLog", drResult("POSUpdateProcessLog").ToString())
                         If drResult("IsPOSUpdateComplete").Equals("Y") Then
@@ -1403,8 +1403,8 @@ Public Class SyncPOSUpdate
 
                         Dim oCmdStep4Result As New SmartCommand(sqlStep4Result)
                         oCmdStep4Result.SetParameter("AcClientSocketPOSUpdateDID", AcClientSocketPOSUpdateDID)
-                        oCmdStep4Result.SetParameter("POSUpdateStartTime", Convert.ToDateTime(drResult("POSUpdateStartTime")))
-                        oCmdStep4Result.SetParameter("POSUpdateEndTime", Convert.ToDateTime(drResult("POSUpdateEndTime")))
+                        oCmdStep4Result.SetParameter("POSUpdateStartTime", drResult("POSUpdateStartTime"))
+                        oCmdStep4Result.SetParameter("POSUpdateEndTime", drResult("POSUpdateEndTime"))
                         oCmdStep4Result.SetParameter("IsPOSUpdateComplete", drResult("IsPOSUpdateComplete").ToString())
                         oCmdStep4Result.SetParameter("POSUpdateProcessLog", drResult("POSUpdateProcessLog").ToString())
                         If drResult("IsPOSUpdateComplete").Equals("Y") Then

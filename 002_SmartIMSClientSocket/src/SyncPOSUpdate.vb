@@ -396,8 +396,8 @@ Public Class SyncPOSUpdate : Inherits SmartSync
                         Dim strSqlUpdateD2 As String = "UPDATE AcClientSocketPOSUpdateD SET ProcessStage = 'STEP 4', POSUpdateStartTime = @POSUpdateStartTime#t, POSUpdateEndTime = @POSUpdateEndTime#t, IsPOSUpdateComplete = @IsPOSUpdateComplete#s, POSUpdateProcessLog = @POSUpdateProcessLog#s, IsReadyForUploadProductInfoAfter = @IsReadyForUploadProductInfoAfter#s WHERE AcClientSocketPOSUpdateDID = @AcClientSocketPOSUpdateDID#s"
                         Dim cmdD3 As SmartCommand = New SmartCommand(strSqlUpdateD2)
                         cmdD3.SetParameter("AcClientSocketPOSUpdateDID", strAcClientSocketPOSUpdateDID)
-                        cmdD3.SetParameter("POSUpdateStartTime", Convert.ToDateTime(drD2("POSUpdateStartTime")))
-                        cmdD3.SetParameter("POSUpdateEndTime", Convert.ToDateTime(drD2("POSUpdateEndTime")))
+                        cmdD3.SetParameter("POSUpdateStartTime", drD2("POSUpdateStartTime"))
+                        cmdD3.SetParameter("POSUpdateEndTime", drD2("POSUpdateEndTime"))
                         cmdD3.SetParameter("IsPOSUpdateComplete", drD2("IsPOSUpdateComplete").ToString)
                         cmdD3.SetParameter("POSUpdateProcessLog", drD2("POSUpdateProcessLog").ToString)
                         If drD2("IsPOSUpdateComplete").Equals("Y") Then
@@ -1093,8 +1093,8 @@ Public Class SyncPOSUpdate : Inherits SmartSync
                         Dim strSqlUpdateD2 As String = "UPDATE AcClientSocketPOSUpdateD SET ProcessStage = 'STEP 4', POSUpdateStartTime = @POSUpdateStartTime#t, POSUpdateEndTime = @POSUpdateEndTime#t, IsPOSUpdateComplete = @IsPOSUpdateComplete#s, POSUpdateProcessLog = @POSUpdateProcessLog#s, IsReadyForUploadProductInfoAfter = @IsReadyForUploadProductInfoAfter#s WHERE AcClientSocketPOSUpdateDID = @AcClientSocketPOSUpdateDID#s"
                         Dim cmdD3 As SmartCommand = New SmartCommand(strSqlUpdateD2)
                         cmdD3.SetParameter("AcClientSocketPOSUpdateDID", strAcClientSocketPOSUpdateDID)
-                        cmdD3.SetParameter("POSUpdateStartTime", Convert.ToDateTime(drD2("POSUpdateStartTime")))
-                        cmdD3.SetParameter("POSUpdateEndTime", Convert.ToDateTime(drD2("POSUpdateEndTime")))
+                        cmdD3.SetParameter("POSUpdateStartTime", drD2("POSUpdateStartTime"))
+                        cmdD3.SetParameter("POSUpdateEndTime", drD2("POSUpdateEndTime"))
                         cmdD3.SetParameter("IsPOSUpdateComplete", drD2("IsPOSUpdateComplete").ToString)
                         cmdD3.SetParameter("POSUpdateProcessLog", drD2("POSUpdateProcessLog").ToString)
                         If drD2("IsPOSUpdateComplete").Equals("Y") Then
