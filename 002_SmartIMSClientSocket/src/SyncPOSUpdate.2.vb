@@ -395,6 +395,7 @@ Public Class SyncPOSUpdate
                         Catch ex As Exception
                             eRscMaster.Add("Failed to extract downloaded POS file.")
                             eRscMaster.Add(ex.Message)
+                            Continue For
                         End Try
 
                         Dim sqlStep3c As String =
@@ -758,6 +759,7 @@ Public Class SyncPOSUpdate
                         Catch ex As Exception
                             eRscMaster.Add("Failed to extract downloaded Client Socket file.")
                             eRscMaster.Add(ex.Message)
+                            Continue For
                         End Try
 
                         Dim sqlStep7c As String =
@@ -1292,6 +1294,7 @@ Public Class SyncPOSUpdate
                         Catch ex As Exception
                             eRscMaster.Add("Failed to extract downloaded POS file.")
                             eRscMaster.Add(ex.Message)
+                            Continue For
                         End Try
 
                         Dim sqlStep3c As String =
@@ -1655,6 +1658,7 @@ Public Class SyncPOSUpdate
                         Catch ex As Exception
                             eRscMaster.Add("Failed to extract downloaded Client Socket file.")
                             eRscMaster.Add(ex.Message)
+                            Continue For
                         End Try
 
                         Dim sqlStep7c As String =

@@ -327,6 +327,7 @@ Public Class SyncPOSUpdate : Inherits SmartSync
                         Catch ex As Exception
                             eRscMaster.Add("Failed to extract downloaded POS file.")
                             eRscMaster.Add(ex.Message)
+                            Continue For
                         End Try
                         Dim strSqlDetailDownloadComplete As String = "UPDATE AcClientSocketPOSUpdateD SET ProcessStage = 'STEP 3 Done', IsDownloadFileComplete = 'Y', IsReadyForPOSToUpdate = 'Y', ProcessLog = 'File extracted.' WHERE AcClientSocketPOSUpdateDID = @AcClientSocketPOSUpdateDID#s"
                         Dim cmdSetDetailDownloadComplete As SmartCommand = New SmartCommand(strSqlDetailDownloadComplete)
@@ -595,6 +596,7 @@ Public Class SyncPOSUpdate : Inherits SmartSync
                         Catch ex As Exception
                             eRscMaster.Add("Failed to extract downloaded Client Socket file.")
                             eRscMaster.Add(ex.Message)
+                            Continue For
                         End Try
 
                         Dim strSqlDetailDownloadComplete As String = "UPDATE AcClientSocketPOSUpdateD SET ProcessStage = 'STEP 7 Done', IsDownloadClientSocketFileComplete = 'Y', IsReadyForClientSocketToUpdate = 'Y', ProcessLog = 'Client Socket File extracted.' WHERE AcClientSocketPOSUpdateDID = @AcClientSocketPOSUpdateDID#s"
@@ -1024,6 +1026,7 @@ Public Class SyncPOSUpdate : Inherits SmartSync
                         Catch ex As Exception
                             eRscMaster.Add("Failed to extract downloaded POS file.")
                             eRscMaster.Add(ex.Message)
+                            Continue For
                         End Try
                         Dim strSqlDetailDownloadComplete As String = "UPDATE AcClientSocketPOSUpdateD SET ProcessStage = 'STEP 3 Done', IsDownloadFileComplete = 'Y', IsReadyForPOSToUpdate = 'Y', ProcessLog = 'File extracted.' WHERE AcClientSocketPOSUpdateDID = @AcClientSocketPOSUpdateDID#s"
                         Dim cmdSetDetailDownloadComplete As SmartCommand = New SmartCommand(strSqlDetailDownloadComplete)
@@ -1292,6 +1295,7 @@ Public Class SyncPOSUpdate : Inherits SmartSync
                         Catch ex As Exception
                             eRscMaster.Add("Failed to extract downloaded Client Socket file.")
                             eRscMaster.Add(ex.Message)
+                            Continue For
                         End Try
 
                         Dim strSqlDetailDownloadComplete As String = "UPDATE AcClientSocketPOSUpdateD SET ProcessStage = 'STEP 7 Done', IsDownloadClientSocketFileComplete = 'Y', IsReadyForClientSocketToUpdate = 'Y', ProcessLog = 'Client Socket File extracted.' WHERE AcClientSocketPOSUpdateDID = @AcClientSocketPOSUpdateDID#s"
