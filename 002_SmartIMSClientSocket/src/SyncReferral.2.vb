@@ -7,8 +7,8 @@ Public Class SyncReferral
     Inherits SmartSync
 
     ''' <summary>
-    ''' DownloadAll only changes the IsUpdateOnly flag on the referral fetch and lets its deletes run. The group, UD group
-    ''' and location stages always read their source tables the same way.
+    ''' DownloadAll only changes the IsUpdateOnly flag on the referral fetch and lets its deletes
+    ''' run. The group, UD group and location stages always read their source tables the same way.
     ''' </summary>
     Public Sub New(DownloadAll As Boolean)
         IsFreshDownloadAll = DownloadAll
